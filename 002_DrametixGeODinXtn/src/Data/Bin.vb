@@ -1,0 +1,6 @@
+Namespace Data
+Public Class Bin
+
+
+End Class
+End Namespace
