@@ -28,7 +28,7 @@ Namespace ESRI.ArcGIS.ArcMapUI
         ReadOnly Property FocusMap As IMap
         ReadOnly Property Maps As IMaps
         ReadOnly Property SelectedItem As Object
-        ReadOnly Property CurrentContentsView As IContentsView
+        Property CurrentContentsView As IContentsView
         ReadOnly Property ContentsView(index As Integer) As IContentsView
         ReadOnly Property ContentsViewCount As Integer
         Property RelativePaths As Boolean
