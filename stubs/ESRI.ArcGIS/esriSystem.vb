@@ -487,36 +487,38 @@ Namespace ESRI.ArcGIS.esriSystem
         Sub RemoveAll()
     End Interface
 
+    ''' <summary>An ordered list of objects.</summary>
     Public Class ArrayClass
-        Inherits List(Of Object)
         Implements IArray
 
-        Public Shadows ReadOnly Property Count As Integer Implements IArray.Count
+        Private ReadOnly m_items As New List(Of Object)
+
+        Public ReadOnly Property Count As Integer Implements IArray.Count
             Get
-                Return MyBase.Count
+                Return m_items.Count
             End Get
         End Property
 
         Public ReadOnly Property Element(index As Integer) As Object Implements IArray.Element
             Get
-                Return Me(index)
+                Return m_items(index)
             End Get
         End Property
 
-        Public Shadows Sub Add(unk As Object) Implements IArray.Add
-            MyBase.Add(unk)
+        Public Sub Add(unk As Object) Implements IArray.Add
+            m_items.Add(unk)
         End Sub
 
-        Public Shadows Sub Insert(index As Integer, unk As Object) Implements IArray.Insert
-            MyBase.Insert(index, unk)
+        Public Sub Insert(index As Integer, unk As Object) Implements IArray.Insert
+            m_items.Insert(index, unk)
         End Sub
 
         Public Sub Remove(index As Integer) Implements IArray.Remove
-            MyBase.RemoveAt(index)
+            m_items.RemoveAt(index)
         End Sub
 
         Public Sub RemoveAll() Implements IArray.RemoveAll
-            MyBase.Clear()
+            m_items.Clear()
         End Sub
     End Class
 
