@@ -19,6 +19,9 @@ Public NotInheritable Class GeODinInstall
     Public Const ProgId As String = "geodin.GeODinApplication"
     Public Const RegistryKeyGeODin As String = "Software\GeODin-System"
 
+    ' Tests may install from several threads at once.
+    Private Shared ReadOnly m_Lock As New Object
+
     Private Sub New()
     End Sub
 
@@ -42,14 +45,15 @@ Public NotInheritable Class GeODinInstall
         Dim root As String = Path.GetFullPath(rootFolder).TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
         Dim dbFile As String = Path.Combine(root, "geodin_demo.db")
         Dim odbcIni As String = Path.Combine(root, "odbc.ini")
-        Directory.CreateDirectory(root)
-
-        ' geodin.ini is parsed by CRLF line ends.
-        WriteText(Path.Combine(root, "geodin.ini"), Regex.Replace(Template("geodin.ini", dbFile), "\r?\n", vbCrLf))
-        WriteText(odbcIni, Template("odbc.ini", dbFile))
-        Environment.SetEnvironmentVariable("ODBCINI", odbcIni)
-        LoadDatabase(dbFile)
-        WriteRegistry(root)
+        SyncLock m_Lock
+            Directory.CreateDirectory(root)
+            ' geodin.ini is parsed by CRLF line ends.
+            WriteText(Path.Combine(root, "geodin.ini"), Regex.Replace(Template("geodin.ini", dbFile), "\r?\n", vbCrLf))
+            WriteText(odbcIni, Template("odbc.ini", dbFile))
+            Environment.SetEnvironmentVariable("ODBCINI", odbcIni)
+            LoadDatabase(dbFile)
+            WriteRegistry(root)
+        End SyncLock
         Return root
     End Function
 
