@@ -50,7 +50,7 @@ Public Class FgFileGDBEditor
 
     End Function
 
-    Sub Excute()
+    Function Excute() As String
         Dim pGxDialog As GxDialog = New GxDialog
         Dim pGxObjectFilter As IGxObjectFilter = New GxFilterFileGeodatabases
         Dim pEnumGxObject As IEnumGxObject = Nothing
@@ -65,7 +65,8 @@ Public Class FgFileGDBEditor
             Dim pGxObject As IGxObject = pEnumGxObject.Next
             Dim fInfo As IO.FileInfo = New IO.FileInfo(pGxObject.FullName)
             Dim fileGdbPath As String = fInfo.FullName
+            Return fileGdbPath
         End If
-    End Sub
+    End Function
 
 End Class

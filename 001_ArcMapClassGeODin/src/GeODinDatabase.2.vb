@@ -418,7 +418,7 @@ Partial Public Class GeODinDatabase
             Call imgDefault.Add(512, 26)
             Call imgDefault.Add(1024, 30)
             ttColor = System.Drawing.Color.Gray
-            ttText = Drametix.GeODinXtn.GeODinModule.gGeODin.GetResTerm("qryCLS_NotAvailable")
+            ttText = GeODinModule.gGeODin.GetResTerm("qryCLS_NotAvailable")
         Else
             Call imgDefault.Add(256, 21)
             Call imgDefault.Add(512, 25)

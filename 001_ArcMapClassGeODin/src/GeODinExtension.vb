@@ -72,6 +72,23 @@ Partial Public Class GeODinExtension
 #End Region
 
     Public WithEvents Hlp As New HelpProvider
+    Friend Log As New Logging()
+    Friend App As GeODinObject
+    Friend DockWin As GeODinDockableWindow
+    Friend FrmProp As GeODinFrmProperty
+    Friend INI As GeODinConfiguration
+
+    Private _aoApplication As ESRI.ArcGIS.Framework.IApplication
+    Private _AppStatus As ESRI.ArcGIS.Framework.IApplicationStatus
+    Private WithEvents _DocEvents As ESRI.ArcGIS.ArcMapUI.MxDocument
+    Private _DocDirty2 As ESRI.ArcGIS.Framework.IDocumentDirty2
+    Private _DocState As goxtnDocState
+    Private _OpenDoc As Boolean
+    Private _Databases As GeODinDatabase.Collection
+    Private _CurrentCulture As CultureInfo
+    Private _ResourceManager As ResourceManager
+    Private _TempPath As String
+    Private _QryMaxRows As Integer
 
     Public Class PropName
     End Class
@@ -487,8 +504,8 @@ Partial Public Class GeODinExtension
                     Case "ArcGIS Workspace"
                         Select Case CType(e.ChangedItem.Value, GeODinExtension.EnumWorkspaceType)
                             Case GeODinExtension.EnumWorkspaceType.FileGDB
-                                aNewVal = Execute(ObjWsPath)
-                                ' A Nothing result from Execute reverts the workspace type to the
+                                aNewVal = New FgFileGDBEditor().Excute()
+                                ' A Nothing result from Excute reverts the workspace type to the
                                 ' old value and keeps the old path.
                                 If aNewVal Is Nothing Then
                                     aNewVal = ObjWsPath
@@ -912,7 +929,7 @@ Partial Public Class GeODinExtension
         End Select
     End Function
 
-    Public Function GetResTitle(ByRef Name As String, Optional ByVal Wert As String = "") As String
+    Public Function GetResTitle(Optional ByRef Name As String = "", Optional ByVal Wert As String = "") As String
         Dim aTag As String = "dlgTitle_Template"
         ' A non-empty Wert is inserted verbatim into the title template; otherwise Name is looked
         ' up.
@@ -1229,6 +1246,13 @@ Partial Public Class GeODinExtension
         Return aCancel
     End Function
 
+    Private Sub SinkEvents()
+        AddHandler _DocEvents.OpenDocument, AddressOf OnOpenDoc
+        AddHandler _DocEvents.NewDocument, AddressOf OnNewDoc
+        AddHandler _DocEvents.CloseDocument, AddressOf OnCloseDoc
+        AddHandler _DocEvents.BeforeCloseDocument, AddressOf OnBeforeCloseDoc
+    End Sub
+
 #End Region
 
     Public Shared Sub OnViewRefreshed(aView As IActiveView, aPhase As esriViewDrawPhase, aData As Object, aEnvelope As ESRI.ArcGIS.Geometry.IEnvelope)
@@ -1403,6 +1427,8 @@ Partial Public Class GeODinExtension
     Private _EnableState As ESRI.ArcGIS.esriSystem.esriExtensionState
 
     Private _Persist As ESRI.ArcGIS.esriSystem.IPersistStream
+
+    Dim _PropSet As IPropertySet
 
     Public Sub GetSizeMax(ByRef pcbSize As esriSystem._ULARGE_INTEGER) Implements esriSystem.IPersistStream.GetSizeMax
 
@@ -1641,6 +1667,8 @@ Partial Public Class GeODinExtension
     End Sub
 
 #End Region
+
+    Private Declare Function GetWindowRect Lib "user32" (ByVal hWnd As IntPtr, ByRef lWndRect As Rectangle) As Integer
 
     Public Function GetActiveViewRectangle() As Rectangle
 

@@ -2066,7 +2066,7 @@ Public Class GeODinQuery
                     Lyr.FeatureLayer.FeatureClass = _aoFClass
                     Lyr.Layer.SpatialReference = Me.SpatialReference
                     If cMap Is Nothing OrElse cMap Is Lyr.Map Then
-                        TELVIRIX.telvirixCommon.CheckGeoTransformation(Lyr.Map, Lyr.Layer)
+                        TELVIRIX.ArcGIS.CheckGeoTransformation(Lyr.Map, Lyr.Layer)
                         cMap = Lyr.Map
                     End If
 
@@ -2177,7 +2177,7 @@ Public Class GeODinQuery
             If TypeOf SpatialReference Is IUnknownCoordinateSystem Then
                 MsgBox("UnknownCoordinateSystem", MsgBoxStyle.Information, gGeODin.GetResTitle("", "Add FeatureLayer"))
             Else
-                TELVIRIX.telvirixCommon.CheckGeoTransformation(Map, pLayer)
+                TELVIRIX.ArcGIS.CheckGeoTransformation(Map, pLayer)
             End If
 
             Map.AddLayer(pLayer)

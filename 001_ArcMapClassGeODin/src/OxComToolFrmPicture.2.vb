@@ -102,7 +102,7 @@ Public Class OxComToolFrmPicture
   ''' Fills the list from the layer, then makes the panel visible, reopening it if it was closed.
   ''' </summary>
   Public Shared Sub ShowPicture(ByRef aFLayer As IFeatureLayer, ByRef aImgTool As GeODinObject.ComToolShowImage)
-    Dim lDockableWindow As ESRI.ArcGIS.Framework.IDockableWindow = OxComToolFrmPicture.GetDockableWindow(TELVIRIX.ArcGisModul.GetApplication())
+    Dim lDockableWindow As ESRI.ArcGIS.Framework.IDockableWindow = OxComToolFrmPicture.GetDockableWindow(XtnClass.Application())
 
     With sOxFrmComToolPicture
       .Initialize(aFLayer, aImgTool)

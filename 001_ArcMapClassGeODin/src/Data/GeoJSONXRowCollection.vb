@@ -98,9 +98,9 @@ Namespace Data
             ' Being ByRef, the caller gets back the clone or the unknown coordinate system
             ' actually used.
             If Not SpatialReference Is Nothing Then
-                SpatialReference = TELVIRIX.Common.CloneMe(SpatialReference)
+                SpatialReference = TELVIRIX.telvirixCommon.CloneMe(SpatialReference)
             Else
-                SpatialReference = TELVIRIX.Common.UnknownCoordinateSystem()
+                SpatialReference = TELVIRIX.telvirixCommon.UnknownCoordinateSystem()
             End If
 
             Dim geometryDef As IGeometryDefEdit = New GeometryDef
