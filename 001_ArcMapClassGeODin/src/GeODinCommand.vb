@@ -121,6 +121,7 @@ Partial Public NotInheritable Class GeODinCommand
     Public Const EventsId As String = "b6868c87-02d2-4d54-b96b-618da8d87d51"
 
     Private mApplication As IApplication
+    Private mGdExtension As GeODinExtension
 
     ''' <summary>
     ''' Registers the command class as an esri ArcGIS MxCommand.

@@ -58,6 +58,7 @@ Imports ESRI.ArcGIS.esriSystem
 	''' </summary>
 	Private Shared IsCreated As Boolean
 	Private mApplication As IApplication
+	Private mGdExtension As GeODinExtension
 	Private m_ComState As ArcMapClassGeODin.GeODin.enumProgState
 	Private m_ImgAppOn As Bitmap = My.Resources.GeODinXtnStandardConnection
 	Private m_ImgAppOff As Bitmap = My.Resources.GeODinXtnStandardConnectionBroken
@@ -236,6 +237,7 @@ End Class
 
 #Region "Member Variables"
 	Private mApplication As IApplication
+	Private mGdExtension As GeODinExtension
 #End Region
 
 #Region "Class Constructors"

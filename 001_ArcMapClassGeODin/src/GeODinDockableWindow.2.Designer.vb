@@ -1,6 +1,3 @@
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated(), _
- ComClass("0dddcd61-3690-4517-a197-7511b3d61ac5", "0df51258-4820-4331-a356-8954d88d2640", "f7ae1526-c7af-4ad7-8778-9decd13d13a9"), _
- System.Runtime.InteropServices.ProgId("ArcMapClassGeODin.GeODinDockableWindow")> _
 Partial Public Class GeODinDockableWindow
     Inherits System.Windows.Forms.UserControl
     Implements ESRI.ArcGIS.Framework.IDockableWindowDef

@@ -16,9 +16,6 @@ Imports ESRI.ArcGIS.DataSourcesGDB
 Imports Drametix.GeODinXtn
 Imports System.Linq
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated(), _
-ComClass("0dddcd61-3690-4517-a197-7511b3d61ac5", "0df51258-4820-4331-a356-8954d88d2640", "f7ae1526-c7af-4ad7-8778-9decd13d13a9"), _
-ProgId("ArcMapClassGeODin.GeODinDockableWindow")> _
 Partial Public Class GeODinDockableWindow
     Inherits UserControl
     Implements IDockableWindowDef
@@ -107,6 +104,7 @@ Partial Public Class GeODinDockableWindow
 	Private mBitmap As Bitmap
 	Private frmProperty As GeODinFrmProperty
 	Private m_UserData As GeODinDockableWindow
+	Private Const dbsTNodeRoot As String = "dbsTNodeRoot"
 
 	''' <summary>
 	''' The UI culture is set before InitializeComponent so that anything it loads uses that
@@ -117,7 +115,7 @@ Partial Public Class GeODinDockableWindow
 		System.Threading.Thread.CurrentThread.CurrentUICulture = gGeODin.CurrentCulture
 		InitializeComponent()
 		m_extension = GeODinExtension.GetGeODinExtension
-		m_settings = ocSettings.GetSelf
+		m_settings = GeODinXtn.ocSettings.GetSelf
 		' cmdXtnExplorer_16.png is 16 x 16 pixel in size
 		mBitmap = New Bitmap(My.Resources.cmdXtnExplorer_16)
 		frmProperty = GeODinFrmProperty.GetDockableWindow(gGeODin.Application)

@@ -16,7 +16,6 @@ Imports ArcMapClassGeODin.UI
 
 #End Region
 
-<ComClass("0dddcd61-3690-4517-a197-7511b3d61ac5", "0df51258-4820-4331-a356-8954d88d2640", "f7ae1526-c7af-4ad7-8778-9decd13d13a9"), System.Runtime.InteropServices.ProgId("ArcMapClassGeODin.GeODinDockableWindow")>
 Partial Public Class GeODinDockableWindow
     Inherits System.Windows.Forms.UserControl
     Implements ESRI.ArcGIS.Framework.IDockableWindowDef
@@ -633,7 +632,7 @@ Partial Public Class GeODinDockableWindow
             ' The database's OnBeforeExpand result decides the target. The project is checked only
             ' when the item belongs to a project other than the database's own PrjID.
             aReault = DirectCast(tNode.Tag, IGeODinTreeNode).OnBeforeExpand(tNode)
-            If aReault = EnumResult.GoOK AndAlso CStr(gNode.PrjID) <> gNode.Database.PrjID Then
+            If aReault = 0 AndAlso CStr(gNode.PrjID) <> gNode.Database.PrjID Then
                 'check project
                 treeNodes = tNode.Nodes.Find(gNode.PrjID, False)
                 If treeNodes.Count > 0 Then
@@ -643,7 +642,7 @@ Partial Public Class GeODinDockableWindow
             End If
 
             ' If either check fails, the database or project node is selected instead of the item.
-            If aReault = EnumResult.GoOK Then
+            If aReault = 0 Then
                 tNode = gNode.GetNode
             End If
 

@@ -20,9 +20,6 @@ Imports ActiveDatabaseSoftware.ActiveQueryBuilder
 Imports ArcMapClassGeODin.TELVIRIX
 
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
-<ComClass("0dddcd61-3690-4517-a197-7511b3d61ac5", "0df51258-4820-4331-a356-8954d88d2640", "f7ae1526-c7af-4ad7-8778-9decd13d13a9")>
-<ProgId("ArcMapClassGeODin.GeODinDockableWindow")>
 Partial Public Class GeODinDockableWindow
     Inherits System.Windows.Forms.UserControl
     Implements ESRI.ArcGIS.Framework.IDockableWindowDef

@@ -8,11 +8,6 @@ Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Desktop
 
-<System.Runtime.InteropServices.Guid("0dddcd61-3690-4517-a197-7511b3d61ac5"), _
- System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None), _
- Microsoft.VisualBasic.CompilerServices.DesignerGenerated(), _
- ComClass("0dddcd61-3690-4517-a197-7511b3d61ac5", "0df51258-4820-4331-a356-8954d88d2640", "f7ae1526-c7af-4ad7-8778-9decd13d13a9"), _
- System.Runtime.InteropServices.ProgId("ArcMapClassGeODin.GeODinDockableWindow")> _
 Partial Public Class GeODinDockableWindow
     Inherits System.Windows.Forms.UserControl
     Implements IDockableWindowDef, IDockableWindowImageDef, IXtnExplorer

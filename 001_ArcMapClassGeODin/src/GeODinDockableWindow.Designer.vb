@@ -13,6 +13,7 @@ Partial Class GeODinDockableWindow
     Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents ToolStripButton1 As System.Windows.Forms.ToolStripButton
     Friend WithEvents panTools As System.Windows.Forms.Panel
+    Private components As System.ComponentModel.IContainer
 
     ' NOTE: The following procedure is required by the Component Designer
     ' It can be modified using the Component Designer.  Do not modify it

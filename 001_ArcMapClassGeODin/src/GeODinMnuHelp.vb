@@ -8,6 +8,7 @@ Imports ESRI.ArcGIS.ArcMapUI
 <ProgId("ArcMapClassGeODin.mnuXtnHelp")> _
 Partial Public NotInheritable Class GeODinMnuHelp
     Inherits BaseMenu
+    Private mGdExtension As GeODinExtension
 
 #Region "COM Registration Function(s)"
     <ComRegisterFunction(), ComVisible(False)> _

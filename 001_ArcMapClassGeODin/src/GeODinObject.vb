@@ -137,6 +137,7 @@ Partial Public Class GeODinObject
     Dim mComExcVal As Integer
     Dim mComExcMsg As String
     Dim mMxDocument As ESRI.ArcGIS.ArcMapUI.IMxDocument
+    Dim mExtension As GeODinExtension
 
     Dim mGeODinLyrProp As String = "XtnID"
     Dim mGeODinLyrGUID As String = "{ac660986-ea87-491d-a777-5a5aa3000ad4}"
@@ -1403,6 +1404,7 @@ nxLine:
         Inherits ComToolBase
 
         Private mCnt As Integer
+        Private mMap As IMap
         Private mParamDelimiter As Char = ";"c
         Private mTmpDir As String = "#"
 

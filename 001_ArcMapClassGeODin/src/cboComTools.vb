@@ -60,6 +60,7 @@ Public NotInheritable Class cboComTools
     Private m_CmdLayout As cmdComToolLayout
     Private m_settings As Object
     Private mGDOApp As GeODinObject
+    Private mGDOXtn As GeODinExtension
     Private mToolsEnabled As Boolean = False
     Private mToolDescSelected As Integer = -1
 

@@ -29,6 +29,7 @@ Partial Public NotInheritable Class cmdBaseIdentify
 
   Private Const DockableWindowGuid As String = "{5e0d1658-c7f0-4290-b789-1b9f8e7f818e}"
   Private m_DockWindow As IDockableWindow
+  Private ActiveMap As IMap
 
 
 #Region "ArcGetCategorySubKey"
@@ -175,6 +176,33 @@ Partial Public NotInheritable Class cmdBaseIdentify
     If m_application.CurrentTool IsNot Nothing AndAlso m_application.CurrentTool.Name = Me.Name Then
       m_application.CurrentTool = Nothing
     End If
+  End Sub
+
+  ''' <summary>
+  ''' Joins the tool to the focus map's layer events and to the identify window; Shutdown
+  ''' undoes this.
+  ''' </summary>
+  Private Sub Startup()
+    SetupDockableWindow()
+    ActiveMap = CType(m_application.Document, IMxDocument).FocusMap
+    Dim aEvents As IActiveViewEvents_Event = ActiveMap
+    AddHandler aEvents.ItemAdded, AddressOf OnItemAdded
+    AddHandler aEvents.ItemDeleted, AddressOf OnItemDeleted
+    AddHandler aEvents.ItemReordered, AddressOf OnItemReordered
+    AddHandler aEvents.ContentsChanged, AddressOf OnContentsChanged
+    DockableWindow_Enable()
+    RefreshXtnLayers()
+  End Sub
+
+  Private Sub Shutdown()
+    If ActiveMap Is Nothing Then Exit Sub
+    Dim aEvents As IActiveViewEvents_Event = ActiveMap
+    RemoveHandler aEvents.ItemAdded, AddressOf OnItemAdded
+    RemoveHandler aEvents.ItemDeleted, AddressOf OnItemDeleted
+    RemoveHandler aEvents.ItemReordered, AddressOf OnItemReordered
+    RemoveHandler aEvents.ContentsChanged, AddressOf OnContentsChanged
+    DockableWindow_Disable()
+    ActiveMap = Nothing
   End Sub
 
   Friend ReadOnly Property XtnID As String

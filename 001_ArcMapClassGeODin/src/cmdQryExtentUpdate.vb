@@ -55,6 +55,7 @@ Partial Public NotInheritable Class cmdQryExtentUpdate
     Public Const InterfaceId As String = "d276e911-8209-43b8-9719-c5316fe5ef3b"
     Public Const EventsId As String = "51e57b26-28c9-43e1-b1c1-ed2b0dfde93f"
     Private m_application As ESRI.ArcGIS.Framework.IApplication
+    Private m_extension As GeODinExtension
     Public Sub New()
         ' The extension must be fetched before any text is set, because caption, message and
         ' tooltip are resource terms read through it.

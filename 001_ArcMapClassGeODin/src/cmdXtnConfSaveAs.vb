@@ -6,6 +6,7 @@ Imports System.IO
  ProgId("ArcMapClassGeODin.cmdXtnConfSaveAs")> _
 Partial Public NotInheritable Class cmdXtnConfSaveAs
     Inherits BaseCommand
+    Private mGdExtension As GeODinExtension
 
 #Region "COM GUIDs"
     Public Const ClassId As String = "32624924-c920-4c42-aa9b-e12a2eb219e7"

@@ -22,6 +22,7 @@ Partial Public NotInheritable Class cmdXtnInfo
 #End Region
 
     Private mApplication As IApplication
+    Private mGdExtension As GeODinExtension
 
     ''' <summary>
     ''' The extension must exist at construction time, because all three texts come from its

@@ -54,6 +54,7 @@ Partial Public NotInheritable Class cmdXtnLayer_Explorer
   Private m_application As IApplication
 
   Private m_Qry As GeODinQuery
+  Private m_Lyr As ESRI.ArcGIS.Carto.ILayer2
   ''' <summary>
   ''' The runtime type name prefixes the resource keys, for example "cmdXtnLayer_Explorer_Caption",
   ''' so renaming the class changes which captions and tooltips are found.

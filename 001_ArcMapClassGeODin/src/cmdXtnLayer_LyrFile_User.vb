@@ -37,6 +37,8 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_User : Inherits BaseCommand : Im
 
     Private m_application As IApplication
     Private m_Dir As String
+    Private m_Xtn As GeODinExtension
+    Private m_Lyr As ESRI.ArcGIS.Carto.ILayer2
 
     ''' <summary>
     ''' The type name prefixes resource keys such as cmdXtnLayer_LyrFile_User_Caption and all log

@@ -11,6 +11,7 @@ Imports ESRI.ArcGIS.Geometry
 Public Class frmComToolHotlink
 
     Private mMxDocument As IMxDocument
+    Private mFSel As IFeatureSelection
     Private mLstFItems As ArrayList
     Private mWhereClause As String
 
