@@ -3,13 +3,11 @@ Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.esriSystem
 
 ''' <summary>
-''' COM identity of the command. The Guid attribute, the ComClass class id and ClassId must hold the
+''' COM identity of the command. The ComClass class id and ClassId must hold the
 ''' same value, because registration writes the category under the CLSID key built from
 ''' registerType.GUID.
 ''' </summary>
-<System.Runtime.InteropServices.Guid("0494e2aa-f589-41e5-bf63-dd589772458c"), _
-System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None), _
-ComClass("0494e2aa-f589-41e5-bf63-dd589772458c", "aa65d9c9-c457-46df-ad74-2e2dea554d92", _
+<ComClass("0494e2aa-f589-41e5-bf63-dd589772458c", "aa65d9c9-c457-46df-ad74-2e2dea554d92", _
 "9f9c7624-e2fd-431c-a659-bcf54de1819e"), _
         System.Runtime.InteropServices.ProgId("ArcMapClassGeODin.DockableWindow1Command")> _
 Public NotInheritable Class DockableWindow1Command

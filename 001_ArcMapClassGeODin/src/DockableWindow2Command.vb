@@ -3,13 +3,11 @@ Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.esriSystem
 
 ''' <summary>
-''' COM identity of the command. The Guid attribute, the ComClass class id and ClassId must hold the
+''' COM identity of the command. The ComClass class id and ClassId must hold the
 ''' same value, because registration writes the category under the CLSID key built from
 ''' registerType.GUID.
 ''' </summary>
-<System.Runtime.InteropServices.Guid("5b45bda6-d6b1-410a-8b5d-02cf39950778"), _
-System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None), _
-ComClass("5b45bda6-d6b1-410a-8b5d-02cf39950778", "2221bb53-9369-4c62-a1b9-2fe66b99e47f", _
+<ComClass("5b45bda6-d6b1-410a-8b5d-02cf39950778", "2221bb53-9369-4c62-a1b9-2fe66b99e47f", _
 "5f62c2f6-41a9-43c8-8566-27c898865025"), _
 System.Runtime.InteropServices.ProgId("ArcMapClassGeODin.DockableWindow2Command")> _
 Public NotInheritable Class DockableWindow2Command

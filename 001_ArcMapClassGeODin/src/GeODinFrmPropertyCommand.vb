@@ -15,9 +15,7 @@ Imports ESRI.ArcGIS.Geodatabase
 ''' 
 ''' A reference is required to ESRI.ArcGIS.Framework.
 ''' </summary>
-<Guid("059dcabc-ac25-4936-9f00-df2693427f31"), _
- ClassInterface(ClassInterfaceType.None), _
- ComClass(GeODinFrmPropertyCommand.ClassId, GeODinFrmPropertyCommand.InterfaceId, GeODinFrmPropertyCommand.EventsId), _
+<ComClass(GeODinFrmPropertyCommand.ClassId, GeODinFrmPropertyCommand.InterfaceId, GeODinFrmPropertyCommand.EventsId), _
  ProgId("ArcMapClassGeODin.GeODinFrmPropertyCommand")> _
 Public NotInheritable Class GeODinFrmPropertyCommand
     Inherits BaseCommand
@@ -57,7 +55,7 @@ Public NotInheritable Class GeODinFrmPropertyCommand
 #End Region
 
     ''' <summary>
-    ''' Must match the Guid attribute on the class.
+    ''' Must match the ComClass attribute on the class.
     ''' </summary>
     Public Const ClassId As String = "059dcabc-ac25-4936-9f00-df2693427f31"
     Public Const InterfaceId As String = "2a66f078-2a9a-4333-ae07-c4a1fd0b7943"

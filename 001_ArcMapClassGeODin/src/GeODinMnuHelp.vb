@@ -3,8 +3,7 @@ Imports ESRI.ArcGIS.ADF
 Imports ESRI.ArcGIS.ADF.BaseClasses
 Imports ESRI.ArcGIS.ArcMapUI
 
-<Guid("e0a30dfe-eb45-4e95-8827-e03d73addea5"), ComClass(GeODinMnuHelp.ClassId, GeODinMnuHelp.InterfaceId, GeODinMnuHelp.EventsId)> _
-<ClassInterface(ClassInterfaceType.None)> _
+<ComClass(GeODinMnuHelp.ClassId, GeODinMnuHelp.InterfaceId, GeODinMnuHelp.EventsId)> _
 <ProgId("ArcMapClassGeODin.mnuXtnHelp")> _
 Partial Public NotInheritable Class GeODinMnuHelp
     Inherits BaseMenu

@@ -4,9 +4,7 @@ Imports ESRI.ArcGIS.ADF.BaseClasses
 Imports ESRI.ArcGIS.ADF.CATIDs
 
 'Define the CLSID and names of this toolbar.
-<Guid("1F7D282C-96E5-471E-948C-AF3B99C3412C"), _
-   ClassInterface(ClassInterfaceType.None), _
-   ComClass(GeODinToolbar.ClassId, GeODinToolbar.InterfaceId, GeODinToolbar.EventsId), _
+<ComClass(GeODinToolbar.ClassId, GeODinToolbar.InterfaceId, GeODinToolbar.EventsId), _
    ProgId("ArcMapClassGeODin.GeODinToolbar")> _
 Public NotInheritable Class GeODinToolbar
    Inherits BaseCommandBar
@@ -14,7 +12,7 @@ Public NotInheritable Class GeODinToolbar
 
 #Region "COM GUIDs"
    ''' <summary>
-   ''' These must match the Guid and ComClass attributes. Changing them creates a different COM
+   ''' These must match the ComClass attribute. Changing them creates a different COM
    ''' registration.
    ''' </summary>
    Public Const ClassId As String = "1F7D282C-96E5-471E-948C-AF3B99C3412C"

@@ -12,8 +12,7 @@ Imports Drametix
 Imports Drametix.GeODinXtn
 Imports ArcMapClassGeODin.UI
 
-<ClassInterface(ClassInterfaceType.None), Guid("79ae2451-4f77-441e-b477-0be03592aff6"),
- ComClass(cmdBaseIdentify.ClassId, cmdBaseIdentify.InterfaceId, cmdBaseIdentify.EventsId),
+<ComClass(cmdBaseIdentify.ClassId, cmdBaseIdentify.InterfaceId, cmdBaseIdentify.EventsId),
  ProgId("ArcMapClassGeODin.cmdBaseIdentify")>
 Partial Public NotInheritable Class cmdBaseIdentify
   Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool

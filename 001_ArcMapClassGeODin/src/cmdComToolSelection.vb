@@ -12,7 +12,7 @@ Imports ESRI.ArcGIS.Framework
 ''' ICommand interface. For Toolbar command items and buttons to work in ArcGIS, the Command
 ''' must be a Toolbar command item and implement the ICommand interface.
 ''' </summary>
-<Guid("f7420a09-60b8-456f-9e18-89d7f14fd282"), ClassInterface(ClassInterfaceType.None), ComClass(cmdComToolSelection.ClassId, cmdComToolSelection.InterfaceId, cmdComToolSelection.EventsId), ProgId("ArcMapClassGeODin.cmdComToolSelection")>
+<ComClass(cmdComToolSelection.ClassId, cmdComToolSelection.InterfaceId, cmdComToolSelection.EventsId), ProgId("ArcMapClassGeODin.cmdComToolSelection")>
 Public NotInheritable Class cmdComToolSelection
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 

@@ -15,7 +15,7 @@ Imports ESRI.ArcGIS.Geometry
 ''' ICommand interface. For Toolbar command items and buttons to work in ArcGIS, the Command
 ''' must be a Toolbar command item and implement the ICommand interface.
 ''' </summary>
-<Guid("654d0ada-64a8-4149-a269-7a3197518592"), ClassInterface(ClassInterfaceType.None), ComClass(cmdQryExtentUpdate.ClassId, cmdQryExtentUpdate.InterfaceId, cmdQryExtentUpdate.EventsId), ProgId("ArcMapClassGeODin.cmdQryExtentUpdate")>
+<ComClass(cmdQryExtentUpdate.ClassId, cmdQryExtentUpdate.InterfaceId, cmdQryExtentUpdate.EventsId), ProgId("ArcMapClassGeODin.cmdQryExtentUpdate")>
 Partial Public NotInheritable Class cmdQryExtentUpdate
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 

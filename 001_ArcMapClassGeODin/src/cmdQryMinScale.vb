@@ -10,7 +10,7 @@ Imports ESRI.ArcGIS.Geometry
 ''' <summary>
 ''' The QueryMinScal "Set" will take the current MapScale for settings to be Used by Querys with CurrentExtent!
 ''' </summary>
-<Guid("fcd663e4-0c4d-11e2-892e-0800200c9a66"), ClassInterface(ClassInterfaceType.None), ComClass(cmdQryMinScale.ClassId, cmdQryMinScale.InterfaceId, cmdQryMinScale.EventsId), ProgId("ArcMapClassGeODin.cmdQryMinScale")>
+<ComClass(cmdQryMinScale.ClassId, cmdQryMinScale.InterfaceId, cmdQryMinScale.EventsId), ProgId("ArcMapClassGeODin.cmdQryMinScale")>
 Public NotInheritable Class cmdQryMinScale
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 

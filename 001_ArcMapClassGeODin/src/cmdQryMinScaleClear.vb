@@ -9,7 +9,7 @@ Imports ESRI.ArcGIS.Framework
 ''' <summary>
 ''' Clears the QueryMinScale used by Querys with CurrentExtent.
 ''' </summary>
-<Guid("fcd663e7-0c4d-11e2-892e-0800200c9a66"), ClassInterface(ClassInterfaceType.None), ComClass(cmdQryMinScaleClear.ClassId, cmdQryMinScaleClear.InterfaceId, cmdQryMinScaleClear.EventsId), ProgId("ArcMapClassGeODin.cmdQryMinScaleClear")>
+<ComClass(cmdQryMinScaleClear.ClassId, cmdQryMinScaleClear.InterfaceId, cmdQryMinScaleClear.EventsId), ProgId("ArcMapClassGeODin.cmdQryMinScaleClear")>
 Public NotInheritable Class cmdQryMinScaleClear
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 

@@ -10,7 +10,7 @@ Imports ESRI.ArcGIS.Geometry
 ''' <summary>
 ''' Zooms the map to the QueryMinScale used by Querys with CurrentExtent.
 ''' </summary>
-<Guid("fcd663ea-0c4d-11e2-892e-0800200c9a66"), ClassInterface(ClassInterfaceType.None), ComClass(cmdQryMinScaleZoom.ClassId, cmdQryMinScaleZoom.InterfaceId, cmdQryMinScaleZoom.EventsId), ProgId("ArcMapClassGeODin.cmdQryMinScaleZoom")>
+<ComClass(cmdQryMinScaleZoom.ClassId, cmdQryMinScaleZoom.InterfaceId, cmdQryMinScaleZoom.EventsId), ProgId("ArcMapClassGeODin.cmdQryMinScaleZoom")>
 Public NotInheritable Class cmdQryMinScaleZoom
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 

@@ -24,8 +24,6 @@ Imports ActiveQueryBuilder.View.DatabaseSchemaView
 ''' Context-menu command that saves the selected point query layer as a .lyr file, starting in the
 ''' configured layer folder. It is enabled only in ArcMap, with that folder set and a layer found.
 ''' </summary>
-<Guid("43cd8669-5ea6-4f3f-ae12-004650aed296")>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass(cmdXtnLayer_LyrFile_Conf.ClassId, cmdXtnLayer_LyrFile_Conf.InterfaceId, cmdXtnLayer_LyrFile_Conf.EventsId)>
 <ProgId("ArcMapClassGeODin.cmdXtnLayer_LyrFile_Conf")>
 Public NotInheritable Class cmdXtnLayer_LyrFile_Conf : Inherits BaseCommand : Implements IMenuItem

@@ -24,8 +24,6 @@ Imports ActiveQueryBuilder.View.DatabaseSchemaView
 ''' Context-menu command that saves the selected point query layer as a .lyr file, starting in the
 ''' user layer folder. It is enabled only in ArcMap and only while the last popup found a layer.
 ''' </summary>
-<Guid("db8ab10c-176a-48e5-bf17-61b0320bd7e0")>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass(cmdXtnLayer_LyrFile_User.ClassId, cmdXtnLayer_LyrFile_User.InterfaceId, cmdXtnLayer_LyrFile_User.EventsId)>
 <ProgId("ArcMapClassGeODin.cmdXtnLayer_LyrFile_User")>
 Public NotInheritable Class cmdXtnLayer_LyrFile_User : Inherits BaseCommand : Implements IMenuItem

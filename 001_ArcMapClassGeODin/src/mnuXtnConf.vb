@@ -6,8 +6,7 @@ Imports ESRI.ArcGIS.ArcMapUI
 ''' <summary>
 ''' Menu holding the configuration commands. It is registered in the ArcMap command bars category.
 ''' </summary>
-<Guid("b7797e53-809f-4944-accb-60a269ee05e9"), ComClass(mnuXtnConf.ClassId, mnuXtnConf.InterfaceId, mnuXtnConf.EventsId)> _
-<ClassInterface(ClassInterfaceType.None)> _
+<ComClass(mnuXtnConf.ClassId, mnuXtnConf.InterfaceId, mnuXtnConf.EventsId)> _
 <ProgId("ArcMapClassGeODin.mnuXtnConf")> _
 Public NotInheritable Class mnuXtnConf
     Inherits BaseMenu
@@ -42,7 +41,7 @@ Public NotInheritable Class mnuXtnConf
 
 
     ''' <summary>
-    ''' ClassId must match the Guid attribute on the class.
+    ''' ClassId must match the ComClass attribute on the class.
     ''' </summary>
     Public Const ClassId As String = "b7797e53-809f-4944-accb-60a269ee05e9"
     Public Const InterfaceId As String = "1468b2f8-2bff-4738-ae1b-d8486ac40fb9"
