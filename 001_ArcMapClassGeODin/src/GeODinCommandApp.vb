@@ -83,7 +83,7 @@ Imports ESRI.ArcGIS.esriSystem
 			' click or Sync changes it.
 			m_bitmap = m_ImgAppOff
 			m_ComState = ArcMapClassGeODin.GeODin.enumProgState.Undefined
-			m_AppState = DCL.State.Furgo_GeODinXtn_GeODin_IsConnected
+			m_AppState = DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected
 		Catch ex As Exception
 			Trace.WriteLine(ex.Message, "Invalid Bitmap")
 		End Try
@@ -157,7 +157,7 @@ Imports ESRI.ArcGIS.esriSystem
 
 
 	Private Sub ChangeCmdBitmap()
-		Dim IsConnected As Boolean = XtnBase.State.Contains(DCL.State.Furgo_GeODinXtn_GeODin_IsConnected)
+		Dim IsConnected As Boolean = XtnBase.State.Contains(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
 		If (m_Connected Xor IsConnected) OrElse XtnBase.State.Contains("Furgo_GeODinXtn_OnOpenDocument") Then
 			m_Connected = IsConnected
 			With mApplication.Document.CommandBars
@@ -189,7 +189,7 @@ Imports ESRI.ArcGIS.esriSystem
 				If Not lGeODinCommandItem.Parent Is Nothing Then
 					Dim lBitmap As Bitmap
 					' The face follows the extension's connected flag, not ComState.
-					If XtnBase.State.Contains(DCL.State.Furgo_GeODinXtn_GeODin_IsConnected) Then
+					If XtnBase.State.Contains(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected) Then
 						lBitmap = New Bitmap(My.Resources.GeODinXtnStandardConnection)
 					Else
 						lBitmap = New Bitmap(My.Resources.GeODinXtnStandardConnectionBroken)

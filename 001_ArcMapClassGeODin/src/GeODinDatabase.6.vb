@@ -196,10 +196,10 @@ Partial Public Class GeODinDatabase
                 lcmdText = getDbSql(EnumDbSql.SYS_PRJDEFS_ROW, PRJ_ID, "GLQEXEC", GLQ_ID)
 
                 Using lDbCommand As IDbCommand = createDBCommand(lcmdText)
-                    If lDbCommand.ExecuteScalar() Is Nothing Then lExcCode = ExcCode.GLQExecIsNotExisting
+                    If lDbCommand.ExecuteScalar() Is Nothing Then lExcCode = ExcCode.Query_NotAvailable
                 End Using
             Catch ex As Exception
-                lExcCode = ExcCode.GLQExecIsNotExisting
+                lExcCode = ExcCode.Query_NotAvailable
             End Try
         End If
 
@@ -214,12 +214,12 @@ Partial Public Class GeODinDatabase
                     End Using
                 End Using
             Catch ex As Exception
-                lExcCode = ExcCode.GLQExecIsNotExisting
+                lExcCode = ExcCode.Query_NotAvailable
             End Try
         End If
 
         'check if Names of GLQ are identical
-        If lExcCode = 0 AndAlso lReturn.Value <> GLQ_Name Then lExcCode = ExcCode.GLQExecIsNotExisting
+        If lExcCode = 0 AndAlso lReturn.Value <> GLQ_Name Then lExcCode = ExcCode.Query_NotAvailable
 
         Return lExcCode
 
@@ -237,12 +237,12 @@ Partial Public Class GeODinDatabase
             Using lDbCommand As IDbCommand = createDBCommand(SQL)
                 Using lDataReader As IDataReader = lDbCommand.ExecuteReader(CommandBehavior.SchemaOnly)
                     SchemaTable = lDataReader.GetSchemaTable()
-                    lExcCode = ExcCode.Done
+                    lExcCode = ExcCode.Zero
                 End Using
             End Using
         Catch ex As Exception
             SchemaTable = Nothing
-            lExcCode = ExcCode.SchemaTableMissing
+            lExcCode = ExcCode.Query_SQL_SchemaError
         End Try
 
         Return lExcCode

@@ -46,13 +46,13 @@ Partial Public Class GeODinDatabase
         Public ReadOnly Property DbSrc() As String
             Get
                 Select Case _ObjTag._Source
-                    Case oxModul.geodinDBSource.RegistryDB : Return "GeODin-Configuration (Registry)"
-                    Case oxModul.geodinDBSource.GeodinINIDB : Return "GeODin-Configuration (GeODin.INI)"
+                    Case oxModul.geodinDBSource.REG : Return "GeODin-Configuration (Registry)"
+                    Case oxModul.geodinDBSource.SYS : Return "GeODin-Configuration (GeODin.INI)"
                     Case oxModul.geodinDBSource.USR : Return "user"
                     ' Select Case matches whole values, so only these two Lost combinations
                     ' get a text. Lost combined with any other bit falls through to "unkown".
-                    Case oxModul.geodinDBSource.Lost Or oxModul.geodinDBSource.RegistryDB : Return "lost GeODin-Configuration (Registry)"
-                    Case oxModul.geodinDBSource.Lost Or oxModul.geodinDBSource.GeodinINIDB : Return "lost GeODin-Configuration (GeODin.INI)"
+                    Case oxModul.geodinDBSource.Lost Or oxModul.geodinDBSource.REG : Return "lost GeODin-Configuration (Registry)"
+                    Case oxModul.geodinDBSource.Lost Or oxModul.geodinDBSource.SYS : Return "lost GeODin-Configuration (GeODin.INI)"
                     Case Else : Return "unkown"
                 End Select
             End Get

@@ -142,7 +142,7 @@ Partial Public Class GeODinDatabase
 
         ' Only user read-only sources get a unique name. The counter starts at 1, so the first
         ' duplicate of "Boreholes" becomes "Boreholes (2)".
-        If gex IsNot Nothing AndAlso _Source = oxModul.geodinDBSource.gddsUserReadOnly Then
+        If gex IsNot Nothing AndAlso _Source = oxModul.geodinDBSource.USR Then
             _baseName = _Name
             _cnt = 1
             Do While gex.Databases.Exists(Function(qdb As GeODinDatabase) As Boolean
@@ -179,7 +179,7 @@ Partial Public Class GeODinDatabase
         If (aDatabase Is Nothing) Then
             ' Suche fehlgeschlagen
 
-            If (_Source And oxModul.geodinDBSource.gddsUserReadOnly) <> oxModul.geodinDBSource.gddsUserReadOnly Then
+            If (_Source And oxModul.geodinDBSource.USR) <> oxModul.geodinDBSource.USR Then
 
                 _Source = _Source Or 16
 
@@ -450,7 +450,7 @@ Partial Public Class GeODinDatabase
         Set(ByVal Value As String)
             ' A new name is stored only for user read-only sources. Otherwise the assignment is
             ' ignored.
-            If (Source And oxModul.geodinDBSource.gddsUserReadOnly) <> 0 Then
+            If (Source And oxModul.geodinDBSource.USR) <> 0 Then
                 _Name = Value
             End If
         End Set
@@ -465,7 +465,7 @@ Partial Public Class GeODinDatabase
     Public ReadOnly Property AutoOpen As Integer
         Get
             ' Auto-open needs both the source flag and AutoOpen=1 in the config.
-            If (_Source And oxModul.geodinDBSource.gddsAutoOpen) = oxModul.geodinDBSource.gddsAutoOpen Then
+            If (_Source And oxModul.geodinDBSource.SYS) = oxModul.geodinDBSource.SYS Then
 
                 GeODinConfiguration.getGeODinConfiguration()
                 If GeODinConfiguration.GetConfigParameter(_Config, "AutoOpen", "0") = "1" Then
@@ -836,12 +836,12 @@ Partial Public Class GeODinDatabase
 
     Public Function CanEditCnn() As Boolean
 
-        ' The order of the tests sets precedence: AutoOpen over XtnReadOnly over UserReadOnly.
-        If (_Source And oxModul.geodinDBSource.gddsAutoOpen) = oxModul.geodinDBSource.gddsAutoOpen Then
+        ' The order of the tests sets precedence: SYS (auto-open) over REG over USR.
+        If (_Source And oxModul.geodinDBSource.SYS) = oxModul.geodinDBSource.SYS Then
             Return False
-        ElseIf (_Source And oxModul.geodinDBSource.gddsXtnReadOnly) = oxModul.geodinDBSource.gddsXtnReadOnly Then
+        ElseIf (_Source And oxModul.geodinDBSource.REG) = oxModul.geodinDBSource.REG Then
             Return Me.IsDACCnn
-        ElseIf (_Source And oxModul.geodinDBSource.gddsUserReadOnly) = oxModul.geodinDBSource.gddsUserReadOnly Then
+        ElseIf (_Source And oxModul.geodinDBSource.USR) = oxModul.geodinDBSource.USR Then
             Return True
         Else
             Return False

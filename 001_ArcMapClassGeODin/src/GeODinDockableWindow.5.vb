@@ -360,7 +360,7 @@ Partial Public Class GeODinDockableWindow
         TSItemDatabaseLyrUpdate.Available = True
         TSItemDatabaseLyrSeparator.Available = TSItemDatabaseLyrUpdate.Available
 
-        TSItemDatabaseCnnRename.Enabled = (myDatabase.Source And geodinDBSource.SDE) <> 0
+        TSItemDatabaseCnnRename.Enabled = (myDatabase.Source And geodinDBSource.USR) <> 0
 
         TSItemDatabaseUpdate.Enabled = True
         TSItemDatabaseProps.Enabled = Not myDatabase.ConfigXtnHideDatabase
@@ -374,12 +374,12 @@ Partial Public Class GeODinDockableWindow
             TSItemDatabaseOpen.Available = True
             ' Opening is allowed for hidden databases, or for any database whose source lacks the
             ' full RelativeTemplate flag.
-            TSItemDatabaseOpen.Enabled = myDatabase.ConfigXtnHideDatabase OrElse ((myDatabase.Source And geodinDBSource.RelativeTemplate) <> geodinDBSource.RelativeTemplate)
+            TSItemDatabaseOpen.Enabled = myDatabase.ConfigXtnHideDatabase OrElse ((myDatabase.Source And geodinDBSource.Lost) <> geodinDBSource.Lost)
             TSItemDatabaseClose.Available = Not TSItemDatabaseOpen.Available
             TSItemDatabaseClose.Enabled = TSItemDatabaseClose.Available
 
-            TSItemDatabaseCnnEdit.Enabled = (myDatabase.Source And geodinDBSource.SDE) <> 0
-            TSItemDatabaseCnnRename.Enabled = (myDatabase.Source And geodinDBSource.SDE) <> 0
+            TSItemDatabaseCnnEdit.Enabled = (myDatabase.Source And geodinDBSource.USR) <> 0
+            TSItemDatabaseCnnRename.Enabled = (myDatabase.Source And geodinDBSource.USR) <> 0
 
             TSItemDatabaseAppSelLoc.Enabled = False
 
@@ -400,7 +400,7 @@ Partial Public Class GeODinDockableWindow
 
             ' Selection by location is offered only when the source does not contain the full SDE
             ' flag.
-            TSItemDatabaseAppSelLoc.Enabled = (myDatabase.Source And geodinDBSource.SDE) <> geodinDBSource.SDE
+            TSItemDatabaseAppSelLoc.Enabled = (myDatabase.Source And geodinDBSource.USR) <> geodinDBSource.USR
 
         ElseIf (myDatabase.State And GeODinDatabase.EnumState.DbsUsed) Then
 
@@ -412,13 +412,13 @@ Partial Public Class GeODinDockableWindow
             TSItemDatabaseOpen.Enabled = TSItemDatabaseOpen.Available
             TSItemDatabaseClose.Available = Not TSItemDatabaseOpen.Available
 
-            TSItemDatabaseCnnEdit.Enabled = (myDatabase.Source And geodinDBSource.SDE) <> 0
-            TSItemDatabaseCnnRename.Enabled = (myDatabase.Source And geodinDBSource.SDE) <> 0
+            TSItemDatabaseCnnEdit.Enabled = (myDatabase.Source And geodinDBSource.USR) <> 0
+            TSItemDatabaseCnnRename.Enabled = (myDatabase.Source And geodinDBSource.USR) <> 0
 
             ' The update item follows the database's Enable flag in this state only.
             TSItemDatabaseUpdate.Enabled = myDatabase.Enable
 
-            TSItemDatabaseAppSelLoc.Enabled = (myDatabase.Source And geodinDBSource.SDE) <> geodinDBSource.SDE
+            TSItemDatabaseAppSelLoc.Enabled = (myDatabase.Source And geodinDBSource.USR) <> geodinDBSource.USR
 
         Else
             ' A database that is neither used nor open gets no open, close or connection edit

@@ -919,9 +919,9 @@ Partial Public Class GeODinExtension
     Public Function GetResTerm(ByVal ExcVal As ExcCode, ByVal ParamArray Params() As String) As String
         Dim aTag As String
         Select Case ExcVal
-            ' exc_Empty has no text. Other codes map to the resource key "exc_" plus the code
+            ' Zero has no text. Other codes map to the resource key "exc_" plus the code
             ' name.
-            Case ExcCode.exc_Empty
+            Case ExcCode.Zero
                 Return ""
             Case Else
                 aTag = "exc_" & ExcVal.ToString

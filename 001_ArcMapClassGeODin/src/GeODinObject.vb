@@ -267,7 +267,7 @@ nxLine:
         Dim aLicName As String = "- ArcGIS Extension"
         Dim aProduct As String
 
-        ComObjectLicence = _ComObject.IsLicenced(DCL.GeODinModul.XtnArcGIS)
+        ComObjectLicence = _ComObject.IsLicenced(DCL.GeODinModul.ArcGISExtension)
         If Not ComObjectLicence Then
             ' Multiline lets the edition names match on any line of LicenceInfo.
             Dim aMA As Match = Regex.Match(Me._ComObject.LicenceInfo, "^Essentials|Essentiel|Professional|Portal|Portail$", RegexOptions.Compiled Or RegexOptions.Multiline Or RegexOptions.IgnoreCase)
@@ -302,7 +302,7 @@ nxLine:
 
             ' AndAlso means the Retry dialog appears only while the base module is unlicensed.
             ' Cancel leaves the loop even without a licence.
-            While Not Me._ComObject.IsLicenced(DCL.GeODinModul.GeODin) AndAlso MsgBoxResult.Retry = MsgBox("GeODin - Module/Licence could not be found!" & vbCrLf & vbCrLf & aCPU,
+            While Not Me._ComObject.IsLicenced(DCL.GeODinModul.Basis) AndAlso MsgBoxResult.Retry = MsgBox("GeODin - Module/Licence could not be found!" & vbCrLf & vbCrLf & aCPU,
                                                                                            MsgBoxStyle.RetryCancel Or MsgBoxStyle.Exclamation, "GeODin")
                 aCurCsr.SetCursor(2)
                 _ComObject.updateLicence()

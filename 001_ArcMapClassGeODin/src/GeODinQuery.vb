@@ -937,7 +937,7 @@ Public Class GeODinQuery
     ''' is looked up; a given count is used as it is. Returns the DCL.ExcCode as an Integer.
     ''' </summary>
     Public Function Refresh(Optional aCount As Integer = -1) As Integer
-        Dim lResult As Drametix.GeODinXtn.DCL.ExcCode = Drametix.GeODinXtn.DCL.ExcCode.E0XATEST
+        Dim lResult As Drametix.GeODinXtn.DCL.ExcCode = Drametix.GeODinXtn.DCL.ExcCode.Failed
         Dim qState = State()
         Select Case _QryDesc
             Case EnumDesc.LocNode, EnumDesc.MesNode
@@ -957,16 +957,16 @@ Public Class GeODinQuery
                 Select Case aCount
                     Case 0
                         _State = _State And Not EnumState.AvailableAndUnique
-                        lResult = Drametix.GeODinXtn.DCL.ExcCode.DB_NotFound
+                        lResult = Drametix.GeODinXtn.DCL.ExcCode.Query_NotAvailable
                     Case 1
                         _State = _State Or EnumState.AvailableAndUnique
-                        lResult = Drametix.GeODinXtn.DCL.ExcCode.E0TEST
+                        lResult = Drametix.GeODinXtn.DCL.ExcCode.Zero
                     Case Else
                         ' Example: two project definitions with this name give Available without
                         ' Unique, so the node is not Executable.
                         _State = _State Or EnumState.Available
                         _State = _State And Not EnumState.Unique
-                        lResult = Drametix.GeODinXtn.DCL.ExcCode.DB_ManyRecords
+                        lResult = Drametix.GeODinXtn.DCL.ExcCode.Query_NotUnique
                 End Select
 
                 If Drametix.GeODinXtn.XtnBase.State.Contains(Drametix.GeODinXtn.DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected) Then
@@ -993,10 +993,10 @@ Public Class GeODinQuery
                 End If
                 If aCount = 0 Then
                     _State = _State And Not EnumState.AvailableAndUnique 'Query is not available
-                    lResult = Drametix.GeODinXtn.DCL.ExcCode.DB_NotFound
+                    lResult = Drametix.GeODinXtn.DCL.ExcCode.Query_NotAvailable
                 Else
                     _State = _State Or EnumState.AvailableAndUnique
-                    lResult = Drametix.GeODinXtn.DCL.ExcCode.E0TEST
+                    lResult = Drametix.GeODinXtn.DCL.ExcCode.Zero
                 End If
 
             Case Else
@@ -1017,10 +1017,10 @@ Public Class GeODinQuery
                 End If
                 If aCount = 0 Then
                     _State = _State And Not EnumState.AvailableAndUnique
-                    lResult = Drametix.GeODinXtn.DCL.ExcCode.DB_NotFound
+                    lResult = Drametix.GeODinXtn.DCL.ExcCode.Query_NotAvailable
                 Else
                     _State = _State Or EnumState.AvailableAndUnique
-                    lResult = Drametix.GeODinXtn.DCL.ExcCode.E0TEST
+                    lResult = Drametix.GeODinXtn.DCL.ExcCode.Zero
                 End If
         End Select
         ' The node is redrawn only on a change. Losing AvailableAndUnique also hides the feature
@@ -1267,7 +1267,7 @@ Public Class GeODinQuery
             Next
         Catch ex As Exception
             ' Any other error is recorded as E0XATEST through except() and is not rethrown.
-            lErrCode = CInt(Drametix.GeODinXtn.DCL.ExcCode.E0XATEST)
+            lErrCode = CInt(Drametix.GeODinXtn.DCL.ExcCode.Failed)
         Finally
             Call Me.except(lErrCode)
         End Try

@@ -103,6 +103,8 @@ Public Class DCL
         Query_SQL_SchemaError = 265
         ''' <summary> UI_Layer is not updatetable via COM</summary>
         UI_Layer_COM_NotUpdatable = 266
+        ''' <summary> A GeODin exception value with its message as label </summary>
+        eStringWithLabel = 267
 
     End Enum
 

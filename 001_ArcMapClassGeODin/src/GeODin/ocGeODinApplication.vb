@@ -155,7 +155,7 @@ Public Class ocGeODinApplication
     Private Sub Exception(ByRef ExcVal As ExcCode, ByVal ParamArray Params() As String)
         _ExceptionVal = ExcVal
         Select Case ExcVal
-            Case ExcCode.noException
+            Case ExcCode.Zero
                 _ExceptionMsg = ""
             Case 1 To 255
                 _ExceptionMsg = getExceptionMsg()
@@ -245,9 +245,9 @@ Public Class ocGeODinApplication
         End Select
 
         If Not String.IsNullOrEmpty(strName) Then
-            ' The index is the offset from GeODin_ArcGIS_Extension into the comma list below. For
-            ' example, GeODin_ArcGIS_Extension + 2 gives "Premium" in the English list.
-            idx = CType(aModulID - GeODinModul.GeODin_ArcGIS_Extension, Integer)
+            ' The index is the offset from ArcGISExtension into the comma list below. For
+            ' example, ArcGISExtension + 2 gives "Premium" in the English list.
+            idx = CType(aModulID - GeODinModul.ArcGISExtension, Integer)
             strModuleNames = strName.Split(","c).ToList
             If (-1 < idx) And (idx < strModuleNames.Count()) Then
                 ' Trim drops the blank that follows each comma. The empty second entry makes that
@@ -494,7 +494,7 @@ Public Class ocGeODinApplication
 
         '
         If (Prog IsNot Nothing) Then
-            rtnVal = ExcCode.ExcNoError
+            rtnVal = ExcCode.Zero
         ElseIf String.IsNullOrEmpty(getProgPath()) Then
             rtnVal = 1
         Else
@@ -502,21 +502,21 @@ Public Class ocGeODinApplication
             rtnVal = waitForGeODinLicence()
         End If
         '
-        If (rtnVal = ExcCode.ExcNoError) Then
-            Drametix.GeODinXtn.XtnBase.State.Activate(Drametix.GeODinXtn.DCL.State.Furgo_GeODinXtn_GeODin_IsConnected)
+        If (rtnVal = ExcCode.Zero) Then
+            Drametix.GeODinXtn.XtnBase.State.Activate(Drametix.GeODinXtn.DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
             If IsBuildEG("G2460000") Then
-                Drametix.GeODinXtn.XtnBase.State.Activate(Drametix.GeODinXtn.DCL.State.Furgo_GeODinXtn_GeODin_SupportsGeoJSON)
+                Drametix.GeODinXtn.XtnBase.State.Activate(Drametix.GeODinXtn.DCL.State.Veltavel_GeODinXtn_GeODin_SupportsGeoJSON)
             Else
-                Drametix.GeODinXtn.XtnBase.State.Deactivate(Drametix.GeODinXtn.DCL.State.Furgo_GeODinXtn_GeODin_SupportsGeoJSON)
+                Drametix.GeODinXtn.XtnBase.State.Deactivate(Drametix.GeODinXtn.DCL.State.Veltavel_GeODinXtn_GeODin_SupportsGeoJSON)
             End If
             rtnVal = waitForGeODinModules()
         Else
-            Drametix.GeODinXtn.XtnBase.State.Deactivate(Drametix.GeODinXtn.DCL.State.Furgo_GeODinXtn_GeODin_IsConnected)
-            Drametix.GeODinXtn.XtnBase.State.Deactivate(Drametix.GeODinXtn.DCL.State.Furgo_GeODinXtn_GeODin_SupportsGeoJSON)
+            Drametix.GeODinXtn.XtnBase.State.Deactivate(Drametix.GeODinXtn.DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
+            Drametix.GeODinXtn.XtnBase.State.Deactivate(Drametix.GeODinXtn.DCL.State.Veltavel_GeODinXtn_GeODin_SupportsGeoJSON)
         End If
         ' In silent mode, a missing ArcGIS Extension licence closes the link again and returns 1.
         If (Silent = True) Then
-            If (IsLicenced(GeODinModul.GeODin_ArcGIS_Extension) = False) Then
+            If (IsLicenced(GeODinModul.ArcGISExtension) = False) Then
                 rtnVal = 1
                 closeProg()
             End If
@@ -547,19 +547,19 @@ Public Class ocGeODinApplication
 
             value = getLicenceInfo()
 
-            If (Me.ReturnValue = ExcCode.ExcNoError) AndAlso (Not String.IsNullOrEmpty(value)) Then
+            If (Me.ReturnValue = ExcCode.Zero) AndAlso (Not String.IsNullOrEmpty(value)) Then
 
                 ' The pattern matches "shuttle" anywhere in the text, ignoring case. While the
                 ' server reports such licence text, it is not accepted and polling goes on.
                 If (Not Regex.Match(value, "[\n]*shuttle[\n]*", RegexOptions.IgnoreCase Or RegexOptions.Compiled).Success) Then
                     _LicenceInfo = value
                     _LanguageID = Registry.getUserLId()
-                    result = ExcCode.ExcNoError
+                    result = ExcCode.Zero
                 End If
 
             End If
 
-            If (result <> ExcCode.ExcNoError) Then
+            If (result <> ExcCode.Zero) Then
                 If (Me.TimeOut < Date.Now.Subtract(startTime).TotalSeconds) Then
                     _LicenceInfo = ""
                     _LanguageID = -1
@@ -658,8 +658,8 @@ Public Class ocGeODinApplication
         ProgType = Nothing
         _LicenceInfo = ""
         _LanguageID = -1
-        Drametix.GeODinXtn.XtnBase.State.Deactivate(Drametix.GeODinXtn.DCL.State.Furgo_GeODinXtn_GeODin_IsConnected)
-        Drametix.GeODinXtn.XtnBase.State.Deactivate(Drametix.GeODinXtn.DCL.State.Furgo_GeODinXtn_GeODin_SupportsGeoJSON)
+        Drametix.GeODinXtn.XtnBase.State.Deactivate(Drametix.GeODinXtn.DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
+        Drametix.GeODinXtn.XtnBase.State.Deactivate(Drametix.GeODinXtn.DCL.State.Veltavel_GeODinXtn_GeODin_SupportsGeoJSON)
         GeODinCommandApp.Sync()
         logCOM(System.Reflection.MethodBase.GetCurrentMethod().Name)
     End Function
@@ -668,7 +668,7 @@ Public Class ocGeODinApplication
     ''' </summary>
     Friend Function updateLicence() As Integer
         Dim lic As String = getLicenceInfo()
-        If (Me.ReturnValue = ExcCode.ExcNoError) Then
+        If (Me.ReturnValue = ExcCode.Zero) Then
             _LicenceInfo = lic
             _LanguageID = Registry.getUserLId()
         Else
@@ -875,9 +875,9 @@ Public Class ocGeODinApplication
     End Function
     Private Function Connected() As Integer
         If (Prog Is Nothing) Then
-            Exception(ExcCode.disConnectedError, Me.ProgID)
+            Exception(ExcCode.COM_GeODin_NotConnected, Me.ProgID)
         Else
-            Exception(ExcCode.ExcNoError)
+            Exception(ExcCode.Zero)
         End If
         Return Me.ExceptionValue
     End Function
@@ -902,7 +902,7 @@ Public Class ocGeODinApplication
         Dim result As Object
         If (Prog Is Nothing) Then
             result = ""
-            Me.ReturnValue = ExcCode.disConnectedError
+            Me.ReturnValue = ExcCode.COM_GeODin_NotConnected
         Else
             result = ProgType.InvokeMember("LicenceInfo", BindingFlags.GetProperty, Nothing, Prog, Nothing)
             ' The server reports the outcome of each call through its ExceptionValue property,
@@ -916,7 +916,7 @@ Public Class ocGeODinApplication
         Dim result As Object
         If (Prog Is Nothing) Then
             result = False
-            Me.ReturnValue = ExcCode.disConnectedError
+            Me.ReturnValue = ExcCode.COM_GeODin_NotConnected
         Else
             Dim args As Object() = New Object() {ModulID}
             result = ProgType.InvokeMember("HasLicence", BindingFlags.InvokeMethod, Nothing, Prog, args)
@@ -928,7 +928,7 @@ Public Class ocGeODinApplication
         Set(value As Boolean)
             logCOM(Me.ProgID & ".ObjectManagerVisible")
             If (Prog Is Nothing) Then
-                Me.ReturnValue = ExcCode.disConnectedError
+                Me.ReturnValue = ExcCode.COM_GeODin_NotConnected
             Else
                 ProgType.InvokeMember("ObjectManagerVisible", BindingFlags.SetProperty, Nothing, Prog, New Object() {value})
             End If
@@ -936,7 +936,7 @@ Public Class ocGeODinApplication
     End Property
     Friend Function SelectObject(ByVal Params As String) As Integer
         If (Prog Is Nothing) Then
-            Me.ReturnValue = ExcCode.disConnectedError
+            Me.ReturnValue = ExcCode.COM_GeODin_NotConnected
         Else
             logCOM(Me.ProgID & ".SelectObject", Params)
             ReturnValue = Int(ProgType.InvokeMember("SelectObject", BindingFlags.InvokeMethod, Nothing, Prog, New Object() {Params}))
@@ -951,7 +951,7 @@ Public Class ocGeODinApplication
         '
         Dim args As Object() = {Database, UserName, Password, ProjectID, LocationID}
         If (Prog Is Nothing) Then
-            Me.ReturnValue = ExcCode.disConnectedError
+            Me.ReturnValue = ExcCode.COM_GeODin_NotConnected
         Else
             ' The array copy is shallow, so masking the password at index 2 changes only the
             ' logged copy, and the real password is still passed on.
@@ -968,7 +968,7 @@ Public Class ocGeODinApplication
         '
         Dim args As Object() = {Database, UserName, Password, ObjectIDs, ObjectTyp, RefName, MethodID, MethodParams}
         If (Prog Is Nothing) Then
-            Me.ReturnValue = ExcCode.disConnectedError
+            Me.ReturnValue = ExcCode.COM_GeODin_NotConnected
         Else
             Dim logArgs As Object() = CType(args.Clone(), Object())
             logArgs(2) = "***"
@@ -984,7 +984,7 @@ Public Class ocGeODinApplication
         '
         If (Prog Is Nothing) Then
             result = ""
-            Me.ReturnValue = ExcCode.disConnectedError
+            Me.ReturnValue = ExcCode.COM_GeODin_NotConnected
         Else
             logCOM(Me.ProgID & ".MethodListAsString")
             ' args is Nothing, so the property is read without arguments.
@@ -997,7 +997,7 @@ Public Class ocGeODinApplication
         '
         Dim args As Object() = {MethodID, MethodParams}
         If (Prog Is Nothing) Then
-            Me.ReturnValue = ExcCode.disConnectedError
+            Me.ReturnValue = ExcCode.COM_GeODin_NotConnected
         Else
             logCOM(Me.ProgID & ".ExecuteMethodParams", Join(args, ", "))
             Dim result = Int(ProgType.InvokeMember("ExecuteMethodParams", BindingFlags.InvokeMethod, Nothing, Prog, args))
@@ -1014,7 +1014,7 @@ Public Class ocGeODinApplication
                                 VersionName, LayoutFileName, OutFileName, ImageType, MaxResolution, Scale, Compression, _
                                 PageNumber, PageCount}
         If (Prog Is Nothing) Then
-            Me.ReturnValue = ExcCode.disConnectedError
+            Me.ReturnValue = ExcCode.COM_GeODin_NotConnected
         Else
             Dim logArgs As Object() = CType(args.Clone(), Object())
             logArgs(2) = "***"
@@ -1031,7 +1031,7 @@ Public Class ocGeODinApplication
         Dim Result As Boolean
         '
         Dim GDErr As Integer = Connected()
-        If GDErr = ExcCode.ExcNoError Then
+        If GDErr = ExcCode.Zero Then
             Dim parentNode As String
             Dim objectID As String
 
@@ -1052,12 +1052,12 @@ Public Class ocGeODinApplication
             GDErr = SelectObject(Params)
         End If
         '
-        If GDErr = ExcCode.ExcNoError Then
+        If GDErr = ExcCode.Zero Then
             MethList = MethodListAsString()
             GDErr = ReturnValue
         End If
         '
-        If (GDErr <> ExcCode.ExcNoError) OrElse String.IsNullOrEmpty(MethList) Then
+        If (GDErr <> ExcCode.Zero) OrElse String.IsNullOrEmpty(MethList) Then
             Result = False
         Else
             Dim MA() As String = MethList.Split(vbCr)
@@ -1088,16 +1088,16 @@ Public Class ocGeODinApplication
         Dim rtnCode As ExcCode = Connected()
         Dim Params As String
         '
-        If rtnCode = ExcCode.noException Then
+        If rtnCode = ExcCode.Zero Then
             Params = Me.Params_SelectObject(Qry)
             rtnCode = Me.SelectObject(Params)
-            If rtnCode <> ExcCode.noException Then
+            If rtnCode <> ExcCode.Zero Then
                 Me.Exception(rtnCode)
                 ' If the query still refreshes without error, the selection failure is reported as
                 ' ObjectTypeNoSuch. Otherwise the refresh error is kept.
                 rtnCode = Qry.Refresh(-1)
-                If (rtnCode = ExcCode.noException) Then
-                    rtnCode = ExcCode.ObjectTypeNoSuch
+                If (rtnCode = ExcCode.Zero) Then
+                    rtnCode = ExcCode.Query_NotSelectable
                     Me.Exception(rtnCode, Qry.Name)
                 Else
                     Me.Exception(rtnCode, Qry.Name)
@@ -1105,24 +1105,24 @@ Public Class ocGeODinApplication
             End If
         End If
 
-        If (rtnCode = ExcCode.noException) Then
+        If (rtnCode = ExcCode.Zero) Then
             Params = "[Params]"
             Params = String.Format("{1}{0}Method={2}{0}Filename={3}", vbNewLine, Params, "FeatureCollection", FileName)
             rtnCode = ExecuteMethodParams(60, Params)    'Method = 60
             Me.Exception(rtnCode)
         End If
 
-        If (rtnCode = ExcCode.noException) Then
+        If (rtnCode = ExcCode.Zero) Then
             If System.IO.File.Exists(FileName) Then
                 Result = IO.File.ReadAllText(FileName)
-                rtnCode = ExcCode.noException
+                rtnCode = ExcCode.Zero
                 Me.Exception(rtnCode)
                 IO.File.Delete(FileName)
                 System.IO.File.Delete(System.IO.Path.ChangeExtension(FileName, ".~json"))
             Else
                 ' A successful call without an output file is reported with the query name and
                 ' file path.
-                rtnCode = ExcCode.MethodeDoesNotProduceData
+                rtnCode = ExcCode.COM_GeoJSON_FileNotFound
                 Me.Exception(rtnCode, Qry.Name, FileName)
             End If
         End If
@@ -1138,7 +1138,7 @@ Public Class ocGeODinApplication
         '
         If (Prog Is Nothing) Then
             Result = Nothing
-            Me.ReturnValue = ExcCode.disConnectedError
+            Me.ReturnValue = ExcCode.COM_GeODin_NotConnected
         Else
             Dim args As Object() = {Params, ResultType}
             ' Marks the second argument as by-reference, so the result type the server writes back
