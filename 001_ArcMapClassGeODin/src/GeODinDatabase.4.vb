@@ -94,14 +94,14 @@ Partial Public Class GeODinDatabase
                 Throw New ApplicationException(gGeODin.GetResTerm("excMsg_ConifgXtnHideDatabase"))
             ElseIf Not (Enable) Then
                 Throw New ApplicationException(gGeODin.GetResTerm("excMsg_ConfigXtnADOConnection"))
-            ElseIf CBool(Source And EnumState.DbsNotFound) Then
+            ElseIf CBool(Source And oxModul.geodinDBSource.Lost) Then
                 Throw New ApplicationException(gGeODin.GetResTerm("excMsg_ConfigDatabaseNotFound"))
             Else
                 Try
                     ' Marks the database as used and clears any earlier error before the new
                     ' attempt.
                     _State = _State Or EnumState.DbsUsed
-                    _State = _State And (Not EnumState.DbsError)
+                    _State = _State And (Not EnumState.DbsFailure)
 
                     Dim xCsb As New System.Data.Common.DbConnectionStringBuilder()
                     ' Default key names, used when the string has no user or password key of its

@@ -564,7 +564,7 @@ Partial Public Class GeODinDatabase
 
     End If
 
-    If (Me.State And EnumState.DbsQryExpand) Then
+    If (Me.State And EnumState.DbsOpen) Then
       Return 0
     Else
       Return 1

@@ -357,7 +357,7 @@ Partial Public Class GeODinDatabase
             ' Only databases whose AutoOpen is exactly 1 are marked as used and auto-opened.
             ' Their existing state bits are not cleared here.
             For Each db As GeODinDatabase In FindAll(Function(d As GeODinDatabase) d.AutoOpen = 1)
-                db.setState(EnumState.DbsUsed Or EnumState.DbsAutoOpen)
+                db.setState(EnumState.DbsUsed Or EnumState.DbsOpen)
             Next
         End Sub
         '###############################################################

@@ -93,6 +93,8 @@ Partial Public Class GeODinDatabase
         DbsUsed = 8
         DbsUsedFailure = 9
         DbsUsedInit = 10
+        FavoritesDuplicate = 16
+        DbsErrorTarget = 32
         Unknown = 0
     End Enum
 

@@ -366,7 +366,7 @@ Partial Public Class GeODinDatabase
         ' DbTyp is derived from _DbPro and can differ from _DbTyp, which InitializeSqlSettings
         ' sets.
         Select Case DbTyp
-            Case EnumDbTyp.MSDAORA, EnumDbTyp.Oracle, EnumDbTyp.OraOLEDB_Oracle
+            Case EnumDbTyp.MSDAORA, EnumDbTyp.Oracle, EnumDbTyp.OraOLEDB
                 _CoArg = 1
             Case Else
                 _CoArg = 0
@@ -574,13 +574,13 @@ Partial Public Class GeODinDatabase
             Dim BUILDER As DbConnectionStringBuilder = New DbConnectionStringBuilder
 
             ' Replacing the connection disposes the old one and clears provider, user and the
-            ' LogIn bit. The password is kept. Assigning Nothing closes the connection.
+            ' DbsOpen bit. The password is kept. Assigning Nothing closes the connection.
             If Not _DbCnn Is Nothing Then
                 _DbCnn.Dispose()
                 _DbCnn = Nothing
                 _DbPro = Nothing
                 _DbUsr = Nothing
-                _State = _State And Not EnumState.DbsLogIn
+                _State = _State And Not EnumState.DbsOpen
             End If
 
             _DbCnn = Value
@@ -953,7 +953,7 @@ Partial Public Class GeODinDatabase
 
         ' Set Failure
         If (StateInc And EnumState.DbsFailure) <> 0 Then
-            ' Setting DbCnn to Nothing disposes the connection and clears the LogIn bit.
+            ' Setting DbCnn to Nothing disposes the connection and clears the DbsOpen bit.
             Me.DbCnn = Nothing
             Me._State = Me._State Or EnumState.DbsFailure
         End If

@@ -74,10 +74,10 @@ Partial Public Class GeODinDockableWindow
                     End Try
                 Next
 
-                ' The filter takes databases marked AutoOpen = 1 whose state carries DbsClosed. A
+                ' The filter takes databases marked AutoOpen = 1 whose state carries DbsOpen. A
                 ' database without a node under the root makes the lookup throw, and it is
                 ' skipped.
-                For Each aDatabase As GeODinDatabase In GeODinModule.gGeODin.Databases.FindAll(Function(db) ((db.AutoOpen = 1) And (db.State And GeODinDatabase.EnumState.DbsClosed)) <> 0)
+                For Each aDatabase As GeODinDatabase In GeODinModule.gGeODin.Databases.FindAll(Function(db) ((db.AutoOpen = 1) And (db.State And GeODinDatabase.EnumState.DbsOpen)) <> 0)
                     Try
                         .Nodes(aDatabase.GUID).Expand()
                     Catch ex As Exception

@@ -1125,19 +1125,19 @@ Public Class GeODinQuery
         Dim IsValid As Boolean = False
         Select Case System.Type.GetTypeCode(CType(aSqlType, System.Type))
             Case TypeCode.Object
-                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldName.FldTypeBlob) <> 0
+                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldType.FieldTypeBlob) <> 0
             Case TypeCode.SByte, TypeCode.Byte, TypeCode.Int16, TypeCode.UInt16,
                  TypeCode.Int32, TypeCode.UInt32, TypeCode.Int64, TypeCode.UInt64
-                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldName.FldTypeInteger) <> 0
+                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldType.FieldTypeInteger) <> 0
             Case TypeCode.Single, TypeCode.Double
-                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldName.FldTypeDouble) <> 0
+                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldType.FieldTypeDouble) <> 0
             Case TypeCode.Decimal
-                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldName.FldTypeDouble) <> 0 OrElse
-                          (aFieldDesc And GeODinDatabase.EnumFieldName.FldTypeInteger) <> 0
+                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldType.FieldTypeDouble) <> 0 OrElse
+                          (aFieldDesc And GeODinDatabase.EnumFieldType.FieldTypeInteger) <> 0
             Case TypeCode.DateTime
-                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldName.FldTypeDate) <> 0
+                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldType.FieldTypeDate) <> 0
             Case TypeCode.Char, TypeCode.String
-                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldName.FldTypeString) <> 0
+                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldType.FieldTypeString) <> 0
             Case TypeCode.Empty
         End Select
         Return IsValid
