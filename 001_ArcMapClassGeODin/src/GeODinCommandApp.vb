@@ -139,7 +139,7 @@ Imports ESRI.ArcGIS.esriSystem
 
 	Public Overrides Sub OnClick()
 		' Only the Connected state disconnects. Every other state, including Undefined and
-		' None, starts a connection attempt.
+		' NotAvailable, starts a connection attempt.
 		If (GeODinModule.gGeODin.App.ComState = ArcMapClassGeODin.GeODin.enumProgState.Connected) Then
 			Call GeODinModule.gGeODin.App.ComObjectReset(True)
 		Else
@@ -148,8 +148,8 @@ Imports ESRI.ArcGIS.esriSystem
 		' The icon is refreshed before the databases are told, so it already shows the new
 		' state when they react.
 		Sync()
-		' The button is disabled only when no program state could be determined (None).
-		m_enabled = (GeODinModule.gGeODin.App.ComState <> ArcMapClassGeODin.GeODin.enumProgState.None)
+		' The button is disabled only when no program state could be determined (NotAvailable).
+		m_enabled = (GeODinModule.gGeODin.App.ComState <> ArcMapClassGeODin.GeODin.enumProgState.NotAvailable)
 		GeODinModule.gGeODin.Databases.OnGeODinCnnToggeld(GeODinModule.gGeODin.App.ComState)
 	End Sub
 

@@ -676,13 +676,13 @@ Partial Public Class GeODinDockableWindow
     Private Sub ConMenDatabaseRoot_Initialize()
         ConMenDatabaseRoot.ImageList = dbsTImgList
 
-        ConMenDatabaseRoot.Items.Item("TSItemDatabaseRootLyrUpdate").ImageIndex = ImgGeODin_16.ToolBarGoLayerUpdate
+        ConMenDatabaseRoot.Items.Item("TSItemDatabaseRootLyrUpdate").ImageIndex = ImgGeODin_16.QueryLyrUpdate
 
-        ConMenDatabaseRoot.Items.Item("TSItemDatabaseRootRmAll").ImageIndex = ImgGeODin_16.dbsBtnDbsSaveAll
+        ConMenDatabaseRoot.Items.Item("TSItemDatabaseRootRmAll").ImageIndex = ImgGeODin_16.CommonRemove
 
-        ConMenDatabaseRoot.Items.Item("TSItemDatabaseRootAppSelLoc").ImageIndex = ImgGeODin_16.ToolBarZoomInLyr
+        ConMenDatabaseRoot.Items.Item("TSItemDatabaseRootAppSelLoc").ImageIndex = ImgGeODin_16.GeODin
 
-        TSItemDatabaseRootExtentUpdate.ImageIndex = ImgGeODin_16.dbsExtentRefresh
+        TSItemDatabaseRootExtentUpdate.ImageIndex = ImgGeODin_16.QueryExtentCurrent
     End Sub
 
     Private Sub ConMenDatabaseRoot_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)

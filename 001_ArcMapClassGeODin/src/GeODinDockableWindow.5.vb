@@ -131,8 +131,8 @@ Partial Public Class GeODinDockableWindow
 
     Private Sub ConMenDatabaseAdd_Initialize(Databases As GeODinDatabase.Collection)
         ConMenDatabaseAdd.ImageList = dbsTImgList
-        ConMenDatabaseAdd.Items("TSItemDatabaseAdd").ImageIndex = icon.AddFile
-        ConMenDatabaseAdd.Items("TSItemDatabaseNew").ImageIndex = icon.[New]
+        ConMenDatabaseAdd.Items("TSItemDatabaseAdd").ImageIndex = ImgGeODin_16.CommonOpen
+        ConMenDatabaseAdd.Items("TSItemDatabaseNew").ImageIndex = ImgGeODin_16.CommonNew
         ' The window is stored in Tag because the shared TSMenDatabaseAdd_Click has no instance
         ' and finds the window through the item's parent strip.
         ConMenDatabaseAdd.Tag = Me
@@ -163,7 +163,7 @@ Partial Public Class GeODinDockableWindow
                 ' Databases hidden by the configuration are still listed but cannot be chosen.
                 .Enabled = Not Database.ConfigXtnHideDatabase
                 .ToolTipText = Database.UI_ToolTipText
-                .ImageIndex = icon.AddCnn
+                .ImageIndex = ImgGeODin_16.DatabaseAdd
             End With
         End If
     End Sub
@@ -336,15 +336,15 @@ Partial Public Class GeODinDockableWindow
 
     Private Sub ConMenDatabase_Initialize()
         ConMenDatabase.ImageList = dbsTImgList
-        ConMenDatabase.Items("TSItemDatabaseLyrUpdate").ImageIndex = icon.LyrRefr
-        ConMenDatabase.Items("TSItemDatabaseOpen").ImageIndex = icon.Open
-        ConMenDatabase.Items("TSItemDatabaseClose").ImageIndex = icon.Close
-        ConMenDatabase.Items("TSItemDatabaseCnnEdit").ImageIndex = icon.[New]
-        ConMenDatabase.Items("TSItemDatabaseCnnRename").ImageIndex = icon.ChangeCnn
-        ConMenDatabase.Items("TSItemDatabaseCnnRm").ImageIndex = icon.RmCnn
-        ConMenDatabase.Items("TSItemDatabaseAppSelLoc").ImageIndex = icon.LocSelChk
-        ConMenDatabase.Items("TSItemDatabaseUpdate").ImageIndex = icon.ExtentCReload
-        TSItemDatabaseExtentUpdate.ImageIndex = icon.QryChgExtentMap
+        ConMenDatabase.Items("TSItemDatabaseLyrUpdate").ImageIndex = ImgGeODin_16.QueryLyrUpdate
+        ConMenDatabase.Items("TSItemDatabaseOpen").ImageIndex = ImgGeODin_16.GoDBCnnADO_Opened
+        ConMenDatabase.Items("TSItemDatabaseClose").ImageIndex = ImgGeODin_16.GoDBCnnADO
+        ConMenDatabase.Items("TSItemDatabaseCnnEdit").ImageIndex = ImgGeODin_16.CommonNew
+        ConMenDatabase.Items("TSItemDatabaseCnnRename").ImageIndex = ImgGeODin_16.CommonRename
+        ConMenDatabase.Items("TSItemDatabaseCnnRm").ImageIndex = ImgGeODin_16.CommonRemove
+        ConMenDatabase.Items("TSItemDatabaseAppSelLoc").ImageIndex = ImgGeODin_16.GeODin
+        ConMenDatabase.Items("TSItemDatabaseUpdate").ImageIndex = ImgGeODin_16.CommonUpdate
+        TSItemDatabaseExtentUpdate.ImageIndex = ImgGeODin_16.QueryExtentCurrent
     End Sub
 
     Private Sub ConMenDatabase_Opening(sender As System.Object, e As System.ComponentModel.CancelEventArgs) Handles ConMenDatabase.Opening

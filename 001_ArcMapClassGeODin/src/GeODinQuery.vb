@@ -2009,7 +2009,7 @@ Public Class GeODinQuery
                 _State = _State Or EnumState.GeoJSON
                 _State = _State Or EnumState.Updatable
 
-                Dim icolln As Drametix.GeODinXtn.Data.IRowCollection = New ArcMapClassGeODin.Data.GeoJSONXRowCollection(_GeoJSON, Drametix.GeODinXtn.Data.GeoJSONGeometryType.[Multi])
+                Dim icolln As Drametix.GeODinXtn.Data.IRowCollection = New ArcMapClassGeODin.Data.GeoJSONXRowCollection(_GeoJSON, Drametix.GeODinXtn.Data.GeoJSONGeometryType.Point)
 
                 Call FClassAlter(icolln)
                 Call FClassInsert(icolln, aOptionFClassAlter)

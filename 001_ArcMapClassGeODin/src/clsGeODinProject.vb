@@ -435,11 +435,11 @@ Public Class GeODinProject
             lTNodeName = ID & "::" & CStr(CInt(itm))
             Select Case itm
                Case GeODinQuery.EnumDesc.LocClass
-                  lImgIndex = ImgGeODin_16.GoLocClass
+                  lImgIndex = ImgGeODin_16.ObjectClass
                Case GeODinQuery.EnumDesc.MesClass
-                  lImgIndex = ImgGeODin_16.GoMesClass
+                  lImgIndex = ImgGeODin_16.MPointClass
                Case GeODinQuery.EnumDesc.XtnClass
-                  lImgIndex = ImgGeODin_16.GoXtnClass
+                  lImgIndex = ImgGeODin_16.MXDFile
             End Select
             lPrjNode.Nodes.Add(lTNodeName, lTNodeFiNa, lImgIndex, _
                                lImgIndex)

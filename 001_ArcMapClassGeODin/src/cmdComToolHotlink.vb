@@ -515,7 +515,7 @@ Public NotInheritable Class cmdComToolHotlink
                 '
                 ' Keep the selection in case of a previous selection had ToolType enumComToolType.SelectAlways
                 '
-                If ((pFeatureSelection.SelectionSet.Count = 1) And (mCboTools.SelectedTool.Type And enumComToolType.SelectReturn)) OrElse _
+                If ((pFeatureSelection.SelectionSet.Count = 1) And (mCboTools.SelectedTool.Type And enumComToolType.ToolHotlink)) OrElse _
                    ((pFeatureSelection.SelectionSet.Count > 1) And (mCboTools.SelectedTool.Type And enumComToolType.JumpRequired)) _
                    Then
                     mCboTools.SelectedTool.Execute(pFLayer)
