@@ -402,25 +402,25 @@ Partial Public Class GeODinDatabase
 
   End Function
 
-  Public ReadOnly Property PrjID() As String
+  Public ReadOnly Property PrjID() As String Implements IGeODinTreeNode.PrjID
     Get
       Return "DBDEF"
     End Get
   End Property
 
-  Public ReadOnly Property Label() As String
+  Public ReadOnly Property Label() As String Implements IGeODinTreeNode.Label, IGeODinTreeNode.LabelOrder
     Get
       Return Me.Name
     End Get
   End Property
 
-  Public ReadOnly Property Database() As GeODinDatabase
+  Public ReadOnly Property Database() As GeODinDatabase Implements IGeODinTreeNode.Database
     Get
       Return Me
     End Get
   End Property
 
-  Public ReadOnly Property QrySubTrees() As IList(Of GeODinQuery.EnumDesc)
+  Public ReadOnly Property QrySubTrees() As IList(Of GeODinQuery.EnumDesc) Implements IGeODinTreeNode.QrySubTrees
     Get
       ' GeODinDatabase NodeFor SubTree of Locations, Messungen, Extension Definitionen
       Return Array.AsReadOnly(New GeODinQuery.EnumDesc() {GeODinQuery.EnumDesc.LocClass, GeODinQuery.EnumDesc.MesClass, GeODinQuery.EnumDesc.XtnClass})

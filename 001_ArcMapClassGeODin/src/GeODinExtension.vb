@@ -1601,7 +1601,7 @@ Partial Public Class GeODinExtension
 
 #Region "Properties"
 
-    Public ReadOnly Property PrjID As String
+    Public ReadOnly Property PrjID As String Implements IGeODinTreeNode.PrjID
         Get
             Return ""
         End Get
@@ -1613,19 +1613,19 @@ Partial Public Class GeODinExtension
 
 #Region "IGeODinTreeNode"
 
-    Public ReadOnly Property Label As String
+    Public ReadOnly Property Label As String Implements IGeODinTreeNode.Label, IGeODinTreeNode.LabelOrder
         Get
             Return gGeODin.GetResTerm("dbsTNodeAdd")
         End Get
     End Property
 
-    Public ReadOnly Property Database As GeODinDatabase
+    Public ReadOnly Property Database As GeODinDatabase Implements IGeODinTreeNode.Database
         Get
             Return Nothing
         End Get
     End Property
 
-    Public ReadOnly Property QrySubTrees As System.Collections.Generic.IList(Of GeODinQuery.EnumDesc)
+    Public ReadOnly Property QrySubTrees As System.Collections.Generic.IList(Of GeODinQuery.EnumDesc) Implements IGeODinTreeNode.QrySubTrees
         Get
             Return Nothing
         End Get

@@ -2356,25 +2356,25 @@ Public Class GeODinQuery
 
 #Region "IGeODinTreeNode, DLL-Calls from GeOdinDlls, Property Settings"
 
-    Public ReadOnly Property PrjID As String
+    Public ReadOnly Property PrjID As String Implements IGeODinTreeNode.PrjID
         Get
             Return _PrjID
         End Get
     End Property
 
-    Public ReadOnly Property Label As String
+    Public ReadOnly Property Label As String Implements IGeODinTreeNode.Label, IGeODinTreeNode.LabelOrder
         Get
             Return Name
         End Get
     End Property
 
-    Public ReadOnly Property Database As GeODinDatabase
+    Public ReadOnly Property Database As GeODinDatabase Implements IGeODinTreeNode.Database
         Get
             Return _Database
         End Get
     End Property
 
-    Public ReadOnly Property QrySubTrees As IList(Of EnumDesc)
+    Public ReadOnly Property QrySubTrees As IList(Of EnumDesc) Implements IGeODinTreeNode.QrySubTrees
         Get
             Return Nothing
         End Get

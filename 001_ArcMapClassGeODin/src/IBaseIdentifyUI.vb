@@ -7,4 +7,6 @@ Public Interface IBaseIdentifyUI
     ''' </summary>
     Sub UpdateIDArrays(ByRef IDArrays As List(Of ESRI.ArcGIS.esriSystem.IArray))
     Sub ShowOptions()
+    Function IdentifyFrom() As List(Of ESRI.ArcGIS.Carto.ILayer2)
+    Sub UpdateIDLayers(ByRef XLayers As List(Of ESRI.ArcGIS.Carto.ILayer2))
 End Interface

@@ -2,6 +2,12 @@ Option Explicit On
 Option Strict On
 
 Public Interface IGeODinTreeNode
+    ReadOnly Property PrjID As String
+    ReadOnly Property Label As String
+    ReadOnly Property LabelOrder As String
+    ReadOnly Property Database As GeODinDatabase
+    ReadOnly Property QrySubTrees As System.Collections.Generic.IList(Of GeODinQuery.EnumDesc)
+
     Sub ShowFrmProperty()
     Sub OnAppSelectLocation()
 

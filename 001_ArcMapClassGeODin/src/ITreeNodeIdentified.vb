@@ -6,4 +6,7 @@ Public Interface ITreeNodeIdentified
     ReadOnly Property XtnQuery As GeODinQuery
     ReadOnly Property XtnFKeys As List(Of GeODinObject.FKey)
     Function FieldValueList() As List(Of String())
+    Sub Flash(ByRef aActiveView As ESRI.ArcGIS.Carto.IActiveView)
+    Sub PanTo(ByRef aActiveView As ESRI.ArcGIS.Carto.IActiveView)
+    Sub ZoomTo(ByRef aActiveView As ESRI.ArcGIS.Carto.IActiveView)
 End Interface

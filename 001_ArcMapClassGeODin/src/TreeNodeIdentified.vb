@@ -105,15 +105,15 @@ Public Class TreeNodeIDGrp
     Return New List(Of String())
   End Function
 
-  Public Overloads Sub Flash(ByRef aActiveView As IActiveView)
+  Public Overloads Sub Flash(ByRef aActiveView As IActiveView) Implements ITreeNodeIdentified.Flash
     aoFeature.Flash(Geometry, aActiveView, Nothing, 250, 3)
   End Sub
 
-  Public Overloads Sub PanTo(ByRef aActiveView As IActiveView)
+  Public Overloads Sub PanTo(ByRef aActiveView As IActiveView) Implements ITreeNodeIdentified.PanTo
     aoFeature.PanTo(Geometry, aActiveView)
   End Sub
 
-  Public Overloads Sub ZoomTo(ByRef aActiveView As IActiveView)
+  Public Overloads Sub ZoomTo(ByRef aActiveView As IActiveView) Implements ITreeNodeIdentified.ZoomTo
     aoFeature.ZoomTo(Geometry, aActiveView)
   End Sub
 
@@ -176,15 +176,15 @@ Public Class TreeNodeIDObj
     Return Values
   End Function
 
-  Public Overloads Sub Flash(ByRef aActiveView As IActiveView)
+  Public Overloads Sub Flash(ByRef aActiveView As IActiveView) Implements ITreeNodeIdentified.Flash
     aoFeature.Flash(Geometry, aActiveView, Nothing, 250, 3)
   End Sub
 
-  Public Overloads Sub PanTo(ByRef aActiveView As IActiveView)
+  Public Overloads Sub PanTo(ByRef aActiveView As IActiveView) Implements ITreeNodeIdentified.PanTo
     aoFeature.PanTo(Geometry, aActiveView)
   End Sub
 
-  Public Overloads Sub ZoomTo(ByRef aActiveView As IActiveView)
+  Public Overloads Sub ZoomTo(ByRef aActiveView As IActiveView) Implements ITreeNodeIdentified.ZoomTo
     aoFeature.ZoomTo(Geometry, aActiveView)
   End Sub
 

@@ -338,32 +338,32 @@ Public Class GeODinProject
       Database.Projects.Remove(Me)
    End Function
 
-   Public ReadOnly Property PrjID As String
+   Public ReadOnly Property PrjID As String Implements IGeODinTreeNode.PrjID
       Get
          Return _ID
       End Get
    End Property
 
-   Public ReadOnly Property Label As String
+   Public ReadOnly Property Label As String Implements IGeODinTreeNode.Label
       Get
          ' PrjListVisual receives seven arguments in the same order as mDesc, and slots 3 and 4
          ' are always empty.
          Return String.Format(Database.PrjListVisual, _ID, _NAME, _ALIAS, "", "", _USER, _DATE.ToShortDateString)
       End Get
    End Property
-   Public ReadOnly Property LabelOrder As String
+   Public ReadOnly Property LabelOrder As String Implements IGeODinTreeNode.LabelOrder
       Get
          Return String.Format(Database.PrjListOrder, _ID, _NAME, _ALIAS, "", "", _USER, _DATE.ToShortDateString)
       End Get
    End Property
 
-   Public ReadOnly Property Database As GeODinDatabase
+   Public ReadOnly Property Database As GeODinDatabase Implements IGeODinTreeNode.Database
       Get
          Return _Database
       End Get
    End Property
 
-   Public ReadOnly Property QrySubTrees As IList(Of GeODinQuery.EnumDesc)
+   Public ReadOnly Property QrySubTrees As IList(Of GeODinQuery.EnumDesc) Implements IGeODinTreeNode.QrySubTrees
       Get
          Return Array.AsReadOnly(Of GeODinQuery.EnumDesc)( _
          {GeODinQuery.EnumDesc.LocClass, _

@@ -162,7 +162,7 @@ Partial Public Class ctrBaseIdentify31
     ''' filtered options never include the fixed entries, because those have no layer. With no
     ''' selection the list is empty.
     ''' </summary>
-    Public Function IdentifyFrom() As System.Collections.Generic.List(Of ILayer2)
+    Public Function IdentifyFrom() As System.Collections.Generic.List(Of ILayer2) Implements IBaseIdentifyUI.IdentifyFrom
         Dim pClayers As New List(Of clsCboLayer)
         Dim pLayers As New List(Of ILayer2)
 
@@ -188,7 +188,7 @@ Partial Public Class ctrBaseIdentify31
         IdentifyFrom = pLayers
     End Function
 
-    Public Sub UpdateIDLayers(ByRef XLayers As System.Collections.Generic.List(Of ILayer2))
+    Public Sub UpdateIDLayers(ByRef XLayers As System.Collections.Generic.List(Of ILayer2)) Implements IBaseIdentifyUI.UpdateIDLayers
         cboIdentifyFrom_Refresh(XLayers)
     End Sub
 
