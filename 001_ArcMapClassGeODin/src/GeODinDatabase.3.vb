@@ -124,7 +124,7 @@ Partial Public Class GeODinDatabase
                                     ByVal aDesc As GeODinQuery.EnumDesc) As Integer
         '******************************************************************
 
-        Dim mDefs = Queries.FindAll(Function(e) e.Prj.ID = aPrjID AndAlso e.Desc = aDesc)
+        Dim mDefs = Queries.FindAll(Function(e) e.PrjID = aPrjID AndAlso e.Desc = aDesc)
 
         '******************************************************************
 

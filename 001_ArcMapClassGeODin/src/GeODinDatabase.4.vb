@@ -258,7 +258,7 @@ Partial Public Class GeODinDatabase
     Private Sub ConnectionOpen()
 
         ' Opens only from Closed. Any other state is left untouched.
-        If (DbCnn.State = Data.ConnectionState.Closed) Then
+        If (DbCnn.State = System.Data.ConnectionState.Closed) Then
             DbCnn.Open()
         End If
 
@@ -278,7 +278,7 @@ Partial Public Class GeODinDatabase
     ''' </summary>
     Friend Function createDBCommand(Optional CommandText As String = "") As System.Data.IDbCommand
 
-        If (DbCnn.State = Data.ConnectionState.Closed) Then
+        If (DbCnn.State = System.Data.ConnectionState.Closed) Then
             DbCnn.Open()
         End If
         Dim xCmd As System.Data.IDbCommand = DbCnn.CreateCommand()

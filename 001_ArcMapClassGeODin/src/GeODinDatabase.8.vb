@@ -303,13 +303,13 @@ Partial Public Class GeODinDatabase
                                Optional ByVal aDbState As EnumState = EnumState.DbsUsed)
 
             Dim db As GeODinDatabase = Nothing
-            Dim cnn As Data.OleDb.OleDbConnectionStringBuilder
+            Dim cnn As System.Data.OleDb.OleDbConnectionStringBuilder
 
             ' With an unknown extension, only a warning is logged and shown, and nothing is
             ' added.
             Select Case IO.Path.GetExtension(aFileName).ToLower
                 Case ".mdb".ToLower
-                    cnn = New Data.OleDb.OleDbConnectionStringBuilder
+                    cnn = New System.Data.OleDb.OleDbConnectionStringBuilder
 
                     cnn("Provider") = "Microsoft.Jet.OLEDB.4.0"
                     ' The builder quotes the path if needed. For example, "bore.mdb" gives the
@@ -317,12 +317,12 @@ Partial Public Class GeODinDatabase
                     cnn("Data Source") = aFileName
                     db = New GeODinDatabase(IO.Path.GetFileNameWithoutExtension(aFileName), cnn.ConnectionString, oxModul.geodinDBSource.USR)
                 Case ".accdb".ToLower
-                    cnn = New Data.OleDb.OleDbConnectionStringBuilder
+                    cnn = New System.Data.OleDb.OleDbConnectionStringBuilder
                     cnn("Provider") = "Microsoft.ACE.OLEDB.12.0"
                     cnn("Data Source") = aFileName
                     db = New GeODinDatabase(IO.Path.GetFileNameWithoutExtension(aFileName), cnn.ConnectionString, oxModul.geodinDBSource.USR)
                 Case ".sdf".ToLower
-                    cnn = New Data.OleDb.OleDbConnectionStringBuilder
+                    cnn = New System.Data.OleDb.OleDbConnectionStringBuilder
                     cnn("Provider") = "Microsoft.SQLSERVER.CE.OLEDB.3.5"
                     cnn("Data Source") = aFileName
                     db = New GeODinDatabase(IO.Path.GetFileNameWithoutExtension(aFileName), cnn.ConnectionString, oxModul.geodinDBSource.USR)

@@ -317,33 +317,33 @@ Partial Public Class GeODinDatabase
             If _PosDefine(0) Like "Microsoft.Jet.OLEDB*" Or _PosDefine(0) Like "Microsoft.ACE.OLEDB*" Then
 
                 _DbTyp = EnumDbTyp.MsAccess
-                mSqlSettings(0) = EnumSQLDialect.MSACCESS
+                mSqlSettings(0) = EnumDbTyp.MsAccess
 
             ElseIf _PosDefine(0) Like "Microsoft.SQLSERVER.CE.OLEDB*" Then
 
                 _DbTyp = EnumDbTyp.MsSdf
-                mSqlSettings(0) = EnumSQLDialect.MSSDF
+                mSqlSettings(0) = EnumDbTyp.MsSdf
 
             ElseIf _PosDefine(0) Like "MSDAORA*" Or _PosDefine(0) Like "OraOLEDB.Oracle*" Then
 
                 _DbTyp = EnumDbTyp.Oracle
-                mSqlSettings(0) = EnumSQLDialect.ORACLE
+                mSqlSettings(0) = EnumDbTyp.Oracle
                 ' With owner GEO, the Oracle object mask becomes "GEO%".
                 If Not (_PosDefine(2) Is Nothing) Then mSqlSettings(8) = _PosDefine(2) & "%"
 
             ElseIf _PosDefine(0) Like "SQLOLEDB*" Then
 
                 _DbTyp = EnumDbTyp.SQLOLEDB
-                mSqlSettings(0) = EnumSQLDialect.MSSQL
+                mSqlSettings(0) = EnumDbTyp.SQLOLEDB
 
             ElseIf _PosDefine(0) Like "MSDASQL*" Then
 
                 _DbTyp = EnumDbTyp.ODBC
-                mSqlSettings(0) = EnumSQLDialect.ODBC
+                mSqlSettings(0) = EnumDbTyp.ODBC
 
             Else
                 _DbTyp = EnumDbTyp.Unknown
-                mSqlSettings(0) = EnumSQLDialect.UNKNOWN
+                mSqlSettings(0) = EnumDbTyp.Unknown
             End If
         End If
     End Sub

@@ -102,7 +102,7 @@ Partial Public Class GeODinDockableWindow
 	Private m_extension As GeODinExtension
 	Private m_settings As ArcMapClassGeODin.GeODinXtn.ocSettings
 	Private mBitmap As Bitmap
-	Private frmProperty As GeODinFrmProperty
+	Private frmProperty As IDockableWindow
 	Private m_UserData As GeODinDockableWindow
 	Private Const dbsTNodeRoot As String = "dbsTNodeRoot"
 
@@ -256,7 +256,7 @@ Partial Public Class GeODinDockableWindow
 		' 30 percent gives a white wash of alpha 76 over the base icon.
 		Dim transp As Integer = 30
 		Dim imgList As ImageList = New ImageList
-		imgList.ColorDepth = Windows.Forms.ColorDepth.Depth24Bit
+		imgList.ColorDepth = System.Windows.Forms.ColorDepth.Depth24Bit
 		imgList.ImageSize = New Size(imgWdt, imgHgt)
 		For Each item As ImgGeODin_16 In [Enum].GetValues(GetType(ImgGeODin_16))
 			Dim b As Bitmap
@@ -283,7 +283,7 @@ Partial Public Class GeODinDockableWindow
 
 	Private Function makeImageList_01() As ImageList
 		Dim imgList As ImageList = New ImageList
-		imgList.ColorDepth = Windows.Forms.ColorDepth.Depth24Bit
+		imgList.ColorDepth = System.Windows.Forms.ColorDepth.Depth24Bit
 		imgList.ImageSize = New Size(16, 16)
 		For Each item As ImgGeODin_16 In [Enum].GetValues(GetType(ImgGeODin_16))
 			imgList.Images.Add(item.ToString, CType(My.Resources.ResourceManager.GetObject(item.ToString + "_16"), Bitmap))

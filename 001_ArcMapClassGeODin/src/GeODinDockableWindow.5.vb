@@ -169,7 +169,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     '''<summary>Bestimmt, was als Datenbank hinzugefügt werden kann</summary>
-    Private Sub ConMenDatabaseAdd_Opening(sender As Object, e As ComponentModel.CancelEventArgs) Handles ConMenDatabaseAdd.Opening
+    Private Sub ConMenDatabaseAdd_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles ConMenDatabaseAdd.Opening
         ' The database entries are rebuilt every time the menu opens, so the list follows the
         ' current database states.
         Dim ContextMenu As ContextMenuStrip = CType(sender, ContextMenuStrip)
@@ -213,7 +213,7 @@ Partial Public Class GeODinDockableWindow
 
     End Sub
 
-    Private Sub TSMenDatabaseNew_Click(sender As System.Object, e As System.EventArgs) Handles TSMenDatabaseNew.Click
+    Private Sub TSMenDatabaseNew_Click(sender As System.Object, e As System.EventArgs) Handles TSItemDatabaseNew.Click
         Dim sConnString As String
         Dim occuredEx As GoQueryUpdateException = Nothing
         Dim myDatabase As GeODinDatabase = Nothing

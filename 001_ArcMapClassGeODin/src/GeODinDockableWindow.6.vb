@@ -33,20 +33,20 @@ Partial Public Class GeODinDockableWindow
             db = CType(TVwDatabases.SelectedNode.Tag, GeODinDatabase)
 
             Dim lErr As String
-            Dim lRet As DialogResult = Windows.Forms.DialogResult.None
+            Dim lRet As DialogResult = System.Windows.Forms.DialogResult.None
             Dim lHF As IntPtr = IntPtr.Zero
             ' The user is asked only when the database has COM queries with feature classes. On
             ' OK, the current foreground window is remembered and GeODin is brought to the front.
             ' Abort cancels the whole update. None, when nothing was asked, lets the update run.
             If db.ExistsComQryWithFClass Then
                 lRet = Common.IsComQueryUpdatable(db, gGeODin.getResCaption(sender))
-                If lRet = Windows.Forms.DialogResult.OK Then
+                If lRet = System.Windows.Forms.DialogResult.OK Then
                     lHF = GeODinClass.GetForegroundWindow
                     GeODinClass.GeODinToTop()
                 End If
             End If
 
-            If (lRet <> Windows.Forms.DialogResult.Abort) Then
+            If (lRet <> System.Windows.Forms.DialogResult.Abort) Then
                 TELVIRIX.telvirixCommon.SetMouseCursor(Nothing)
 
                 lErr = ""
@@ -296,19 +296,19 @@ Partial Public Class GeODinDockableWindow
             lPrj = CType(TVwDatabases.SelectedNode.Tag, GeODinProject)
 
             Dim lErr As String
-            Dim lRet As DialogResult = Windows.Forms.DialogResult.None
+            Dim lRet As DialogResult = System.Windows.Forms.DialogResult.None
             Dim lHF As IntPtr = IntPtr.Zero
             If lPrj.ExistsComQryWithFClass() Then
                 ' The updatable check is made against the project's database, but only queries
                 ' with this project's ID are updated below.
                 lRet = Common.IsComQueryUpdatable(lPrj.Database, gGeODin.getResCaption(sender))
-                If lRet = Windows.Forms.DialogResult.OK Then
+                If lRet = System.Windows.Forms.DialogResult.OK Then
                     lHF = GeODinClass.GetForegroundWindow
                     GeODinClass.GeODinToTop()
                 End If
             End If
 
-            If (lRet <> Windows.Forms.DialogResult.Abort) Then
+            If (lRet <> System.Windows.Forms.DialogResult.Abort) Then
                 TELVIRIX.telvirixCommon.SetMouseCursor(Nothing)
 
                 lErr = ""

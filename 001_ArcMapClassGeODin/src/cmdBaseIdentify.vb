@@ -114,7 +114,7 @@ Partial Public NotInheritable Class cmdBaseIdentify
       If mCboTools Is Nothing Then Return False
       If mCboTools.ToolsEnabled = False Then Return False
 
-      Dim aComTool As GeODinXtn.GeODinObject.ComToolBase = mCboTools.SelectedTool
+      Dim aComTool As GeODinObject.ComToolBase = mCboTools.SelectedTool
       ' The selected tool needs the JumpHotlink flag bit and a GloExclamation of zero or less.
       Return aComTool IsNot Nothing AndAlso
              (aComTool.Type And enumComToolType.JumpHotlink) <> 0 AndAlso

@@ -133,7 +133,7 @@ Partial Public NotInheritable Class cmdXtnLayer_Explorer
   ''' </summary>
   Public Sub OnPopup(ByVal pParentMenu As ESRI.ArcGIS.Framework.ICommandBar) Implements ESRI.ArcGIS.Framework.IMenuItem.OnPopup
     XtnControls.Log.Debug(String.Format("{0}.{1}", m_Cls, System.Reflection.MethodInfo.GetCurrentMethod.Name))
-    m_Lyr = CType(FW.XtnQueryLayer.TrySelectedItem(m_application), ILayer2)
+    m_Lyr = CType(FW.XtnQueryLayer.TrySelectedItem(), ILayer2)
     m_Qry = FW.XtnQueryLayer.TryExtractQuery(m_Lyr)
   End Sub
 

@@ -6,7 +6,7 @@ Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.ADF.CATIDs
 
-Imports GeODinObject
+Imports ArcMapClassGeODin.GeODinObject
 
 <ComClass("5e0d1658-c7f0-4290-b789-1b9f8e7f818e", "ed5dc88a-2203-49cd-b596-0a2d858f0e4d", "312ce082-7435-4062-adf2-4744351811bd"), ProgId("ArcMapClassGeODin.ctrBaseIdentify31")> _
 Partial Public Class ctrBaseIdentify31

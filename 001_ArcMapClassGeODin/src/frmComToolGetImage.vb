@@ -8,7 +8,7 @@ Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Display
 Imports ESRI.ArcGIS.Framework
 
-Imports GeODinObject
+Imports ArcMapClassGeODin.GeODinObject
 Public Class frmComToolGetImage
   Private mClrAnchorSelected As System.Drawing.Color
   Private mClrAnchor As System.Drawing.Color

@@ -4,7 +4,7 @@ Public Class frmXtnInfo
 
   Private Sub frmXtnInfo_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
     ' The designer's build text is replaced at load time by ocSettings.AppVersion.
-    Me.labBuild.Text = ocSettings.AppVersion
+    Me.labBuild.Text = GeODinXtn.ocSettings.AppVersion
   End Sub
 
   Private Sub lnklabDrametix_LinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs) Handles lnklabDrametix.LinkClicked

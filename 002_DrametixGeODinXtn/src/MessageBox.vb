@@ -33,7 +33,7 @@ Public Class MessageBox
 	''' The keyword is passed on only when helpFilePath is not null or empty; otherwise it is
 	''' ignored.
 	''' </summary>
-	Public Function Show(text As String, caption As String, buttons As MessageBoxButtons, icon As MessageBoxIcon, helpFilePath As String, keyword As String) As System.Windows.Forms.DialogResult
+	Public Function Show(text As String, caption As String, buttons As MessageBoxButtons, icon As MessageBoxIcon, Optional helpFilePath As String = Nothing, Optional keyword As String = Nothing) As System.Windows.Forms.DialogResult
 		Dim Defbutton As MessageBoxDefaultButton = MessageBoxDefaultButton.Button1
 		Dim Options As MessageBoxOptions = 0
 		If String.IsNullOrEmpty(helpFilePath) Then

@@ -963,8 +963,8 @@ Public Class ocGeODinApplication
         Return ReturnValue
     End Function
     Friend Function CreateObjectSelection(ByVal Database As String, ByVal UserName As String, ByVal Password As String, _
-                                          ByVal ObjectIDs As String, ByVal ObjectTyp As Integer, ByVal RefName As String, _
-                                          ByVal MethodID As Integer, ByVal MethodParams As String) As Integer
+                                          ByVal ObjectIDs As String, ByVal ObjectTyp As Integer, Optional ByVal RefName As String = "", _
+                                          Optional ByVal MethodID As Integer = 0, Optional ByVal MethodParams As String = "") As Integer
         '
         Dim args As Object() = {Database, UserName, Password, ObjectIDs, ObjectTyp, RefName, MethodID, MethodParams}
         If (Prog Is Nothing) Then

@@ -7,7 +7,7 @@ Imports Microsoft.Win32
 Imports esri = ESRI.ArcGIS
 Imports ArcMapClassGeODin.TELVIRIX
 
-Imports oxModul = Drametix.GeODinXtn.ModulVbNet
+Imports oxModul = ArcMapClassGeODin.oxModul
 
 Namespace GeODinXtn
 ''' <summary>
@@ -755,6 +755,20 @@ Public Class ocSettings
             If Not String.IsNullOrEmpty(Me.ConfFile) Then
                 .InitialDirectory = Path.GetDirectoryName(Me.ConfFile)
                 .FileName = Path.GetFileName(Me.ConfFile)
+            End If
+        End With
+    End Function
+
+    ''' <summary>
+    ''' The catalog counterpart of ConfFileWinDialog, starting at the current config file.
+    ''' </summary>
+    Friend Function ConfFileGxDialog() As esri.CatalogUI.IGxDialog
+        ConfFileGxDialog = New esri.CatalogUI.GxDialog
+        With ConfFileGxDialog
+            .Title = "GeODin - Configuration"
+            If Not String.IsNullOrEmpty(Me.ConfFile) Then
+                .StartingLocation = Path.GetDirectoryName(Me.ConfFile)
+                .Name = Path.GetFileName(Me.ConfFile)
             End If
         End With
     End Function
