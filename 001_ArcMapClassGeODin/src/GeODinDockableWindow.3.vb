@@ -139,7 +139,7 @@ Partial Public Class GeODinDockableWindow
 	''' </summary>
 	Public Function showMsgBox(ByVal Text As String, ByVal Caption As String) As DialogResult
 		Dim strPfad As String = gGeODin.GetResHelp
-		Dim r As DialogResult = MessageBox.Show(Me.ConMenDatabaseAdd, Text, Caption, _
+		Dim r As DialogResult = System.Windows.Forms.MessageBox.Show(Me.ConMenDatabaseAdd, Text, Caption, _
 		  MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, _
 		   CType(0, MessageBoxOptions), strPfad, HelpNavigator.Topic, _
 		   "/Help/res.de/top008002.htm#cmdComToolSelection")

@@ -1171,13 +1171,13 @@ Public Class GeODinQuery
         If RowCount > 0 Then
             Result = DialogResult.OK
         ElseIf RowCount = 0 Then
-            Result = MessageBox.Show(gGeODin.GetResTerm("qryRowCountChecker_Err010"), gGeODin.GetResTitle("qryDlgTitle_SqlError", ""),
+            Result = System.Windows.Forms.MessageBox.Show(gGeODin.GetResTerm("qryRowCountChecker_Err010"), gGeODin.GetResTitle("qryDlgTitle_SqlError", ""),
                                      MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Exclamation)
         Else
             gGeODin.Log.Message = String.Format(gGeODin.GetResTerm("dlgMsg_Com_CriticalError"), vbCrLf, System.Reflection.MethodBase.GetCurrentMethod.Name)
             gGeODin.Log.Message = String.Format(gGeODin.GetResTerm("dlgMsg_Qry_CriticalError"), vbCrLf, gGeODin.Log.Message, _QryDesc.ToString, Name)
             gGeODin.Log.Critical(gGeODin.Log.Message)
-            MessageBox.Show(gGeODin.Log.Message, gGeODin.GetResTitle("qryDlgTitle_SqlError", ""), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            System.Windows.Forms.MessageBox.Show(gGeODin.Log.Message, gGeODin.GetResTitle("qryDlgTitle_SqlError", ""), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Result = DialogResult.Cancel
         End If
         Return Result
@@ -1622,7 +1622,7 @@ Public Class GeODinQuery
         Log.Debug(System.Reflection.MethodBase.GetCurrentMethod.Name & "()...")
 
         'Test FClass is Hidden
-        If Not IsComBased AndAlso Me.State(Nothing) AndAlso
+        If Not IsComBased AndAlso Me.State(0) AndAlso
            If(Me.State(EnumState.Enable), Not Me.State(EnumState.Supported), Me.State(EnumState.Supported)) Then
             Exit Sub 'FClass is Executable, ComQuery OK 
         End If

@@ -17,7 +17,7 @@ Namespace UI
       Do While lReturn <> 0 AndAlso IsComQueryUpdatable = DialogResult.Retry
         lReturn = gGeODin.App.CanSelectObject(aDatabase)
         If lReturn <> 0 Then
-          IsComQueryUpdatable = MessageBox.Show(
+          IsComQueryUpdatable = System.Windows.Forms.MessageBox.Show(
                                           gGeODin.GetResTerm(Drametix.GeODinXtn.DCL.ExcCode.eStringWithLabel, gGeODin.App.ExceptionValue.ToString, gGeODin.App.ExceptionMsg),
                                           Caption,
                                           MessageBoxButtons.AbortRetryIgnore,
@@ -44,7 +44,7 @@ Namespace UI
           If lReturn <> 0 Then
             ' The caption comes from the sender's text, so sender must be a ToolStripItem or the
             ' cast throws.
-            IsComQueryUpdatable_01 = MessageBox.Show(
+            IsComQueryUpdatable_01 = System.Windows.Forms.MessageBox.Show(
                                             gGeODin.GetResTerm(Drametix.GeODinXtn.DCL.ExcCode.eStringWithLabel, gGeODin.App.ExceptionValue.ToString, gGeODin.App.ExceptionMsg),
                                             gGeODin.GetResTitle("", CType(sender, ToolStripItem).Text),
                                             MessageBoxButtons.AbortRetryIgnore,
@@ -63,7 +63,7 @@ Namespace UI
     Public Shared Function showExceptionMsgBox(Text As String, Caption As String) As DialogResult
       ' Null or empty text shows no box at all.
       If String.IsNullOrEmpty(Text) = False Then
-        MessageBox.Show(Text, Caption, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        System.Windows.Forms.MessageBox.Show(Text, Caption, MessageBoxButtons.OK, MessageBoxIcon.Warning)
       End If
     End Function
 
