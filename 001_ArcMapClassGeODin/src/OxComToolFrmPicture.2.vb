@@ -15,7 +15,7 @@ Public Class OxComToolFrmPicture
   ''' </summary>
   Private Shared sOxFrmComToolPicture As OxComToolFrmPicture
   Private Shared mApplication As ESRI.ArcGIS.Framework.IApplication
-  Private Shared mObjList As System.Collections.Generic.List(Of ComKeyValue)
+  Private Shared mObjList As ArrayList
   Private Shared mOldIndex As Integer
   Private Shared mImgTool As GeODinObject.ComToolShowImage
   ''' <summary>
@@ -143,7 +143,7 @@ Public Class OxComToolFrmPicture
     mOldIndex = -1
     lstBox.DataSource = mObjList
     lstBox.DisplayMember = "Val"
-    ' The Key of each ComKeyValue becomes SelectedValue, the id passed to GetDrawingImage; Val is
+    ' The Key of each ObjRecord becomes SelectedValue, the id passed to GetDrawingImage; Val is
     ' what the list shows.
     lstBox.ValueMember = "Key"
     AddHandler lstBox.SelectedIndexChanged, AddressOf lstBox_SelectedIndexChanged

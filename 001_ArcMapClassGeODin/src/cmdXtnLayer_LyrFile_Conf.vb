@@ -202,7 +202,7 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_Conf : Inherits BaseCommand : Im
         OnPopup(pParentMenu)
     End Sub
 
-    Private Sub _cmdXtnLayer_LyrFile_Conf_OnPopup(pParentMenu As ICommandBar) Implements _cmdXtnLayer_LyrFile_Conf.OnPopup
+    Private Sub _cmdXtnLayer_LyrFile_Conf_OnPopup(pParentMenu As ICommandBar)
         OnPopup(pParentMenu)
     End Sub
 
@@ -213,7 +213,7 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_Conf : Inherits BaseCommand : Im
         OnClose()
     End Sub
 
-    Private Sub _cmdXtnLayer_LyrFile_Conf_OnClose() Implements _cmdXtnLayer_LyrFile_Conf.OnClose
+    Private Sub _cmdXtnLayer_LyrFile_Conf_OnClose()
         OnClose()
     End Sub
 

@@ -201,7 +201,7 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_User : Inherits BaseCommand : Im
         OnPopup(pParentMenu)
     End Sub
 
-    Private Sub _cmdXtnLayer_LyrFile_User_OnPopup(pParentMenu As ICommandBar) Implements _cmdXtnLayer_LyrFile_User.OnPopup
+    Private Sub _cmdXtnLayer_LyrFile_User_OnPopup(pParentMenu As ICommandBar)
         OnPopup(pParentMenu)
     End Sub
 
@@ -212,7 +212,7 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_User : Inherits BaseCommand : Im
         OnClose()
     End Sub
 
-    Private Sub _cmdXtnLayer_LyrFile_User_OnClose() Implements _cmdXtnLayer_LyrFile_User.OnClose
+    Private Sub _cmdXtnLayer_LyrFile_User_OnClose()
         OnClose()
     End Sub
 
