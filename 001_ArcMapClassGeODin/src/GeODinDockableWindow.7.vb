@@ -1,7 +1,6 @@
 Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Framework
-Imports ESRI.ArcGIS.ArcMapUI.IMxDocument
 Imports System.Windows.Forms
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry

@@ -42,12 +42,12 @@ Public NotInheritable Class GeODinFrmPropertyCommand
         ' The doubled braces produce literal braces, e.g.
         ' "HKEY_CLASSES_ROOT\CLSID\{059dcabc-ac25-4936-9f00-df2693427f31}".
         Dim regKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
-        MxCommands.Register(regKey)
+        CATIDs.MxCommands.Register(regKey)
 
     End Sub
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
         Dim regKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
-        MxCommands.Unregister(regKey)
+        CATIDs.MxCommands.Unregister(regKey)
 
     End Sub
 

@@ -27,12 +27,12 @@ Public NotInheritable Class mnuXtnConf
 #Region "ArcGIS Component Category Registrar generated code"
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
         Dim regKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
-        MxCommandBars.Register(regKey)
+        CATIDs.MxCommandBars.Register(regKey)
 
     End Sub
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
         Dim regKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
-        MxCommandBars.Unregister(regKey)
+        CATIDs.MxCommandBars.Unregister(regKey)
 
     End Sub
 

@@ -4,7 +4,7 @@ Imports System.IO
 Imports System.Runtime.CompilerServices
 Imports System.Windows.Forms
 Imports Microsoft.Win32
-Imports esri = ESRI.ArcGIS
+Imports AO = ESRI.ArcGIS
 Imports ArcMapClassGeODin.TELVIRIX
 
 Imports oxModul = ArcMapClassGeODin.oxModul
@@ -27,9 +27,9 @@ Public Class ocSettings
 #Region " Declarations "
 
     '<see cref="mAppPropSet">PropertySet holds Application Settings (*My.Settings*)</see>
-    Private mAppPropSet As esri.esriSystem.PropertySetClass
+    Private mAppPropSet As AO.esriSystem.PropertySetClass
     '<see cref="mUsrPropSet">PropertySet holds User Settings (user.config und <see cref="ConfFile"></see>)</see>
-    Private mUsrPropSet As esri.esriSystem.PropertySetClass
+    Private mUsrPropSet As AO.esriSystem.PropertySetClass
 
     '<see cref="_UserPath">Path to read/save Application Settings (user.config)</see>
     Private _UserPath As String
@@ -44,7 +44,7 @@ Public Class ocSettings
     Private _QryExtentType As oxModul.geodinQueryExtentType4Xtn
 
     '<see cref="_TelvirixSpatialReference">holds used Coordinatesystem of the loaded Project</see>
-    Private _TelvirixSpatialReference As esri.Geometry.ISpatialReference
+    Private _TelvirixSpatialReference As AO.Geometry.ISpatialReference
     ''' <exclude></exclude>
     Public Event SettingsLoaded(ByVal Obj As Object, ByVal Names As Object)
 #End Region
@@ -80,7 +80,7 @@ Public Class ocSettings
 
     Friend Shared ReadOnly Property AppGUID() As String
         Get
-            Return CType(GeODinBase.Item.ExtensionUID, esri.esriSystem.IUID).Value.ToString
+            Return CType(GeODinBase.Item.ExtensionUID, AO.esriSystem.IUID).Value.ToString
         End Get
     End Property
     Friend Shared ReadOnly Property AppName() As String
@@ -228,7 +228,7 @@ Public Class ocSettings
     ''' PointCoordSystem Antwerpen_Merges_Bel_L72 or UTM_WGS84_32N or something else
     ''' <para><See cref="mUsrPropSet">A clone of this settings</See> holds the Spatial Reference of the loaded Project</para>
     ''' </summary>
-    Friend Property SpatialReference() As esri.Geometry.ISpatialReference
+    Friend Property SpatialReference() As AO.Geometry.ISpatialReference
         Get
             ' The first read is cached. If the user set has no reference, the unknown coordinate
             ' system is used and also recorded among the defaults.
@@ -241,9 +241,9 @@ Public Class ocSettings
                 End Try
             End If
             ' A clone is returned, so callers cannot change the cached reference.
-            Return CType(_TelvirixSpatialReference, esri.esriSystem.IClone).Clone
+            Return CType(_TelvirixSpatialReference, AO.esriSystem.IClone).Clone
         End Get
-        Set(ByVal value As esri.Geometry.ISpatialReference)
+        Set(ByVal value As AO.Geometry.ISpatialReference)
             If value Is Nothing Then Throw New ArgumentNullException("Argument value as ISpatialReference was not defined!")
             _TelvirixSpatialReference = value
             mUsrPropSet.SetProperty("telvirixSpatialReference", _TelvirixSpatialReference)
@@ -360,7 +360,7 @@ Public Class ocSettings
     ''' never written directly.
     ''' </summary>
     Private Sub Initialize()
-        mAppPropSet = New esri.esriSystem.PropertySetClass
+        mAppPropSet = New AO.esriSystem.PropertySetClass
         mAppPropSet.SetProperty("xtnVersion", AppVersion)
         mAppPropSet.SetProperty("usrLanguage", My.MySettings.Default.Item("xtnLanguage"))
         mAppPropSet.SetProperty("usrGeODinAF", GeODinConfiguration.GetGeODinRootDir())
@@ -384,7 +384,7 @@ Public Class ocSettings
 
 #Region " 3. Debug-Methods "
 
-    Private Sub DebugSettings(Optional ByVal aPropSet As esri.esriSystem.IPropertySet2 = Nothing, Optional ByVal aNames As String() = Nothing)
+    Private Sub DebugSettings(Optional ByVal aPropSet As AO.esriSystem.IPropertySet2 = Nothing, Optional ByVal aNames As String() = Nothing)
     End Sub
 
 #End Region
@@ -393,7 +393,7 @@ Public Class ocSettings
 
     Friend Sub Reload()
         'Liest die Anwendungseinstellungen (user.config) und startet das Lesen der Konfigurationseinstellungen
-        mUsrPropSet = New esri.esriSystem.PropertySetClass
+        mUsrPropSet = New AO.esriSystem.PropertySetClass
         Load(UserFile)
         DebugSettings(mUsrPropSet)
 
@@ -421,7 +421,7 @@ Public Class ocSettings
         Dim names, values As Object
         ' The user set is seeded with every default, so the first user.config written is complete.
         mAppPropSet.GetAllProperties(names, values)
-        mUsrPropSet = New esri.esriSystem.PropertySetClass
+        mUsrPropSet = New AO.esriSystem.PropertySetClass
         mUsrPropSet.SetProperties(names, values)
 
         'Include User-Settings
@@ -480,7 +480,7 @@ Public Class ocSettings
     End Sub
 #End Region
 
-    Private Sub OnBeforSave(ByRef aPropSet As esri.esriSystem.IPropertySet2, ByVal ParamArray aWithoutProperties() As String)
+    Private Sub OnBeforSave(ByRef aPropSet As AO.esriSystem.IPropertySet2, ByVal ParamArray aWithoutProperties() As String)
         ' usrConfFile records which config file to chain to on the next load. It is left empty
         ' when the target is user.config itself.
         If Me.ConfFile = UserFile Then aPropSet.SetProperty("usrConfFile", "") Else aPropSet.SetProperty("usrConfFile", ConfFile)
@@ -500,7 +500,7 @@ Public Class ocSettings
         aPropSet.SetProperty("savInfo", String.Format("{0} (Build {1})", AppName, AppVersion))
     End Sub
 
-    Private Sub OnAfterLoad(ByRef aPropSet As esri.esriSystem.IPropertySet2, ByVal ParamArray aWithoutProperties() As String)
+    Private Sub OnAfterLoad(ByRef aPropSet As AO.esriSystem.IPropertySet2, ByVal ParamArray aWithoutProperties() As String)
         ' A file is rejected if it is empty or if its savGUID differs from this extension's UID,
         ' so files written by another extension are refused.
         If aPropSet.Count = 0 Then Throw New ArgumentException("Wrong Config-File (No entries found)")
@@ -611,9 +611,9 @@ Public Class ocSettings
     ''' <para>(<See cref="mUsrPropSet">Kopie aus mUsrPropSet bzw. ocSettings.SpatialReference</See>)</para>
     ''' </summary>
     ''' <returns>ISpatialReference</returns>
-    Friend Shared Function GetSpatialReference() As esri.Geometry.ISpatialReference
+    Friend Shared Function GetSpatialReference() As AO.Geometry.ISpatialReference
         GetSelf()
-        GetSpatialReference = CType(Self.SpatialReference, esri.esriSystem.IClone).Clone
+        GetSpatialReference = CType(Self.SpatialReference, AO.esriSystem.IClone).Clone
     End Function
 
 #End Region
@@ -630,13 +630,13 @@ Public Class ocSettings
     ''' <para>Check wer der Eigentümer der Datei ist über Property GeODin-QueryGUID</para>
     ''' </remarks>
     Friend Sub Load(ByVal aFileName As String, ByVal ParamArray aWithoutProperties() As String)
-        Dim mLoadPropSet As esri.esriSystem.PropertySetClass
+        Dim mLoadPropSet As AO.esriSystem.PropertySetClass
         Dim Names, Values As Object
         Try
-            mLoadPropSet = New esri.esriSystem.PropertySetClass
-            Dim BlobStream As New esri.esriSystem.MemoryBlobStreamClass
+            mLoadPropSet = New AO.esriSystem.PropertySetClass
+            Dim BlobStream As New AO.esriSystem.MemoryBlobStreamClass
             BlobStream.LoadFromFile(aFileName)
-            Dim iStream As esri.esriSystem.IStream = BlobStream
+            Dim iStream As AO.esriSystem.IStream = BlobStream
 
             Try
                 mLoadPropSet.Load(iStream)
@@ -705,18 +705,18 @@ Public Class ocSettings
     ''' </remarks>
     Friend Sub Save(ByVal aFileName As String, ByVal ParamArray aWithoutProperties() As String)
         Dim Names, Values As Object
-        Dim mSavePropSet As esri.esriSystem.PropertySetClass
-        Dim BlobStream As esri.esriSystem.IBlobStream
-        Dim Stream As esri.esriSystem.IStream
+        Dim mSavePropSet As AO.esriSystem.PropertySetClass
+        Dim BlobStream As AO.esriSystem.IBlobStream
+        Dim Stream As AO.esriSystem.IStream
 
         mUsrPropSet.GetAllProperties(Names, Values)
-        mSavePropSet = New esri.esriSystem.PropertySetClass
+        mSavePropSet = New AO.esriSystem.PropertySetClass
         ' The data is copied into a separate set, so the removals and stamps from OnBeforSave do
         ' not change the in-memory settings.
         mSavePropSet.SetProperties(Names, Values)
 
         OnBeforSave(mSavePropSet, aWithoutProperties)
-        BlobStream = New esri.esriSystem.MemoryBlobStreamClass
+        BlobStream = New AO.esriSystem.MemoryBlobStreamClass
         Stream = BlobStream
         mSavePropSet.Save(Stream, 0)
 
@@ -762,8 +762,8 @@ Public Class ocSettings
     ''' <summary>
     ''' The catalog counterpart of ConfFileWinDialog, starting at the current config file.
     ''' </summary>
-    Friend Function ConfFileGxDialog() As esri.CatalogUI.IGxDialog
-        ConfFileGxDialog = New esri.CatalogUI.GxDialog
+    Friend Function ConfFileGxDialog() As AO.CatalogUI.IGxDialog
+        ConfFileGxDialog = New AO.CatalogUI.GxDialog
         With ConfFileGxDialog
             .Title = "GeODin - Configuration"
             If Not String.IsNullOrEmpty(Me.ConfFile) Then
