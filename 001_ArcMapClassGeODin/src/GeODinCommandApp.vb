@@ -58,6 +58,7 @@ Imports ESRI.ArcGIS.esriSystem
 	''' </summary>
 	Private Shared IsCreated As Boolean
 	Private mApplication As IApplication
+	Private mGdExtension As GeODinExtension
 	Private m_ComState As ArcMapClassGeODin.GeODin.enumProgState
 	Private m_ImgAppOn As Bitmap = My.Resources.GeODinXtnStandardConnection
 	Private m_ImgAppOff As Bitmap = My.Resources.GeODinXtnStandardConnectionBroken
@@ -82,7 +83,7 @@ Imports ESRI.ArcGIS.esriSystem
 			' click or Sync changes it.
 			m_bitmap = m_ImgAppOff
 			m_ComState = ArcMapClassGeODin.GeODin.enumProgState.Undefined
-			m_AppState = DCL.State.Furgo_GeODinXtn_GeODin_IsConnected
+			m_AppState = DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected
 		Catch ex As Exception
 			Trace.WriteLine(ex.Message, "Invalid Bitmap")
 		End Try
@@ -138,7 +139,7 @@ Imports ESRI.ArcGIS.esriSystem
 
 	Public Overrides Sub OnClick()
 		' Only the Connected state disconnects. Every other state, including Undefined and
-		' None, starts a connection attempt.
+		' NotAvailable, starts a connection attempt.
 		If (GeODinModule.gGeODin.App.ComState = ArcMapClassGeODin.GeODin.enumProgState.Connected) Then
 			Call GeODinModule.gGeODin.App.ComObjectReset(True)
 		Else
@@ -147,8 +148,8 @@ Imports ESRI.ArcGIS.esriSystem
 		' The icon is refreshed before the databases are told, so it already shows the new
 		' state when they react.
 		Sync()
-		' The button is disabled only when no program state could be determined (None).
-		m_enabled = (GeODinModule.gGeODin.App.ComState <> ArcMapClassGeODin.GeODin.enumProgState.None)
+		' The button is disabled only when no program state could be determined (NotAvailable).
+		m_enabled = (GeODinModule.gGeODin.App.ComState <> ArcMapClassGeODin.GeODin.enumProgState.NotAvailable)
 		GeODinModule.gGeODin.Databases.OnGeODinCnnToggeld(GeODinModule.gGeODin.App.ComState)
 	End Sub
 
@@ -156,7 +157,7 @@ Imports ESRI.ArcGIS.esriSystem
 
 
 	Private Sub ChangeCmdBitmap()
-		Dim IsConnected As Boolean = XtnBase.State.Contains(DCL.State.Furgo_GeODinXtn_GeODin_IsConnected)
+		Dim IsConnected As Boolean = XtnBase.State.Contains(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
 		If (m_Connected Xor IsConnected) OrElse XtnBase.State.Contains("Furgo_GeODinXtn_OnOpenDocument") Then
 			m_Connected = IsConnected
 			With mApplication.Document.CommandBars
@@ -188,7 +189,7 @@ Imports ESRI.ArcGIS.esriSystem
 				If Not lGeODinCommandItem.Parent Is Nothing Then
 					Dim lBitmap As Bitmap
 					' The face follows the extension's connected flag, not ComState.
-					If XtnBase.State.Contains(DCL.State.Furgo_GeODinXtn_GeODin_IsConnected) Then
+					If XtnBase.State.Contains(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected) Then
 						lBitmap = New Bitmap(My.Resources.GeODinXtnStandardConnection)
 					Else
 						lBitmap = New Bitmap(My.Resources.GeODinXtnStandardConnectionBroken)
@@ -236,6 +237,7 @@ End Class
 
 #Region "Member Variables"
 	Private mApplication As IApplication
+	Private mGdExtension As GeODinExtension
 #End Region
 
 #Region "Class Constructors"

@@ -46,13 +46,13 @@ Partial Public Class GeODinDatabase
         Public ReadOnly Property DbSrc() As String
             Get
                 Select Case _ObjTag._Source
-                    Case oxModul.geodinDBSource.RegistryDB : Return "GeODin-Configuration (Registry)"
-                    Case oxModul.geodinDBSource.GeodinINIDB : Return "GeODin-Configuration (GeODin.INI)"
+                    Case oxModul.geodinDBSource.REG : Return "GeODin-Configuration (Registry)"
+                    Case oxModul.geodinDBSource.SYS : Return "GeODin-Configuration (GeODin.INI)"
                     Case oxModul.geodinDBSource.USR : Return "user"
                     ' Select Case matches whole values, so only these two Lost combinations
                     ' get a text. Lost combined with any other bit falls through to "unkown".
-                    Case oxModul.geodinDBSource.Lost Or oxModul.geodinDBSource.RegistryDB : Return "lost GeODin-Configuration (Registry)"
-                    Case oxModul.geodinDBSource.Lost Or oxModul.geodinDBSource.GeodinINIDB : Return "lost GeODin-Configuration (GeODin.INI)"
+                    Case oxModul.geodinDBSource.Lost Or oxModul.geodinDBSource.REG : Return "lost GeODin-Configuration (Registry)"
+                    Case oxModul.geodinDBSource.Lost Or oxModul.geodinDBSource.SYS : Return "lost GeODin-Configuration (GeODin.INI)"
                     Case Else : Return "unkown"
                 End Select
             End Get
@@ -303,13 +303,13 @@ Partial Public Class GeODinDatabase
                                Optional ByVal aDbState As EnumState = EnumState.DbsUsed)
 
             Dim db As GeODinDatabase = Nothing
-            Dim cnn As Data.OleDb.OleDbConnectionStringBuilder
+            Dim cnn As System.Data.OleDb.OleDbConnectionStringBuilder
 
             ' With an unknown extension, only a warning is logged and shown, and nothing is
             ' added.
             Select Case IO.Path.GetExtension(aFileName).ToLower
                 Case ".mdb".ToLower
-                    cnn = New Data.OleDb.OleDbConnectionStringBuilder
+                    cnn = New System.Data.OleDb.OleDbConnectionStringBuilder
 
                     cnn("Provider") = "Microsoft.Jet.OLEDB.4.0"
                     ' The builder quotes the path if needed. For example, "bore.mdb" gives the
@@ -317,12 +317,12 @@ Partial Public Class GeODinDatabase
                     cnn("Data Source") = aFileName
                     db = New GeODinDatabase(IO.Path.GetFileNameWithoutExtension(aFileName), cnn.ConnectionString, oxModul.geodinDBSource.USR)
                 Case ".accdb".ToLower
-                    cnn = New Data.OleDb.OleDbConnectionStringBuilder
+                    cnn = New System.Data.OleDb.OleDbConnectionStringBuilder
                     cnn("Provider") = "Microsoft.ACE.OLEDB.12.0"
                     cnn("Data Source") = aFileName
                     db = New GeODinDatabase(IO.Path.GetFileNameWithoutExtension(aFileName), cnn.ConnectionString, oxModul.geodinDBSource.USR)
                 Case ".sdf".ToLower
-                    cnn = New Data.OleDb.OleDbConnectionStringBuilder
+                    cnn = New System.Data.OleDb.OleDbConnectionStringBuilder
                     cnn("Provider") = "Microsoft.SQLSERVER.CE.OLEDB.3.5"
                     cnn("Data Source") = aFileName
                     db = New GeODinDatabase(IO.Path.GetFileNameWithoutExtension(aFileName), cnn.ConnectionString, oxModul.geodinDBSource.USR)
@@ -357,7 +357,7 @@ Partial Public Class GeODinDatabase
             ' Only databases whose AutoOpen is exactly 1 are marked as used and auto-opened.
             ' Their existing state bits are not cleared here.
             For Each db As GeODinDatabase In FindAll(Function(d As GeODinDatabase) d.AutoOpen = 1)
-                db.setState(EnumState.DbsUsed Or EnumState.DbsAutoOpen)
+                db.setState(EnumState.DbsUsed Or EnumState.DbsOpen)
             Next
         End Sub
         '###############################################################

@@ -142,7 +142,7 @@ Partial Public Class GeODinDatabase
 
         ' Only user read-only sources get a unique name. The counter starts at 1, so the first
         ' duplicate of "Boreholes" becomes "Boreholes (2)".
-        If gex IsNot Nothing AndAlso _Source = oxModul.geodinDBSource.gddsUserReadOnly Then
+        If gex IsNot Nothing AndAlso _Source = oxModul.geodinDBSource.USR Then
             _baseName = _Name
             _cnt = 1
             Do While gex.Databases.Exists(Function(qdb As GeODinDatabase) As Boolean
@@ -179,7 +179,7 @@ Partial Public Class GeODinDatabase
         If (aDatabase Is Nothing) Then
             ' Suche fehlgeschlagen
 
-            If (_Source And oxModul.geodinDBSource.gddsUserReadOnly) <> oxModul.geodinDBSource.gddsUserReadOnly Then
+            If (_Source And oxModul.geodinDBSource.USR) <> oxModul.geodinDBSource.USR Then
 
                 _Source = _Source Or 16
 
@@ -317,33 +317,33 @@ Partial Public Class GeODinDatabase
             If _PosDefine(0) Like "Microsoft.Jet.OLEDB*" Or _PosDefine(0) Like "Microsoft.ACE.OLEDB*" Then
 
                 _DbTyp = EnumDbTyp.MsAccess
-                mSqlSettings(0) = EnumSQLDialect.MSACCESS
+                mSqlSettings(0) = EnumDbTyp.MsAccess
 
             ElseIf _PosDefine(0) Like "Microsoft.SQLSERVER.CE.OLEDB*" Then
 
                 _DbTyp = EnumDbTyp.MsSdf
-                mSqlSettings(0) = EnumSQLDialect.MSSDF
+                mSqlSettings(0) = EnumDbTyp.MsSdf
 
             ElseIf _PosDefine(0) Like "MSDAORA*" Or _PosDefine(0) Like "OraOLEDB.Oracle*" Then
 
                 _DbTyp = EnumDbTyp.Oracle
-                mSqlSettings(0) = EnumSQLDialect.ORACLE
+                mSqlSettings(0) = EnumDbTyp.Oracle
                 ' With owner GEO, the Oracle object mask becomes "GEO%".
                 If Not (_PosDefine(2) Is Nothing) Then mSqlSettings(8) = _PosDefine(2) & "%"
 
             ElseIf _PosDefine(0) Like "SQLOLEDB*" Then
 
                 _DbTyp = EnumDbTyp.SQLOLEDB
-                mSqlSettings(0) = EnumSQLDialect.MSSQL
+                mSqlSettings(0) = EnumDbTyp.SQLOLEDB
 
             ElseIf _PosDefine(0) Like "MSDASQL*" Then
 
                 _DbTyp = EnumDbTyp.ODBC
-                mSqlSettings(0) = EnumSQLDialect.ODBC
+                mSqlSettings(0) = EnumDbTyp.ODBC
 
             Else
                 _DbTyp = EnumDbTyp.Unknown
-                mSqlSettings(0) = EnumSQLDialect.UNKNOWN
+                mSqlSettings(0) = EnumDbTyp.Unknown
             End If
         End If
     End Sub
@@ -366,7 +366,7 @@ Partial Public Class GeODinDatabase
         ' DbTyp is derived from _DbPro and can differ from _DbTyp, which InitializeSqlSettings
         ' sets.
         Select Case DbTyp
-            Case EnumDbTyp.MSDAORA, EnumDbTyp.Oracle, EnumDbTyp.OraOLEDB_Oracle
+            Case EnumDbTyp.MSDAORA, EnumDbTyp.Oracle, EnumDbTyp.OraOLEDB
                 _CoArg = 1
             Case Else
                 _CoArg = 0
@@ -450,7 +450,7 @@ Partial Public Class GeODinDatabase
         Set(ByVal Value As String)
             ' A new name is stored only for user read-only sources. Otherwise the assignment is
             ' ignored.
-            If (Source And oxModul.geodinDBSource.gddsUserReadOnly) <> 0 Then
+            If (Source And oxModul.geodinDBSource.USR) <> 0 Then
                 _Name = Value
             End If
         End Set
@@ -465,7 +465,7 @@ Partial Public Class GeODinDatabase
     Public ReadOnly Property AutoOpen As Integer
         Get
             ' Auto-open needs both the source flag and AutoOpen=1 in the config.
-            If (_Source And oxModul.geodinDBSource.gddsAutoOpen) = oxModul.geodinDBSource.gddsAutoOpen Then
+            If (_Source And oxModul.geodinDBSource.SYS) = oxModul.geodinDBSource.SYS Then
 
                 GeODinConfiguration.getGeODinConfiguration()
                 If GeODinConfiguration.GetConfigParameter(_Config, "AutoOpen", "0") = "1" Then
@@ -574,13 +574,13 @@ Partial Public Class GeODinDatabase
             Dim BUILDER As DbConnectionStringBuilder = New DbConnectionStringBuilder
 
             ' Replacing the connection disposes the old one and clears provider, user and the
-            ' LogIn bit. The password is kept. Assigning Nothing closes the connection.
+            ' DbsOpen bit. The password is kept. Assigning Nothing closes the connection.
             If Not _DbCnn Is Nothing Then
                 _DbCnn.Dispose()
                 _DbCnn = Nothing
                 _DbPro = Nothing
                 _DbUsr = Nothing
-                _State = _State And Not EnumState.DbsLogIn
+                _State = _State And Not EnumState.DbsOpen
             End If
 
             _DbCnn = Value
@@ -836,12 +836,12 @@ Partial Public Class GeODinDatabase
 
     Public Function CanEditCnn() As Boolean
 
-        ' The order of the tests sets precedence: AutoOpen over XtnReadOnly over UserReadOnly.
-        If (_Source And oxModul.geodinDBSource.gddsAutoOpen) = oxModul.geodinDBSource.gddsAutoOpen Then
+        ' The order of the tests sets precedence: SYS (auto-open) over REG over USR.
+        If (_Source And oxModul.geodinDBSource.SYS) = oxModul.geodinDBSource.SYS Then
             Return False
-        ElseIf (_Source And oxModul.geodinDBSource.gddsXtnReadOnly) = oxModul.geodinDBSource.gddsXtnReadOnly Then
+        ElseIf (_Source And oxModul.geodinDBSource.REG) = oxModul.geodinDBSource.REG Then
             Return Me.IsDACCnn
-        ElseIf (_Source And oxModul.geodinDBSource.gddsUserReadOnly) = oxModul.geodinDBSource.gddsUserReadOnly Then
+        ElseIf (_Source And oxModul.geodinDBSource.USR) = oxModul.geodinDBSource.USR Then
             Return True
         Else
             Return False
@@ -953,7 +953,7 @@ Partial Public Class GeODinDatabase
 
         ' Set Failure
         If (StateInc And EnumState.DbsFailure) <> 0 Then
-            ' Setting DbCnn to Nothing disposes the connection and clears the LogIn bit.
+            ' Setting DbCnn to Nothing disposes the connection and clears the DbsOpen bit.
             Me.DbCnn = Nothing
             Me._State = Me._State Or EnumState.DbsFailure
         End If

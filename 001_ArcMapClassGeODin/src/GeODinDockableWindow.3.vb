@@ -16,9 +16,6 @@ Imports ESRI.ArcGIS.DataSourcesGDB
 Imports Drametix.GeODinXtn
 Imports System.Linq
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated(), _
-ComClass("0dddcd61-3690-4517-a197-7511b3d61ac5", "0df51258-4820-4331-a356-8954d88d2640", "f7ae1526-c7af-4ad7-8778-9decd13d13a9"), _
-ProgId("ArcMapClassGeODin.GeODinDockableWindow")> _
 Partial Public Class GeODinDockableWindow
     Inherits UserControl
     Implements IDockableWindowDef
@@ -105,8 +102,9 @@ Partial Public Class GeODinDockableWindow
 	Private m_extension As GeODinExtension
 	Private m_settings As ArcMapClassGeODin.GeODinXtn.ocSettings
 	Private mBitmap As Bitmap
-	Private frmProperty As GeODinFrmProperty
+	Private frmProperty As IDockableWindow
 	Private m_UserData As GeODinDockableWindow
+	Private Const dbsTNodeRoot As String = "dbsTNodeRoot"
 
 	''' <summary>
 	''' The UI culture is set before InitializeComponent so that anything it loads uses that
@@ -117,7 +115,7 @@ Partial Public Class GeODinDockableWindow
 		System.Threading.Thread.CurrentThread.CurrentUICulture = gGeODin.CurrentCulture
 		InitializeComponent()
 		m_extension = GeODinExtension.GetGeODinExtension
-		m_settings = ocSettings.GetSelf
+		m_settings = GeODinXtn.ocSettings.GetSelf
 		' cmdXtnExplorer_16.png is 16 x 16 pixel in size
 		mBitmap = New Bitmap(My.Resources.cmdXtnExplorer_16)
 		frmProperty = GeODinFrmProperty.GetDockableWindow(gGeODin.Application)
@@ -141,7 +139,7 @@ Partial Public Class GeODinDockableWindow
 	''' </summary>
 	Public Function showMsgBox(ByVal Text As String, ByVal Caption As String) As DialogResult
 		Dim strPfad As String = gGeODin.GetResHelp
-		Dim r As DialogResult = MessageBox.Show(Me.ConMenDatabaseAdd, Text, Caption, _
+		Dim r As DialogResult = System.Windows.Forms.MessageBox.Show(Me.ConMenDatabaseAdd, Text, Caption, _
 		  MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, _
 		   CType(0, MessageBoxOptions), strPfad, HelpNavigator.Topic, _
 		   "/Help/res.de/top008002.htm#cmdComToolSelection")
@@ -258,7 +256,7 @@ Partial Public Class GeODinDockableWindow
 		' 30 percent gives a white wash of alpha 76 over the base icon.
 		Dim transp As Integer = 30
 		Dim imgList As ImageList = New ImageList
-		imgList.ColorDepth = Windows.Forms.ColorDepth.Depth24Bit
+		imgList.ColorDepth = System.Windows.Forms.ColorDepth.Depth24Bit
 		imgList.ImageSize = New Size(imgWdt, imgHgt)
 		For Each item As ImgGeODin_16 In [Enum].GetValues(GetType(ImgGeODin_16))
 			Dim b As Bitmap
@@ -285,7 +283,7 @@ Partial Public Class GeODinDockableWindow
 
 	Private Function makeImageList_01() As ImageList
 		Dim imgList As ImageList = New ImageList
-		imgList.ColorDepth = Windows.Forms.ColorDepth.Depth24Bit
+		imgList.ColorDepth = System.Windows.Forms.ColorDepth.Depth24Bit
 		imgList.ImageSize = New Size(16, 16)
 		For Each item As ImgGeODin_16 In [Enum].GetValues(GetType(ImgGeODin_16))
 			imgList.Images.Add(item.ToString, CType(My.Resources.ResourceManager.GetObject(item.ToString + "_16"), Bitmap))

@@ -20,9 +20,6 @@ Imports ActiveDatabaseSoftware.ActiveQueryBuilder
 Imports ArcMapClassGeODin.TELVIRIX
 
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
-<ComClass("0dddcd61-3690-4517-a197-7511b3d61ac5", "0df51258-4820-4331-a356-8954d88d2640", "f7ae1526-c7af-4ad7-8778-9decd13d13a9")>
-<ProgId("ArcMapClassGeODin.GeODinDockableWindow")>
 Partial Public Class GeODinDockableWindow
     Inherits System.Windows.Forms.UserControl
     Implements ESRI.ArcGIS.Framework.IDockableWindowDef
@@ -134,8 +131,8 @@ Partial Public Class GeODinDockableWindow
 
     Private Sub ConMenDatabaseAdd_Initialize(Databases As GeODinDatabase.Collection)
         ConMenDatabaseAdd.ImageList = dbsTImgList
-        ConMenDatabaseAdd.Items("TSItemDatabaseAdd").ImageIndex = icon.AddFile
-        ConMenDatabaseAdd.Items("TSItemDatabaseNew").ImageIndex = icon.[New]
+        ConMenDatabaseAdd.Items("TSItemDatabaseAdd").ImageIndex = ImgGeODin_16.CommonOpen
+        ConMenDatabaseAdd.Items("TSItemDatabaseNew").ImageIndex = ImgGeODin_16.CommonNew
         ' The window is stored in Tag because the shared TSMenDatabaseAdd_Click has no instance
         ' and finds the window through the item's parent strip.
         ConMenDatabaseAdd.Tag = Me
@@ -166,13 +163,13 @@ Partial Public Class GeODinDockableWindow
                 ' Databases hidden by the configuration are still listed but cannot be chosen.
                 .Enabled = Not Database.ConfigXtnHideDatabase
                 .ToolTipText = Database.UI_ToolTipText
-                .ImageIndex = icon.AddCnn
+                .ImageIndex = ImgGeODin_16.DatabaseAdd
             End With
         End If
     End Sub
 
     '''<summary>Bestimmt, was als Datenbank hinzugefügt werden kann</summary>
-    Private Sub ConMenDatabaseAdd_Opening(sender As Object, e As ComponentModel.CancelEventArgs) Handles ConMenDatabaseAdd.Opening
+    Private Sub ConMenDatabaseAdd_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles ConMenDatabaseAdd.Opening
         ' The database entries are rebuilt every time the menu opens, so the list follows the
         ' current database states.
         Dim ContextMenu As ContextMenuStrip = CType(sender, ContextMenuStrip)
@@ -216,7 +213,7 @@ Partial Public Class GeODinDockableWindow
 
     End Sub
 
-    Private Sub TSMenDatabaseNew_Click(sender As System.Object, e As System.EventArgs) Handles TSMenDatabaseNew.Click
+    Private Sub TSMenDatabaseNew_Click(sender As System.Object, e As System.EventArgs) Handles TSItemDatabaseNew.Click
         Dim sConnString As String
         Dim occuredEx As GoQueryUpdateException = Nothing
         Dim myDatabase As GeODinDatabase = Nothing
@@ -339,15 +336,15 @@ Partial Public Class GeODinDockableWindow
 
     Private Sub ConMenDatabase_Initialize()
         ConMenDatabase.ImageList = dbsTImgList
-        ConMenDatabase.Items("TSItemDatabaseLyrUpdate").ImageIndex = icon.LyrRefr
-        ConMenDatabase.Items("TSItemDatabaseOpen").ImageIndex = icon.Open
-        ConMenDatabase.Items("TSItemDatabaseClose").ImageIndex = icon.Close
-        ConMenDatabase.Items("TSItemDatabaseCnnEdit").ImageIndex = icon.[New]
-        ConMenDatabase.Items("TSItemDatabaseCnnRename").ImageIndex = icon.ChangeCnn
-        ConMenDatabase.Items("TSItemDatabaseCnnRm").ImageIndex = icon.RmCnn
-        ConMenDatabase.Items("TSItemDatabaseAppSelLoc").ImageIndex = icon.LocSelChk
-        ConMenDatabase.Items("TSItemDatabaseUpdate").ImageIndex = icon.ExtentCReload
-        TSItemDatabaseExtentUpdate.ImageIndex = icon.QryChgExtentMap
+        ConMenDatabase.Items("TSItemDatabaseLyrUpdate").ImageIndex = ImgGeODin_16.QueryLyrUpdate
+        ConMenDatabase.Items("TSItemDatabaseOpen").ImageIndex = ImgGeODin_16.GoDBCnnADO_Opened
+        ConMenDatabase.Items("TSItemDatabaseClose").ImageIndex = ImgGeODin_16.GoDBCnnADO
+        ConMenDatabase.Items("TSItemDatabaseCnnEdit").ImageIndex = ImgGeODin_16.CommonNew
+        ConMenDatabase.Items("TSItemDatabaseCnnRename").ImageIndex = ImgGeODin_16.CommonRename
+        ConMenDatabase.Items("TSItemDatabaseCnnRm").ImageIndex = ImgGeODin_16.CommonRemove
+        ConMenDatabase.Items("TSItemDatabaseAppSelLoc").ImageIndex = ImgGeODin_16.GeODin
+        ConMenDatabase.Items("TSItemDatabaseUpdate").ImageIndex = ImgGeODin_16.CommonUpdate
+        TSItemDatabaseExtentUpdate.ImageIndex = ImgGeODin_16.QueryExtentCurrent
     End Sub
 
     Private Sub ConMenDatabase_Opening(sender As System.Object, e As System.ComponentModel.CancelEventArgs) Handles ConMenDatabase.Opening
@@ -363,7 +360,7 @@ Partial Public Class GeODinDockableWindow
         TSItemDatabaseLyrUpdate.Available = True
         TSItemDatabaseLyrSeparator.Available = TSItemDatabaseLyrUpdate.Available
 
-        TSItemDatabaseCnnRename.Enabled = (myDatabase.Source And geodinDBSource.SDE) <> 0
+        TSItemDatabaseCnnRename.Enabled = (myDatabase.Source And geodinDBSource.USR) <> 0
 
         TSItemDatabaseUpdate.Enabled = True
         TSItemDatabaseProps.Enabled = Not myDatabase.ConfigXtnHideDatabase
@@ -377,12 +374,12 @@ Partial Public Class GeODinDockableWindow
             TSItemDatabaseOpen.Available = True
             ' Opening is allowed for hidden databases, or for any database whose source lacks the
             ' full RelativeTemplate flag.
-            TSItemDatabaseOpen.Enabled = myDatabase.ConfigXtnHideDatabase OrElse ((myDatabase.Source And geodinDBSource.RelativeTemplate) <> geodinDBSource.RelativeTemplate)
+            TSItemDatabaseOpen.Enabled = myDatabase.ConfigXtnHideDatabase OrElse ((myDatabase.Source And geodinDBSource.Lost) <> geodinDBSource.Lost)
             TSItemDatabaseClose.Available = Not TSItemDatabaseOpen.Available
             TSItemDatabaseClose.Enabled = TSItemDatabaseClose.Available
 
-            TSItemDatabaseCnnEdit.Enabled = (myDatabase.Source And geodinDBSource.SDE) <> 0
-            TSItemDatabaseCnnRename.Enabled = (myDatabase.Source And geodinDBSource.SDE) <> 0
+            TSItemDatabaseCnnEdit.Enabled = (myDatabase.Source And geodinDBSource.USR) <> 0
+            TSItemDatabaseCnnRename.Enabled = (myDatabase.Source And geodinDBSource.USR) <> 0
 
             TSItemDatabaseAppSelLoc.Enabled = False
 
@@ -403,7 +400,7 @@ Partial Public Class GeODinDockableWindow
 
             ' Selection by location is offered only when the source does not contain the full SDE
             ' flag.
-            TSItemDatabaseAppSelLoc.Enabled = (myDatabase.Source And geodinDBSource.SDE) <> geodinDBSource.SDE
+            TSItemDatabaseAppSelLoc.Enabled = (myDatabase.Source And geodinDBSource.USR) <> geodinDBSource.USR
 
         ElseIf (myDatabase.State And GeODinDatabase.EnumState.DbsUsed) Then
 
@@ -415,13 +412,13 @@ Partial Public Class GeODinDockableWindow
             TSItemDatabaseOpen.Enabled = TSItemDatabaseOpen.Available
             TSItemDatabaseClose.Available = Not TSItemDatabaseOpen.Available
 
-            TSItemDatabaseCnnEdit.Enabled = (myDatabase.Source And geodinDBSource.SDE) <> 0
-            TSItemDatabaseCnnRename.Enabled = (myDatabase.Source And geodinDBSource.SDE) <> 0
+            TSItemDatabaseCnnEdit.Enabled = (myDatabase.Source And geodinDBSource.USR) <> 0
+            TSItemDatabaseCnnRename.Enabled = (myDatabase.Source And geodinDBSource.USR) <> 0
 
             ' The update item follows the database's Enable flag in this state only.
             TSItemDatabaseUpdate.Enabled = myDatabase.Enable
 
-            TSItemDatabaseAppSelLoc.Enabled = (myDatabase.Source And geodinDBSource.SDE) <> geodinDBSource.SDE
+            TSItemDatabaseAppSelLoc.Enabled = (myDatabase.Source And geodinDBSource.USR) <> geodinDBSource.USR
 
         Else
             ' A database that is neither used nor open gets no open, close or connection edit

@@ -14,8 +14,6 @@ Imports ArcMapClassGeODin.TELVIRIX
 Imports ArcMapClassGeODin.GeODinXtn
 
 
-<ComClass("0dddcd61-3690-4517-a197-7511b3d61ac5", "0df51258-4820-4331-a356-8954d88d2640", "f7ae1526-c7af-4ad7-8778-9decd13d13a9"), _
- ProgId("ArcMapClassGeODin.GeODinDockableWindow")> _
 Partial Public Class GeODinDockableWindow
     Inherits System.Windows.Forms.UserControl
     Implements IDockableWindowDef            'IDockableWindowDef
@@ -35,20 +33,20 @@ Partial Public Class GeODinDockableWindow
             db = CType(TVwDatabases.SelectedNode.Tag, GeODinDatabase)
 
             Dim lErr As String
-            Dim lRet As DialogResult = Windows.Forms.DialogResult.None
+            Dim lRet As DialogResult = System.Windows.Forms.DialogResult.None
             Dim lHF As IntPtr = IntPtr.Zero
             ' The user is asked only when the database has COM queries with feature classes. On
             ' OK, the current foreground window is remembered and GeODin is brought to the front.
             ' Abort cancels the whole update. None, when nothing was asked, lets the update run.
             If db.ExistsComQryWithFClass Then
                 lRet = Common.IsComQueryUpdatable(db, gGeODin.getResCaption(sender))
-                If lRet = Windows.Forms.DialogResult.OK Then
+                If lRet = System.Windows.Forms.DialogResult.OK Then
                     lHF = GeODinClass.GetForegroundWindow
                     GeODinClass.GeODinToTop()
                 End If
             End If
 
-            If (lRet <> Windows.Forms.DialogResult.Abort) Then
+            If (lRet <> System.Windows.Forms.DialogResult.Abort) Then
                 TELVIRIX.telvirixCommon.SetMouseCursor(Nothing)
 
                 lErr = ""
@@ -298,19 +296,19 @@ Partial Public Class GeODinDockableWindow
             lPrj = CType(TVwDatabases.SelectedNode.Tag, GeODinProject)
 
             Dim lErr As String
-            Dim lRet As DialogResult = Windows.Forms.DialogResult.None
+            Dim lRet As DialogResult = System.Windows.Forms.DialogResult.None
             Dim lHF As IntPtr = IntPtr.Zero
             If lPrj.ExistsComQryWithFClass() Then
                 ' The updatable check is made against the project's database, but only queries
                 ' with this project's ID are updated below.
                 lRet = Common.IsComQueryUpdatable(lPrj.Database, gGeODin.getResCaption(sender))
-                If lRet = Windows.Forms.DialogResult.OK Then
+                If lRet = System.Windows.Forms.DialogResult.OK Then
                     lHF = GeODinClass.GetForegroundWindow
                     GeODinClass.GeODinToTop()
                 End If
             End If
 
-            If (lRet <> Windows.Forms.DialogResult.Abort) Then
+            If (lRet <> System.Windows.Forms.DialogResult.Abort) Then
                 TELVIRIX.telvirixCommon.SetMouseCursor(Nothing)
 
                 lErr = ""

@@ -3,11 +3,11 @@ Imports ESRI.ArcGIS.ADF
 Imports ESRI.ArcGIS.ADF.BaseClasses
 Imports ESRI.ArcGIS.ArcMapUI
 
-<Guid("e0a30dfe-eb45-4e95-8827-e03d73addea5"), ComClass(GeODinMnuHelp.ClassId, GeODinMnuHelp.InterfaceId, GeODinMnuHelp.EventsId)> _
-<ClassInterface(ClassInterfaceType.None)> _
+<ComClass(GeODinMnuHelp.ClassId, GeODinMnuHelp.InterfaceId, GeODinMnuHelp.EventsId)> _
 <ProgId("ArcMapClassGeODin.mnuXtnHelp")> _
 Partial Public NotInheritable Class GeODinMnuHelp
     Inherits BaseMenu
+    Private mGdExtension As GeODinExtension
 
 #Region "COM Registration Function(s)"
     <ComRegisterFunction(), ComVisible(False)> _
@@ -25,12 +25,12 @@ Partial Public NotInheritable Class GeODinMnuHelp
 #Region "ArcGIS Component Category Registrar generated code"
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
         Dim regKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
-        MxCommandBars.Register(regKey)
+        CATIDs.MxCommandBars.Register(regKey)
 
     End Sub
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
         Dim regKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
-        MxCommandBars.Unregister(regKey)
+        CATIDs.MxCommandBars.Unregister(regKey)
 
     End Sub
 

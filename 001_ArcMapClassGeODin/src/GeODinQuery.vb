@@ -937,7 +937,7 @@ Public Class GeODinQuery
     ''' is looked up; a given count is used as it is. Returns the DCL.ExcCode as an Integer.
     ''' </summary>
     Public Function Refresh(Optional aCount As Integer = -1) As Integer
-        Dim lResult As Drametix.GeODinXtn.DCL.ExcCode = Drametix.GeODinXtn.DCL.ExcCode.E0XATEST
+        Dim lResult As Drametix.GeODinXtn.DCL.ExcCode = Drametix.GeODinXtn.DCL.ExcCode.Failed
         Dim qState = State()
         Select Case _QryDesc
             Case EnumDesc.LocNode, EnumDesc.MesNode
@@ -957,16 +957,16 @@ Public Class GeODinQuery
                 Select Case aCount
                     Case 0
                         _State = _State And Not EnumState.AvailableAndUnique
-                        lResult = Drametix.GeODinXtn.DCL.ExcCode.DB_NotFound
+                        lResult = Drametix.GeODinXtn.DCL.ExcCode.Query_NotAvailable
                     Case 1
                         _State = _State Or EnumState.AvailableAndUnique
-                        lResult = Drametix.GeODinXtn.DCL.ExcCode.E0TEST
+                        lResult = Drametix.GeODinXtn.DCL.ExcCode.Zero
                     Case Else
                         ' Example: two project definitions with this name give Available without
                         ' Unique, so the node is not Executable.
                         _State = _State Or EnumState.Available
                         _State = _State And Not EnumState.Unique
-                        lResult = Drametix.GeODinXtn.DCL.ExcCode.DB_ManyRecords
+                        lResult = Drametix.GeODinXtn.DCL.ExcCode.Query_NotUnique
                 End Select
 
                 If Drametix.GeODinXtn.XtnBase.State.Contains(Drametix.GeODinXtn.DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected) Then
@@ -993,10 +993,10 @@ Public Class GeODinQuery
                 End If
                 If aCount = 0 Then
                     _State = _State And Not EnumState.AvailableAndUnique 'Query is not available
-                    lResult = Drametix.GeODinXtn.DCL.ExcCode.DB_NotFound
+                    lResult = Drametix.GeODinXtn.DCL.ExcCode.Query_NotAvailable
                 Else
                     _State = _State Or EnumState.AvailableAndUnique
-                    lResult = Drametix.GeODinXtn.DCL.ExcCode.E0TEST
+                    lResult = Drametix.GeODinXtn.DCL.ExcCode.Zero
                 End If
 
             Case Else
@@ -1017,10 +1017,10 @@ Public Class GeODinQuery
                 End If
                 If aCount = 0 Then
                     _State = _State And Not EnumState.AvailableAndUnique
-                    lResult = Drametix.GeODinXtn.DCL.ExcCode.DB_NotFound
+                    lResult = Drametix.GeODinXtn.DCL.ExcCode.Query_NotAvailable
                 Else
                     _State = _State Or EnumState.AvailableAndUnique
-                    lResult = Drametix.GeODinXtn.DCL.ExcCode.E0TEST
+                    lResult = Drametix.GeODinXtn.DCL.ExcCode.Zero
                 End If
         End Select
         ' The node is redrawn only on a change. Losing AvailableAndUnique also hides the feature
@@ -1125,19 +1125,19 @@ Public Class GeODinQuery
         Dim IsValid As Boolean = False
         Select Case System.Type.GetTypeCode(CType(aSqlType, System.Type))
             Case TypeCode.Object
-                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldName.FldTypeBlob) <> 0
+                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldType.FieldTypeBlob) <> 0
             Case TypeCode.SByte, TypeCode.Byte, TypeCode.Int16, TypeCode.UInt16,
                  TypeCode.Int32, TypeCode.UInt32, TypeCode.Int64, TypeCode.UInt64
-                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldName.FldTypeInteger) <> 0
+                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldType.FieldTypeInteger) <> 0
             Case TypeCode.Single, TypeCode.Double
-                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldName.FldTypeDouble) <> 0
+                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldType.FieldTypeDouble) <> 0
             Case TypeCode.Decimal
-                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldName.FldTypeDouble) <> 0 OrElse
-                          (aFieldDesc And GeODinDatabase.EnumFieldName.FldTypeInteger) <> 0
+                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldType.FieldTypeDouble) <> 0 OrElse
+                          (aFieldDesc And GeODinDatabase.EnumFieldType.FieldTypeInteger) <> 0
             Case TypeCode.DateTime
-                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldName.FldTypeDate) <> 0
+                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldType.FieldTypeDate) <> 0
             Case TypeCode.Char, TypeCode.String
-                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldName.FldTypeString) <> 0
+                IsValid = (aFieldDesc And GeODinDatabase.EnumFieldType.FieldTypeString) <> 0
             Case TypeCode.Empty
         End Select
         Return IsValid
@@ -1171,13 +1171,13 @@ Public Class GeODinQuery
         If RowCount > 0 Then
             Result = DialogResult.OK
         ElseIf RowCount = 0 Then
-            Result = MessageBox.Show(gGeODin.GetResTerm("qryRowCountChecker_Err010"), gGeODin.GetResTitle("qryDlgTitle_SqlError", ""),
+            Result = System.Windows.Forms.MessageBox.Show(gGeODin.GetResTerm("qryRowCountChecker_Err010"), gGeODin.GetResTitle("qryDlgTitle_SqlError", ""),
                                      MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Exclamation)
         Else
             gGeODin.Log.Message = String.Format(gGeODin.GetResTerm("dlgMsg_Com_CriticalError"), vbCrLf, System.Reflection.MethodBase.GetCurrentMethod.Name)
             gGeODin.Log.Message = String.Format(gGeODin.GetResTerm("dlgMsg_Qry_CriticalError"), vbCrLf, gGeODin.Log.Message, _QryDesc.ToString, Name)
             gGeODin.Log.Critical(gGeODin.Log.Message)
-            MessageBox.Show(gGeODin.Log.Message, gGeODin.GetResTitle("qryDlgTitle_SqlError", ""), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            System.Windows.Forms.MessageBox.Show(gGeODin.Log.Message, gGeODin.GetResTitle("qryDlgTitle_SqlError", ""), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Result = DialogResult.Cancel
         End If
         Return Result
@@ -1267,7 +1267,7 @@ Public Class GeODinQuery
             Next
         Catch ex As Exception
             ' Any other error is recorded as E0XATEST through except() and is not rethrown.
-            lErrCode = CInt(Drametix.GeODinXtn.DCL.ExcCode.E0XATEST)
+            lErrCode = CInt(Drametix.GeODinXtn.DCL.ExcCode.Failed)
         Finally
             Call Me.except(lErrCode)
         End Try
@@ -1622,7 +1622,7 @@ Public Class GeODinQuery
         Log.Debug(System.Reflection.MethodBase.GetCurrentMethod.Name & "()...")
 
         'Test FClass is Hidden
-        If Not IsComBased AndAlso Me.State(Nothing) AndAlso
+        If Not IsComBased AndAlso Me.State(0) AndAlso
            If(Me.State(EnumState.Enable), Not Me.State(EnumState.Supported), Me.State(EnumState.Supported)) Then
             Exit Sub 'FClass is Executable, ComQuery OK 
         End If
@@ -2009,7 +2009,7 @@ Public Class GeODinQuery
                 _State = _State Or EnumState.GeoJSON
                 _State = _State Or EnumState.Updatable
 
-                Dim icolln As Drametix.GeODinXtn.Data.IRowCollection = New ArcMapClassGeODin.Data.GeoJSONXRowCollection(_GeoJSON, Drametix.GeODinXtn.Data.GeoJSONGeometryType.[Multi])
+                Dim icolln As Drametix.GeODinXtn.Data.IRowCollection = New ArcMapClassGeODin.Data.GeoJSONXRowCollection(_GeoJSON, Drametix.GeODinXtn.Data.GeoJSONGeometryType.Point)
 
                 Call FClassAlter(icolln)
                 Call FClassInsert(icolln, aOptionFClassAlter)
@@ -2066,7 +2066,7 @@ Public Class GeODinQuery
                     Lyr.FeatureLayer.FeatureClass = _aoFClass
                     Lyr.Layer.SpatialReference = Me.SpatialReference
                     If cMap Is Nothing OrElse cMap Is Lyr.Map Then
-                        TELVIRIX.telvirixCommon.CheckGeoTransformation(Lyr.Map, Lyr.Layer)
+                        TELVIRIX.ArcGIS.CheckGeoTransformation(Lyr.Map, Lyr.Layer)
                         cMap = Lyr.Map
                     End If
 
@@ -2177,7 +2177,7 @@ Public Class GeODinQuery
             If TypeOf SpatialReference Is IUnknownCoordinateSystem Then
                 MsgBox("UnknownCoordinateSystem", MsgBoxStyle.Information, gGeODin.GetResTitle("", "Add FeatureLayer"))
             Else
-                TELVIRIX.telvirixCommon.CheckGeoTransformation(Map, pLayer)
+                TELVIRIX.ArcGIS.CheckGeoTransformation(Map, pLayer)
             End If
 
             Map.AddLayer(pLayer)
@@ -2356,25 +2356,25 @@ Public Class GeODinQuery
 
 #Region "IGeODinTreeNode, DLL-Calls from GeOdinDlls, Property Settings"
 
-    Public ReadOnly Property PrjID As String
+    Public ReadOnly Property PrjID As String Implements IGeODinTreeNode.PrjID
         Get
             Return _PrjID
         End Get
     End Property
 
-    Public ReadOnly Property Label As String
+    Public ReadOnly Property Label As String Implements IGeODinTreeNode.Label, IGeODinTreeNode.LabelOrder
         Get
             Return Name
         End Get
     End Property
 
-    Public ReadOnly Property Database As GeODinDatabase
+    Public ReadOnly Property Database As GeODinDatabase Implements IGeODinTreeNode.Database
         Get
             Return _Database
         End Get
     End Property
 
-    Public ReadOnly Property QrySubTrees As IList(Of EnumDesc)
+    Public ReadOnly Property QrySubTrees As IList(Of EnumDesc) Implements IGeODinTreeNode.QrySubTrees
         Get
             Return Nothing
         End Get

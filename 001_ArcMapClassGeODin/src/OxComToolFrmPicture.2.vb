@@ -15,7 +15,7 @@ Public Class OxComToolFrmPicture
   ''' </summary>
   Private Shared sOxFrmComToolPicture As OxComToolFrmPicture
   Private Shared mApplication As ESRI.ArcGIS.Framework.IApplication
-  Private Shared mObjList As System.Collections.Generic.List(Of ComKeyValue)
+  Private Shared mObjList As ArrayList
   Private Shared mOldIndex As Integer
   Private Shared mImgTool As GeODinObject.ComToolShowImage
   ''' <summary>
@@ -102,7 +102,7 @@ Public Class OxComToolFrmPicture
   ''' Fills the list from the layer, then makes the panel visible, reopening it if it was closed.
   ''' </summary>
   Public Shared Sub ShowPicture(ByRef aFLayer As IFeatureLayer, ByRef aImgTool As GeODinObject.ComToolShowImage)
-    Dim lDockableWindow As ESRI.ArcGIS.Framework.IDockableWindow = OxComToolFrmPicture.GetDockableWindow(TELVIRIX.ArcGisModul.GetApplication())
+    Dim lDockableWindow As ESRI.ArcGIS.Framework.IDockableWindow = OxComToolFrmPicture.GetDockableWindow(XtnClass.Application())
 
     With sOxFrmComToolPicture
       .Initialize(aFLayer, aImgTool)
@@ -143,7 +143,7 @@ Public Class OxComToolFrmPicture
     mOldIndex = -1
     lstBox.DataSource = mObjList
     lstBox.DisplayMember = "Val"
-    ' The Key of each ComKeyValue becomes SelectedValue, the id passed to GetDrawingImage; Val is
+    ' The Key of each ObjRecord becomes SelectedValue, the id passed to GetDrawingImage; Val is
     ' what the list shows.
     lstBox.ValueMember = "Key"
     AddHandler lstBox.SelectedIndexChanged, AddressOf lstBox_SelectedIndexChanged

@@ -12,8 +12,7 @@ Imports Drametix
 Imports Drametix.GeODinXtn
 Imports ArcMapClassGeODin.UI
 
-<ClassInterface(ClassInterfaceType.None), Guid("79ae2451-4f77-441e-b477-0be03592aff6"),
- ComClass(cmdBaseIdentify.ClassId, cmdBaseIdentify.InterfaceId, cmdBaseIdentify.EventsId),
+<ComClass(cmdBaseIdentify.ClassId, cmdBaseIdentify.InterfaceId, cmdBaseIdentify.EventsId),
  ProgId("ArcMapClassGeODin.cmdBaseIdentify")>
 Partial Public NotInheritable Class cmdBaseIdentify
   Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
@@ -29,6 +28,7 @@ Partial Public NotInheritable Class cmdBaseIdentify
 
   Private Const DockableWindowGuid As String = "{5e0d1658-c7f0-4290-b789-1b9f8e7f818e}"
   Private m_DockWindow As IDockableWindow
+  Private ActiveMap As IMap
 
 
 #Region "ArcGetCategorySubKey"
@@ -114,7 +114,7 @@ Partial Public NotInheritable Class cmdBaseIdentify
       If mCboTools Is Nothing Then Return False
       If mCboTools.ToolsEnabled = False Then Return False
 
-      Dim aComTool As GeODinXtn.GeODinObject.ComToolBase = mCboTools.SelectedTool
+      Dim aComTool As GeODinObject.ComToolBase = mCboTools.SelectedTool
       ' The selected tool needs the JumpHotlink flag bit and a GloExclamation of zero or less.
       Return aComTool IsNot Nothing AndAlso
              (aComTool.Type And enumComToolType.JumpHotlink) <> 0 AndAlso
@@ -175,6 +175,33 @@ Partial Public NotInheritable Class cmdBaseIdentify
     If m_application.CurrentTool IsNot Nothing AndAlso m_application.CurrentTool.Name = Me.Name Then
       m_application.CurrentTool = Nothing
     End If
+  End Sub
+
+  ''' <summary>
+  ''' Joins the tool to the focus map's layer events and to the identify window; Shutdown
+  ''' undoes this.
+  ''' </summary>
+  Private Sub Startup()
+    SetupDockableWindow()
+    ActiveMap = CType(m_application.Document, IMxDocument).FocusMap
+    Dim aEvents As IActiveViewEvents_Event = ActiveMap
+    AddHandler aEvents.ItemAdded, AddressOf OnItemAdded
+    AddHandler aEvents.ItemDeleted, AddressOf OnItemDeleted
+    AddHandler aEvents.ItemReordered, AddressOf OnItemReordered
+    AddHandler aEvents.ContentsChanged, AddressOf OnContentsChanged
+    DockableWindow_Enable()
+    RefreshXtnLayers()
+  End Sub
+
+  Private Sub Shutdown()
+    If ActiveMap Is Nothing Then Exit Sub
+    Dim aEvents As IActiveViewEvents_Event = ActiveMap
+    RemoveHandler aEvents.ItemAdded, AddressOf OnItemAdded
+    RemoveHandler aEvents.ItemDeleted, AddressOf OnItemDeleted
+    RemoveHandler aEvents.ItemReordered, AddressOf OnItemReordered
+    RemoveHandler aEvents.ContentsChanged, AddressOf OnContentsChanged
+    DockableWindow_Disable()
+    ActiveMap = Nothing
   End Sub
 
   Friend ReadOnly Property XtnID As String

@@ -15,7 +15,7 @@ Imports ESRI.ArcGIS.Geometry
 ''' ICommand interface. For Toolbar command items and buttons to work in ArcGIS, the Command
 ''' must be a Toolbar command item and implement the ICommand interface.
 ''' </summary>
-<Guid("654d0ada-64a8-4149-a269-7a3197518592"), ClassInterface(ClassInterfaceType.None), ComClass(cmdQryExtentUpdate.ClassId, cmdQryExtentUpdate.InterfaceId, cmdQryExtentUpdate.EventsId), ProgId("ArcMapClassGeODin.cmdQryExtentUpdate")>
+<ComClass(cmdQryExtentUpdate.ClassId, cmdQryExtentUpdate.InterfaceId, cmdQryExtentUpdate.EventsId), ProgId("ArcMapClassGeODin.cmdQryExtentUpdate")>
 Partial Public NotInheritable Class cmdQryExtentUpdate
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 
@@ -55,6 +55,7 @@ Partial Public NotInheritable Class cmdQryExtentUpdate
     Public Const InterfaceId As String = "d276e911-8209-43b8-9719-c5316fe5ef3b"
     Public Const EventsId As String = "51e57b26-28c9-43e1-b1c1-ed2b0dfde93f"
     Private m_application As ESRI.ArcGIS.Framework.IApplication
+    Private m_extension As GeODinExtension
     Public Sub New()
         ' The extension must be fetched before any text is set, because caption, message and
         ' tooltip are resource terms read through it.

@@ -24,8 +24,6 @@ Imports ActiveQueryBuilder.View.DatabaseSchemaView
 ''' Context-menu command that saves the selected point query layer as a .lyr file, starting in the
 ''' configured layer folder. It is enabled only in ArcMap, with that folder set and a layer found.
 ''' </summary>
-<Guid("43cd8669-5ea6-4f3f-ae12-004650aed296")>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass(cmdXtnLayer_LyrFile_Conf.ClassId, cmdXtnLayer_LyrFile_Conf.InterfaceId, cmdXtnLayer_LyrFile_Conf.EventsId)>
 <ProgId("ArcMapClassGeODin.cmdXtnLayer_LyrFile_Conf")>
 Public NotInheritable Class cmdXtnLayer_LyrFile_Conf : Inherits BaseCommand : Implements IMenuItem
@@ -37,6 +35,8 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_Conf : Inherits BaseCommand : Im
 
     Private m_application As IApplication
     Private m_Dir As String
+    Private m_Xtn As GeODinExtension
+    Private m_Lyr As ESRI.ArcGIS.Carto.ILayer2
     ''' <summary>
     ''' The type name prefixes resource keys such as cmdXtnLayer_LyrFile_Conf_Caption and all log
     ''' headers, so renaming the class changes those keys.
@@ -202,7 +202,7 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_Conf : Inherits BaseCommand : Im
         OnPopup(pParentMenu)
     End Sub
 
-    Private Sub _cmdXtnLayer_LyrFile_Conf_OnPopup(pParentMenu As ICommandBar) Implements _cmdXtnLayer_LyrFile_Conf.OnPopup
+    Private Sub _cmdXtnLayer_LyrFile_Conf_OnPopup(pParentMenu As ICommandBar)
         OnPopup(pParentMenu)
     End Sub
 
@@ -213,7 +213,7 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_Conf : Inherits BaseCommand : Im
         OnClose()
     End Sub
 
-    Private Sub _cmdXtnLayer_LyrFile_Conf_OnClose() Implements _cmdXtnLayer_LyrFile_Conf.OnClose
+    Private Sub _cmdXtnLayer_LyrFile_Conf_OnClose()
         OnClose()
     End Sub
 

@@ -24,8 +24,6 @@ Imports ActiveQueryBuilder.View.DatabaseSchemaView
 ''' Context-menu command that saves the selected point query layer as a .lyr file, starting in the
 ''' user layer folder. It is enabled only in ArcMap and only while the last popup found a layer.
 ''' </summary>
-<Guid("db8ab10c-176a-48e5-bf17-61b0320bd7e0")>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass(cmdXtnLayer_LyrFile_User.ClassId, cmdXtnLayer_LyrFile_User.InterfaceId, cmdXtnLayer_LyrFile_User.EventsId)>
 <ProgId("ArcMapClassGeODin.cmdXtnLayer_LyrFile_User")>
 Public NotInheritable Class cmdXtnLayer_LyrFile_User : Inherits BaseCommand : Implements IMenuItem
@@ -37,6 +35,8 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_User : Inherits BaseCommand : Im
 
     Private m_application As IApplication
     Private m_Dir As String
+    Private m_Xtn As GeODinExtension
+    Private m_Lyr As ESRI.ArcGIS.Carto.ILayer2
 
     ''' <summary>
     ''' The type name prefixes resource keys such as cmdXtnLayer_LyrFile_User_Caption and all log
@@ -201,7 +201,7 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_User : Inherits BaseCommand : Im
         OnPopup(pParentMenu)
     End Sub
 
-    Private Sub _cmdXtnLayer_LyrFile_User_OnPopup(pParentMenu As ICommandBar) Implements _cmdXtnLayer_LyrFile_User.OnPopup
+    Private Sub _cmdXtnLayer_LyrFile_User_OnPopup(pParentMenu As ICommandBar)
         OnPopup(pParentMenu)
     End Sub
 
@@ -212,7 +212,7 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_User : Inherits BaseCommand : Im
         OnClose()
     End Sub
 
-    Private Sub _cmdXtnLayer_LyrFile_User_OnClose() Implements _cmdXtnLayer_LyrFile_User.OnClose
+    Private Sub _cmdXtnLayer_LyrFile_User_OnClose()
         OnClose()
     End Sub
 

@@ -6,7 +6,7 @@ Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.ADF.CATIDs
 
-Imports GeODinObject
+Imports ArcMapClassGeODin.GeODinObject
 
 <ComClass("5e0d1658-c7f0-4290-b789-1b9f8e7f818e", "ed5dc88a-2203-49cd-b596-0a2d858f0e4d", "312ce082-7435-4062-adf2-4744351811bd"), ProgId("ArcMapClassGeODin.ctrBaseIdentify31")> _
 Partial Public Class ctrBaseIdentify31
@@ -162,7 +162,7 @@ Partial Public Class ctrBaseIdentify31
     ''' filtered options never include the fixed entries, because those have no layer. With no
     ''' selection the list is empty.
     ''' </summary>
-    Public Function IdentifyFrom() As System.Collections.Generic.List(Of ILayer2)
+    Public Function IdentifyFrom() As System.Collections.Generic.List(Of ILayer2) Implements IBaseIdentifyUI.IdentifyFrom
         Dim pClayers As New List(Of clsCboLayer)
         Dim pLayers As New List(Of ILayer2)
 
@@ -188,7 +188,7 @@ Partial Public Class ctrBaseIdentify31
         IdentifyFrom = pLayers
     End Function
 
-    Public Sub UpdateIDLayers(ByRef XLayers As System.Collections.Generic.List(Of ILayer2))
+    Public Sub UpdateIDLayers(ByRef XLayers As System.Collections.Generic.List(Of ILayer2)) Implements IBaseIdentifyUI.UpdateIDLayers
         cboIdentifyFrom_Refresh(XLayers)
     End Sub
 
