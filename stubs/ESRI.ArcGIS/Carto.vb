@@ -57,10 +57,16 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Delegate Sub IActiveViewEvents_ViewRefreshedEventHandler(view As IActiveView, phase As esriViewDrawPhase, data As Object, envelope As IEnvelope)
     Public Delegate Sub IActiveViewEvents_ItemAddedEventHandler(Item As Object)
+    Public Delegate Sub IActiveViewEvents_ItemDeletedEventHandler(Item As Object)
+    Public Delegate Sub IActiveViewEvents_ItemReorderedEventHandler(Item As Object, toIndex As Integer)
+    Public Delegate Sub IActiveViewEvents_ContentsChangedEventHandler()
 
     Public Interface IActiveViewEvents_Event
         Event ViewRefreshed As IActiveViewEvents_ViewRefreshedEventHandler
         Event ItemAdded As IActiveViewEvents_ItemAddedEventHandler
+        Event ItemDeleted As IActiveViewEvents_ItemDeletedEventHandler
+        Event ItemReordered As IActiveViewEvents_ItemReorderedEventHandler
+        Event ContentsChanged As IActiveViewEvents_ContentsChangedEventHandler
     End Interface
 
     Public Interface IMap

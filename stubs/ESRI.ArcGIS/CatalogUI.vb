@@ -16,6 +16,7 @@ Namespace ESRI.ArcGIS.CatalogUI
         ReadOnly Property InternalCatalog As IGxCatalog
         ReadOnly Property FinalLocation As IGxObject
         Property Name As String
+        Property StartingLocation As Object
         Function DoModalOpen(parentWindow As Integer, ByRef Selection As IEnumGxObject) As Boolean
         Function DoModalSave(parentWindow As Integer) As Boolean
     End Interface
@@ -35,6 +36,7 @@ Namespace ESRI.ArcGIS.CatalogUI
         Public Property RememberLocation As Boolean Implements IGxDialog.RememberLocation
         Public Property Title As String = "" Implements IGxDialog.Title
         Public Property Name As String = "" Implements IGxDialog.Name
+        Public Property StartingLocation As Object Implements IGxDialog.StartingLocation
 
         Public Property ObjectFilter As IGxObjectFilter Implements IGxDialog.ObjectFilter
             Get
@@ -65,6 +67,11 @@ Namespace ESRI.ArcGIS.CatalogUI
         Public Sub RemoveAllFilters() Implements IGxObjectFilterCollection.RemoveAllFilters
             m_filters.Clear()
         End Sub
+
+        Private Function StartLocation() As String
+            If StartingLocation IsNot Nothing Then Return CStr(StartingLocation)
+            Return If(RememberLocation, s_lastLocation, Nothing)
+        End Function
 
         Private Function CanChoose(item As IGxObject) As Boolean
             If m_filters.Count = 0 Then Return True
@@ -101,7 +108,7 @@ Namespace ESRI.ArcGIS.CatalogUI
                 If ChoosesFolders() Then
                     Using dialog As New FolderBrowserDialog()
                         dialog.Description = Title
-                        If RememberLocation AndAlso s_lastLocation IsNot Nothing Then dialog.SelectedPath = s_lastLocation
+                        dialog.SelectedPath = StartLocation()
                         If dialog.ShowDialog() <> DialogResult.OK Then Return False
                         items.Add(New GxFolder(dialog.SelectedPath))
                         s_lastLocation = IO.Path.GetDirectoryName(dialog.SelectedPath)
@@ -111,7 +118,7 @@ Namespace ESRI.ArcGIS.CatalogUI
                         dialog.Title = Title
                         dialog.Multiselect = AllowMultiSelect
                         dialog.Filter = FileDialogFilter()
-                        If RememberLocation AndAlso s_lastLocation IsNot Nothing Then dialog.InitialDirectory = s_lastLocation
+                        dialog.InitialDirectory = StartLocation()
                         If dialog.ShowDialog() <> DialogResult.OK Then Return False
                         For Each path As String In dialog.FileNames
                             Dim file As GxFile = If(path.EndsWith(".lyr", StringComparison.OrdinalIgnoreCase), New GxLayer(), New GxFile())
@@ -136,7 +143,7 @@ Namespace ESRI.ArcGIS.CatalogUI
                 dialog.FileName = Name
                 dialog.Filter = FileDialogFilter()
                 dialog.OverwritePrompt = False
-                If RememberLocation AndAlso s_lastLocation IsNot Nothing Then dialog.InitialDirectory = s_lastLocation
+                dialog.InitialDirectory = StartLocation()
                 If dialog.ShowDialog() <> DialogResult.OK Then Return False
                 Dim folder As String = IO.Path.GetDirectoryName(dialog.FileName)
                 m_finalLocation = New GxFolder(folder)

@@ -178,6 +178,10 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
     End Class
 
+    Public Class UnknownCoordinateSystemClass
+        Inherits UnknownCoordinateSystem
+    End Class
+
     Public Class UnknownCoordinateSystem
         Inherits SpatialReference
         Implements IUnknownCoordinateSystem
