@@ -56,6 +56,7 @@ Namespace ESRI.ArcGIS.Framework
         Property Group As Boolean
         ReadOnly Property Parent As ICommandBar
         Sub Delete()
+        Sub Execute()
     End Interface
 
     ''' <summary>A command that is shown on a context menu learns when the menu opens and closes.</summary>
