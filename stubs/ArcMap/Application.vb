@@ -122,7 +122,7 @@ Public Class HostApplication
     End Function
 
     Public Sub NewDocument(selectTemplate As Boolean, Optional templatePath As Object = Nothing) Implements IApplication.NewDocument
-        Doc.Close()
+        If IsInitialized Then Doc.Close()
         Doc.Reset("")
         Doc.RaiseNew()
     End Sub
@@ -136,7 +136,7 @@ Public Class HostApplication
                 path = dialog.FileName
             End Using
         End If
-        Doc.Close()
+        If IsInitialized Then Doc.Close()
         Doc.Reset(path)
         Doc.Load(path)
         Doc.RaiseOpen()

@@ -5,6 +5,7 @@ Imports System.Drawing
 Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
+Imports ESRI.ArcGIS.ADF.BaseClasses
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Framework
@@ -41,6 +42,7 @@ Public NotInheritable Class ArcMapHost
         HostApplication.Extensions.Clear()
         HostApplication.DockWindows.Clear()
         HostApplication.Tool = Nothing
+        HostApplication.IsInitialized = False
         HostApplication.Window = New MainForm()
         HostApplication.ExtensionAssembly = Assembly.LoadFrom(dllPath)
         For Each t As Type In HostApplication.LoadableTypes(HostApplication.ExtensionAssembly)
@@ -52,8 +54,8 @@ Public NotInheritable Class ArcMapHost
             If TypeOf extension Is IExtensionConfig Then CType(extension, IExtensionConfig).State = esriExtensionState.esriESEnabled
         Next
         HostApplication.Window.BuildBars()
-        HostApplication.IsInitialized = True
         If String.IsNullOrEmpty(document) Then HostApplication.Current.NewDocument(False) Else HostApplication.Current.OpenDocument(document)
+        HostApplication.IsInitialized = True
         If showWindow Then HostApplication.Window.Show()
         Return HostApplication.Current
     End Function
@@ -138,8 +140,8 @@ Public Class MainForm
     Friend ReadOnly Status As New ToolStripStatusLabel()
     Private ReadOnly m_menu As New MenuStrip()
     Private ReadOnly m_dock As New TabControl With {.Dock = DockStyle.Fill}
-    Private ReadOnly m_split As New SplitContainer With {.Dock = DockStyle.Fill, .SplitterDistance = 200}
-    Private ReadOnly m_viewSplit As New SplitContainer With {.Dock = DockStyle.Fill, .Panel2Collapsed = True}
+    Private ReadOnly m_split As New SplitContainer With {.Dock = DockStyle.Fill, .FixedPanel = FixedPanel.Panel1}
+    Private ReadOnly m_viewSplit As New SplitContainer With {.Dock = DockStyle.Fill, .Panel2Collapsed = True, .FixedPanel = FixedPanel.Panel2}
     Private ReadOnly m_pages As New Dictionary(Of HostDockableWindow, TabPage)
     Private ReadOnly m_roots As New List(Of HostCommandItem)
     Private ReadOnly m_buttons As New List(Of ToolStripItem)
@@ -155,6 +157,7 @@ Public Class MainForm
         m_split.Panel1.Controls.Add(Toc)
         m_split.Panel2.Controls.Add(m_viewSplit)
         Controls.Add(m_split)
+        m_split.SplitterDistance = 220
         Dim statusBar As New StatusStrip()
         statusBar.Items.Add(Status)
         Controls.Add(statusBar)
@@ -295,16 +298,24 @@ Public Class MainForm
         End Try
     End Sub
 
-    ''' <summary>The FaceID picture when one is set, else the command's bitmap (read once).</summary>
+    ''' <summary>The FaceID picture when one is set, else the command's bitmap (read once). A
+    ''' base command's bitmap is taken from its m_bitmap: under 64-bit Mono the Integer handle of
+    ''' ICommand.Bitmap cannot carry the GDI+ pointer.</summary>
     Private Shared Function FaceOf(item As HostCommandItem, cmd As ICommand) As Image
         If item.FaceID IsNot Nothing AndAlso item.FaceID IsNot item.FaceSource Then
             item.FaceSource = item.FaceID
             item.Face = CType(item.FaceID, stdole.StdPicture).Bitmap
         ElseIf item.FaceSource Is Nothing Then
             item.FaceSource = cmd
-            If cmd.Bitmap <> 0 Then item.Face = Image.FromHbitmap(New IntPtr(cmd.Bitmap))
+            item.Face = CType(BaseField(cmd, GetType(BaseCommand), "m_bitmap"), Image)
         End If
         Return item.Face
+    End Function
+
+    ''' <summary>A protected field of an ADF base class; Nothing for other commands.</summary>
+    Private Shared Function BaseField(cmd As Object, baseClass As Type, name As String) As Object
+        If Not baseClass.IsInstanceOfType(cmd) Then Return Nothing
+        Return baseClass.GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(cmd)
     End Function
 
     ''' <summary>Runs a command; a tool becomes the current tool and its cursor shows on the map.</summary>
@@ -312,8 +323,7 @@ Public Class MainForm
         Try
             item.Execute()
             If TypeOf item.Command Is ITool AndAlso item Is HostApplication.Tool Then
-                Dim handle As Integer = CType(item.Command, ITool).Cursor
-                MapView.Cursor = If(handle = 0, Cursors.Cross, New Cursor(New IntPtr(handle)))
+                MapView.Cursor = If(CType(BaseField(item.Command, GetType(BaseTool), "m_cursor"), Cursor), Cursors.Cross)
             End If
         Catch ex As Exception
             MessageBox.Show(Me, ex.ToString(), item.Caption)

@@ -102,11 +102,16 @@ Public Class HostMap
 
 #Region "View"
 
-    ''' <summary>Shows all layers' features.</summary>
+    ''' <summary>Shows all feature layers' features.</summary>
     Public Sub ZoomToFull()
         Dim full As New Envelope()
-        For Each layer As ILayer In LayerList
-            If TypeOf layer Is IGeoDataset Then full.Union(CType(layer, IGeoDataset).Extent)
+        For Each fl As IFeatureLayer In LayerList.FindAll(Function(l) TypeOf l Is IFeatureLayer AndAlso CType(l, IFeatureLayer).FeatureClass IsNot Nothing)
+            Dim cursor As IFeatureCursor = fl.FeatureClass.Search(Nothing, False)
+            Dim f As IFeature = cursor.NextFeature()
+            While f IsNot Nothing
+                If f.Shape IsNot Nothing AndAlso Not f.Shape.IsEmpty Then full.Union(f.Shape.Envelope)
+                f = cursor.NextFeature()
+            End While
         Next
         If full.IsEmpty Then Return
         Dim margin As Double = Math.Max(Math.Max(full.Width, full.Height) * 0.05, 1)
