@@ -27,23 +27,25 @@ Public Class HostApplication
     Friend Shared Tool As ICommandItem
     Friend Shared IsInitialized As Boolean
     Private Shared ReadOnly s_selection As New HostSelectionEnvironment()
-    Private Shared ReadOnly s_types As New Dictionary(Of String, Type)(StringComparer.OrdinalIgnoreCase)
+    Friend Shared ReadOnly Types As New Dictionary(Of String, Type)(StringComparer.OrdinalIgnoreCase)
 
     ''' <summary>The GUID of ArcMap's own table of contents window.</summary>
     Friend Shared ReadOnly TocWindowID As New Guid("368131A0-F15F-11D3-A67E-0008C7DF97B9")
 
-    ''' <summary>The class of a loaded assembly whose ProgId or class GUID is id ("{guid}" or a
-    ''' ProgID), as ArcMap finds registered components; Nothing when there is none.</summary>
+    ''' <summary>The class of a loaded assembly (not of the framework) whose ProgId or class GUID
+    ''' is id ("{guid}" or a ProgID), as ArcMap finds registered components; Nothing when there
+    ''' is none.</summary>
     Public Shared Function FindClass(id As String) As Type
         Dim key As String = If(IsGuid(id), New Guid(id).ToString("B"), id)
         Dim found As Type = Nothing
-        If s_types.TryGetValue(key, found) Then Return found
+        If Types.TryGetValue(key, found) Then Return found
         For Each asm As Assembly In AppDomain.CurrentDomain.GetAssemblies()
+            If asm.GlobalAssemblyCache Then Continue For
             For Each t As Type In LoadableTypes(asm)
                 If String.Equals(ProgIdOf(t), key, StringComparison.OrdinalIgnoreCase) OrElse ClassIdOf(t) = key Then found = t
             Next
         Next
-        If found IsNot Nothing Then s_types(key) = found
+        Types(key) = found
         Return found
     End Function
 
@@ -105,8 +107,8 @@ Public Class HostApplication
     End Property
 
     Public Function FindExtensionByCLSID(extensionCLSID As UID) As IExtension Implements IApplication.FindExtensionByCLSID
-        Dim id As String = IdOf(extensionCLSID)
-        Return CType(Extensions.Find(Function(x) ClassIdOf(x.GetType()) = New Guid(id).ToString("B") OrElse String.Equals(ProgIdOf(x.GetType()), id, StringComparison.OrdinalIgnoreCase)), IExtension)
+        Dim t As Type = FindClass(IdOf(extensionCLSID))
+        Return CType(Extensions.Find(Function(x) x.GetType() Is t), IExtension)
     End Function
 
     Public Function IsDialogVisible(dialogID As Integer) As Boolean Implements IApplication.IsDialogVisible

@@ -45,6 +45,7 @@ Public NotInheritable Class ArcMapHost
         HostApplication.IsInitialized = False
         HostApplication.Window = New MainForm()
         HostApplication.ExtensionAssembly = Assembly.LoadFrom(dllPath)
+        HostApplication.Types.Clear()
         For Each t As Type In HostApplication.LoadableTypes(HostApplication.ExtensionAssembly)
             If Not t.IsClass OrElse t.IsAbstract OrElse Not GetType(IExtension).IsAssignableFrom(t) Then Continue For
             Dim extension As Object = Activator.CreateInstance(t)
