@@ -766,7 +766,7 @@ Partial Public Class GeODinExtension
     End Property
 
     Friend Shared Function GetApplication() As ESRI.ArcGIS.Framework.IApplication
-        Return CType(Activator.CreateInstance(System.Type.GetTypeFromProgID("esriFramework.AppRef")), ESRI.ArcGIS.Framework.IApplication)
+        Return CType(CreateObject("esriFramework.AppRef"), ESRI.ArcGIS.Framework.IApplication)
     End Function
 
     Private Sub CleanTempPath()

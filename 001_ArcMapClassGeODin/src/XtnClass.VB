@@ -43,7 +43,7 @@ Public Class XtnClass
     End Sub
     Public Shared Function Application() As ESRI.ArcGIS.Framework.IApplication
         If s_Application Is Nothing Then
-            s_Application = CType(Activator.CreateInstance(Type.GetTypeFromProgID("esriFramework.AppRef")), ESRI.ArcGIS.Framework.IApplication)
+            s_Application = CType(CreateObject("esriFramework.AppRef"), ESRI.ArcGIS.Framework.IApplication)
         End If
         Return s_Application
     End Function

@@ -21,6 +21,9 @@ Public Class HostMap
 
     Public Event ViewRefreshed As IActiveViewEvents_ViewRefreshedEventHandler Implements IActiveViewEvents_Event.ViewRefreshed
     Public Event ItemAdded As IActiveViewEvents_ItemAddedEventHandler Implements IActiveViewEvents_Event.ItemAdded
+    Public Event ItemDeleted As IActiveViewEvents_ItemDeletedEventHandler Implements IActiveViewEvents_Event.ItemDeleted
+    Public Event ItemReordered As IActiveViewEvents_ItemReorderedEventHandler Implements IActiveViewEvents_Event.ItemReordered
+    Public Event ContentsChanged As IActiveViewEvents_ContentsChangedEventHandler Implements IActiveViewEvents_Event.ContentsChanged
 
     Public Sub New()
         m_extent.PutCoords(0, 0, 1000, 1000)
@@ -57,6 +60,7 @@ Public Class HostMap
 
     Public Sub DeleteLayer(Layer As ILayer) Implements IMap.DeleteLayer
         LayerList.Remove(Layer)
+        RaiseEvent ItemDeleted(Layer)
         Refresh()
     End Sub
 

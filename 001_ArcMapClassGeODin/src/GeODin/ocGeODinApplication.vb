@@ -31,7 +31,7 @@ Public Class ocGeODinApplication
         Dim result As String = String.Empty
         If Not String.IsNullOrEmpty(classID) Then
             Const rootKey As RegistryHive = RegistryHive.ClassesRoot
-            Dim regKey As String = "\CLSID\" & classID & "\LocalServer32\"
+            Dim regKey As String = "CLSID\" & classID & "\LocalServer32\"
 
             Dim val32 As String = ocGeODinApplication.GetDefaultRegistryValue(rootKey, regKey, RegistryView.Registry32)
             Dim val64 As String = ocGeODinApplication.GetDefaultRegistryValue(rootKey, regKey, RegistryView.Registry64)
@@ -706,7 +706,7 @@ Public Class ocGeODinApplication
 
     Friend Shared Function getProgType() As Type
         If ProgType Is Nothing Then
-            ProgType = Type.GetTypeFromProgID(getProgID())
+            ProgType = CreateObject(getProgID()).GetType()
         End If
         Return ProgType
     End Function
