@@ -16,10 +16,10 @@ Public NotInheritable Class ArcMapHost
     Private Sub New()
     End Sub
 
-    ''' <summary>The extension built beside the host: 001_ArcMapClassGeODin/src/bin/Debug/net48.</summary>
+    ''' <summary>The extension, built beside the host.</summary>
     Public Shared ReadOnly Property DefaultExtensionPath As String
         Get
-            Return Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "001_ArcMapClassGeODin", "src", "bin", "Debug", "net48", "ArcMapClassGeODin.dll"))
+            Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ArcMapClassGeODin.dll")
         End Get
     End Property
 
