@@ -8,8 +8,11 @@ Public Class HostFixture
     Implements IDisposable
 
     Public ReadOnly App As ArcMap.HostApplication
+    ''' <summary>The GeODin folder the installation stand-in laid out (with geodin.ini).</summary>
+    Public ReadOnly GeODinRoot As String
 
     Public Sub New()
+        GeODinRoot = GeODin.GeODinInstall.Run()
         App = ArcMap.ArcMapHost.Start(ArcMap.ArcMapHost.DefaultExtensionPath, False)
     End Sub
 

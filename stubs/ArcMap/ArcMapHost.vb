@@ -27,6 +27,7 @@ Public NotInheritable Class ArcMapHost
     <STAThread>
     Public Shared Sub Main(args As String())
         Application.EnableVisualStyles()
+        GeODin.GeODinInstall.Run()
         Dim dll As String = Array.Find(args, Function(a) a.EndsWith(".dll", StringComparison.OrdinalIgnoreCase))
         Start(If(dll, DefaultExtensionPath), True, Array.Find(args, Function(a) a IsNot dll))
         Application.Run(HostApplication.Window)
