@@ -280,9 +280,8 @@ End Class
 	End Sub
 
 	Public Overrides Sub OnClick()
-		' The path returned by GetResHelp is turned into a file URL and opened at its table of
-		' contents.
-		Help.ShowHelp(Nothing, String.Format("file://{0}", GeODinModule.gGeODin.GetResHelp()), HelpNavigator.TableOfContents)
+		' The path returned by GetResHelp is turned into a file URL and opened as an HTML page.
+		Help.ShowHelp(Nothing, String.Format("file://{0}", GeODinModule.gGeODin.GetResHelp()))
 	End Sub
 #End Region
 End Class
