@@ -99,9 +99,8 @@ Public NotInheritable Class cmdXtnSupport
     Dim Ex As System.Exception
 
     Try
-      ' The high bit &H8000 is set while the key is held down. If the call fails, e-mail mode is
-      ' used.
-      ShiftDown = (GetAsyncKeyState(enumVirtualKey.SHIFT) And &H8000) <> 0
+      ' Shift held down while clicking shows the text. If the call fails, e-mail mode is used.
+      ShiftDown = (Control.ModifierKeys And Keys.Shift) = Keys.Shift
     Catch Ex
       ShiftDown = False
     End Try
