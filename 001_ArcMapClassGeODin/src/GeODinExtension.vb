@@ -993,12 +993,12 @@ Partial Public Class GeODinExtension
                     Case EnumWorkspaceType.FileGDB
                         Dim aFolder = Path.GetDirectoryName(_aoWorkspacePath)
                         Dim aGeoDatabase = Path.GetFileName(_aoWorkspacePath)
-                        aFact = CType(Activator.CreateInstance(System.Type.GetTypeFromProgID("esriDataSourcesGDB.FileGDBWorkspaceFactory")), ESRI.ArcGIS.Geodatabase.IWorkspaceFactory2)
+                        aFact = CType(CreateObject("esriDataSourcesGDB.FileGDBWorkspaceFactory"), ESRI.ArcGIS.Geodatabase.IWorkspaceFactory2)
                         ' FileGDB opens an existing geodatabase at the stored path. ScratchGDB
                         ' below creates a new one each time.
                         _aoWorkspace = aFact.OpenFromFile(_aoWorkspacePath, 0)
                     Case EnumWorkspaceType.ScratchGDB
-                        aTemp = CType(CType(Activator.CreateInstance(System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("D9652A31-6B85-480D-8637-91A7DBA2FE28"))), _
+                        aTemp = CType(CType(CreateObject("esriDataSourcesGDB.FileGDBScratchWorkspaceFactory"), _
                            ESRI.ArcGIS.DataSourcesGDB.FileGDBScratchWorkspaceFactory), ESRI.ArcGIS.Geodatabase.IScratchWorkspaceFactory2)
                         _aoWorkspace = aTemp.CreateNewScratchWorkspace
                     Case Else
@@ -1251,6 +1251,7 @@ Partial Public Class GeODinExtension
         AddHandler _DocEvents.NewDocument, AddressOf OnNewDoc
         AddHandler _DocEvents.CloseDocument, AddressOf OnCloseDoc
         AddHandler _DocEvents.BeforeCloseDocument, AddressOf OnBeforeCloseDoc
+        AddHandler CType(_aoApplication, ESRI.ArcGIS.Framework.IApplicationStatusEvents_Event).Initialized, AddressOf OnInitialized
     End Sub
 
 #End Region

@@ -15,7 +15,7 @@ Imports ESRI.ArcGIS.SystemUI
 ''' <summary>The running ArcMap. All state is shared, so every instance (each AppRef) is the same
 ''' application.</summary>
 Public Class HostApplication
-    Implements IApplication, IMxApplication2, IApplicationStatus, IDockableWindowManager
+    Implements IApplication, IMxApplication2, IApplicationStatus, IApplicationStatusEvents_Event, IDockableWindowManager
 
     Friend Shared Current As HostApplication
     Friend Shared Doc As HostDocument
@@ -161,8 +161,17 @@ Public Class HostApplication
         End Get
     End Property
 
+    Public Event ApplicationInitialized As IApplicationStatusEvents_InitializedEventHandler Implements IApplicationStatusEvents_Event.Initialized
+
+    ''' <summary>The start is complete: tells those that listen.</summary>
+    Friend Sub RaiseInitialized()
+        IsInitialized = True
+        RaiseEvent ApplicationInitialized()
+    End Sub
+
     ''' <summary>The window of the class with this GUID or ProgID, created once: the definition's
-    ''' OnCreate gets the application, its UserData is docked beside the map.</summary>
+    ''' OnCreate gets the application, its UserData (else the control of its ChildHWND) is docked
+    ''' beside the map.</summary>
     Public Function GetDockableWindow(guid As UID) As IDockableWindow Implements IDockableWindowManager.GetDockableWindow
         Dim id As String = IdOf(guid)
         Dim t As Type = If(IsGuid(id) AndAlso New Guid(id) = TocWindowID, Nothing, FindClass(id))
@@ -175,7 +184,7 @@ Public Class HostApplication
         ElseIf t IsNot Nothing Then
             Dim def As IDockableWindowDef = CType(Activator.CreateInstance(t), IDockableWindowDef)
             def.OnCreate(Me)
-            dw = New HostDockableWindow(def, def.Caption, CType(def.UserData, Control))
+            dw = New HostDockableWindow(def, def.Caption, If(TryCast(def.UserData, Control), Control.FromHandle(New IntPtr(def.ChildHWND))))
         Else
             Return Nothing
         End If

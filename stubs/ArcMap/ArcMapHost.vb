@@ -34,8 +34,8 @@ Public NotInheritable Class ArcMapHost
     End Sub
 
     ''' <summary>Creates the application, document, map and main window, loads the extension dll,
-    ''' starts each extension class in it (Startup, then State enabled), builds the bars and fires
-    ''' NewDocument (or opens the document). The window shows when showWindow.</summary>
+    ''' starts each extension class in it (Startup, then State enabled), builds the bars, fires
+    ''' NewDocument (or opens the document), then Initialized. The window shows when showWindow.</summary>
     Public Shared Function Start(dllPath As String, showWindow As Boolean, Optional document As String = Nothing) As HostApplication
         HostApplication.Current = New HostApplication()
         HostApplication.Doc = New HostDocument()
@@ -57,7 +57,7 @@ Public NotInheritable Class ArcMapHost
         Next
         HostApplication.Window.BuildBars()
         If String.IsNullOrEmpty(document) Then HostApplication.Current.NewDocument(False) Else HostApplication.Current.OpenDocument(document)
-        HostApplication.IsInitialized = True
+        HostApplication.Current.RaiseInitialized()
         If showWindow Then HostApplication.Window.Show()
         Return HostApplication.Current
     End Function

@@ -23,6 +23,13 @@ Namespace ESRI.ArcGIS.Framework
         ReadOnly Property Initialized As Boolean
     End Interface
 
+    Public Delegate Sub IApplicationStatusEvents_InitializedEventHandler()
+
+    ''' <summary>Raised once the application has finished starting (after its first document).</summary>
+    Public Interface IApplicationStatusEvents_Event
+        Event Initialized As IApplicationStatusEvents_InitializedEventHandler
+    End Interface
+
     Public Interface ITemplates
         ReadOnly Property Count As Integer
         Default ReadOnly Property Item(index As Integer) As String
