@@ -124,7 +124,7 @@ Partial Public Class GeODinDatabase
                                     ByVal aDesc As GeODinQuery.EnumDesc) As Integer
         '******************************************************************
 
-        Dim mDefs = Queries.FindAll(Function(e) e.PrjID = aPrjID AndAlso e.Desc = aDesc)
+        Dim mDefs = Queries.FindAll(Function(e) e.PrjID = aPrjID AndAlso e.QryDesc = aDesc)
 
         '******************************************************************
 
@@ -185,7 +185,7 @@ Partial Public Class GeODinDatabase
         '** looking for NEW and REMAINING *********************************
         '******************************************************************
 
-        Dim mNewQrys = (From Qry In Queries Where Qry.PrjID = aPrjID And Qry.Desc = aDesc Select Qry).ToList
+        Dim mNewQrys = (From Qry In Queries Where Qry.PrjID = aPrjID And Qry.QryDesc = aDesc Select Qry).ToList
 
         For Each o In mNewQrys
 

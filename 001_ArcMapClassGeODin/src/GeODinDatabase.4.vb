@@ -29,7 +29,7 @@ Partial Public Class GeODinDatabase
         Dim xDef As List(Of KeyValuePair(Of String, String)) = ReadDbGlqQueries(aPrjID)
         ' The key of each pair is the description and the value is the name.
         Dim xDefLst = (From glq In xDef Select Desc = glq.Key, Name = glq.Value).ToList
-        Dim xQryLst As List(Of GeODinQuery) = (From Qry In Queries Where (Qry.PrjID = aPrjID) Select Qry).ToList
+        Dim xQryLst As List(Of GeODinQuery) = (From Qry In Queries Where (Qry.PrjID = aPrjID AndAlso Qry.QryDesc = GeODinQuery.EnumDesc.GlqGType) Select Qry).ToList
 
         ' Left anti-join: keeps the project queries whose Desc and Name pair has no match among
         ' the database definitions.

@@ -118,7 +118,7 @@ Partial Public Class GeODinDatabase
             For Each gtype In ReadDbGTypes(pPrjID, qryType)
                 ' The match on project, kind and GType key keeps repeated calls from adding the
                 ' same query twice.
-                If Not Queries.Exists(Function(qry) qry.PrjID = pPrjID AndAlso qry.Desc = qryType AndAlso qry.Desc = gtype.Key) Then
+                If Not Queries.Exists(Function(qry) qry.PrjID = pPrjID AndAlso qry.QryDesc = qryType AndAlso qry.Desc = gtype.Key) Then
                     Queries.Add(New GeODinQuery(Me,
                                                 pPrjID,
                                                 qryType,

@@ -159,9 +159,15 @@ Partial Public Class GeODinObject
     End Sub
 
 #Region " Support-Functions "
-    Private Declare Function GetForegroundWindow Lib "User32" () As IntPtr
+    Private Shared Function GetForegroundWindow() As IntPtr
+        Return If(Form.ActiveForm Is Nothing, IntPtr.Zero, Form.ActiveForm.Handle)
+    End Function
 
-    Private Declare Function SetForegroundWindow Lib "User32" (ByVal hWnd As IntPtr) As Boolean
+    Private Shared Function SetForegroundWindow(ByVal hWnd As IntPtr) As Boolean
+        Dim aForm As Form = TryCast(Control.FromHandle(hWnd), Form)
+        If aForm IsNot Nothing Then aForm.Activate()
+        Return aForm IsNot Nothing
+    End Function
 
     Private Declare Function ShowWindow Lib "User32" (ByVal hWnd As IntPtr, ByVal nCmdShow As Long) As Boolean
 

@@ -647,7 +647,7 @@ Public Class ocGeODinApplication
     Friend Function closeProg() As Integer
         Dim I As Integer = 0
 
-        If (Prog IsNot Nothing) Then
+        If (Prog IsNot Nothing) AndAlso Marshal.IsComObject(Prog) Then
             Do
                 I = Marshal.ReleaseComObject(Prog)
                 If (I <= 0) Then Exit Do
