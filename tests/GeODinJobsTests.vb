@@ -1,0 +1,117 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports ArcMapClassGeODin
+Imports ArcMapClassGeODin.GeODin
+Imports Drametix.GeODinXtn
+Imports Xunit
+
+''' <summary>
+''' The GeODin application link (toolbar button GeODinCommandApp, Customize command
+''' GeODinCommandAny) and the GeODin database connection, against the installation stand-in:
+''' geodin.ini, the ODBC data source of the demo database, the registry and the COM server whose
+''' licence answers refuse. Jobs behind the licence check start behind it: the stand-in server is
+''' put where openProg puts it after a passed check.
+''' </summary>
+<Collection("Host")>
+Public Class GeODinJobsTests
+
+    Private ReadOnly Host As HostFixture
+
+    Public Sub New(Host As HostFixture)
+        Me.Host = Host
+    End Sub
+
+#Region "Helpers"
+
+    ''' <summary>Answers the next dialogs in turn; collects each one's title and texts.</summary>
+    Private Shared Function AnswerInTurn(ParamArray Answers() As Action(Of Form)) As List(Of String)
+        Dim Texts As New List(Of String)
+        Dim AnswerAt As Action(Of Integer) = Nothing
+        AnswerAt = Sub(I)
+                       ModalDialogs.AnswerNext(Sub(Dialog)
+                                                   Texts.Add(Dialog.Text)
+                                                   Texts.AddRange(AllTexts(Dialog))
+                                                   If I + 1 < Answers.Length Then AnswerAt(I + 1)
+                                                   Answers(I)(Dialog)
+                                               End Sub)
+                   End Sub
+        AnswerAt(0)
+        Return Texts
+    End Function
+
+    Private Shared Function Press(Result As DialogResult) As Action(Of Form)
+        Return Sub(Dialog)
+                   Dialog.DialogResult = Result
+                   Dialog.Close()
+               End Sub
+    End Function
+
+    Private Shared Function AllTexts(Parent As Control) As List(Of String)
+        Dim Texts As New List(Of String)
+        ' Mono's message box draws its text itself: it is in the form's field msgbox_text.
+        Dim MsgText = Parent.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        If MsgText IsNot Nothing Then Texts.Add(CStr(MsgText.GetValue(Parent)))
+        For Each Child As Control In Parent.Controls
+            If Not String.IsNullOrEmpty(Child.Text) Then Texts.Add(Child.Text)
+            Texts.AddRange(AllTexts(Child))
+        Next
+        Return Texts
+    End Function
+
+    ''' <summary>
+    ''' Sets the GeODin folder and the COM timeout through the extension's own settings (as the
+    ''' configuration window applies them); returns the settings that were in force.
+    ''' </summary>
+    Private Function ApplySettings(Folder As String, TimeOut As Integer) As Tuple(Of String, Integer)
+        Dim Settings As New GeODinExtension.Settings(Host.Extension)
+        Dim Before = Tuple.Create(Settings.MxdFullAF, Settings.TimeOut)
+        Settings.MxdFullAF = Folder
+        Settings.TimeOut = TimeOut
+        Settings.Apply()
+        Return Before
+    End Function
+
+    Private Shared ReadOnly ProgField As FieldInfo = GetType(ocGeODinApplication).GetField("Prog", BindingFlags.NonPublic Or BindingFlags.Static)
+
+    ''' <summary>What openProg leaves after a passed licence check: the server object and the
+    ''' connection state names.</summary>
+    Private Shared Sub ConnectBehindLicenceCheck()
+        ProgField.SetValue(Nothing, Activator.CreateInstance(ocGeODinApplication.getProgType()))
+        XtnBase.State.Activate(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
+        XtnBase.State.Activate(DCL.State.Veltavel_GeODinXtn_GeODin_SupportsGeoJSON)
+    End Sub
+
+    Private Function Demo() As GeODinDatabase
+        Return Host.Extension.Databases.Find(Function(Db) Db.Name = GeODin.GeODinInstall.DatabaseName)
+    End Function
+
+#End Region
+
+    <Fact>
+    Public Sub ConnectFindsTheServerAndIsRefusedAtTheLicenceCheck()
+        Dim Before = ApplySettings("", 1)
+        Try
+            Dim Button = Host.App.Document.CommandBars.Find("ArcMapClassGeODin.GeODinCommandApp")
+            ' Without a GeODin folder the attempt stops before the server is started.
+            Dim Texts = AnswerInTurn(Press(DialogResult.OK))
+            Button.Execute()
+            Assert.Contains("The GeODin folder is not set." & vbCrLf & "GeODin build: G1000101", Texts)
+
+            ApplySettings(Host.GeODinRoot, 1)
+            Texts = AnswerInTurn(Press(DialogResult.Cancel), Press(DialogResult.OK))
+            Button.Execute()
+            ' The server is the class registered for the ProgID; its folder goes to the registry
+            ' (no GeODin window runs: Handle 0).
+            Assert.Equal(GetType(GeODin.GeODinApplication).Assembly.Location, ocGeODinApplication.getProgPath())
+            Assert.Equal(Host.GeODinRoot, Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\GeODin-System\ComServer", "ApplicationFolder", ""))
+            Assert.Equal({"GeODin", "GeODin - Module/Licence could not be found!" & vbCrLf & vbCrLf, "Retry", "Cancel",
+                          "GeODin", "GeODin-Modul - ArcGIS Extension is not licenced!" & vbCrLf & vbCrLf, "OK"}, Texts)
+            Assert.Equal(enumProgState.Available, Host.Extension.App.ComState)
+            Assert.False(XtnBase.State.Contains(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected))
+        Finally
+            ApplySettings(Before.Item1, Before.Item2)
+        End Try
+    End Sub
+
+End Class
