@@ -114,4 +114,71 @@ Public Class GeODinJobsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub DisconnectResetsTheLinkTheStateNamesTheQueriesAndTheButton()
+        Dim Before = ApplySettings(Host.GeODinRoot, 1)
+        Dim Db = Demo()
+        Try
+            Db.setState(GeODinDatabase.EnumState.DbsOpen)
+            Dim Query = Db.Queries.Find(Function(Q) Q.Name = "All boreholes")
+            Dim Item = Host.App.Document.CommandBars.Find("ArcMapClassGeODin.GeODinCommandApp")
+
+            ConnectBehindLicenceCheck()
+            GeODinCommandApp.Sync()
+            Dim ConnectedFace = Item.FaceID
+            Query.Refresh()
+            Assert.Equal(enumProgState.Connected, Host.Extension.App.ComState)
+            Assert.True(Query.State(GeODinQuery.EnumState.Executable))
+
+            Item.Execute()
+            Assert.Null(ProgField.GetValue(Nothing))
+            Assert.Equal(enumProgState.Available, Host.Extension.App.ComState)
+            Assert.False(XtnBase.State.Contains(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected))
+            Assert.False(XtnBase.State.Contains(DCL.State.Veltavel_GeODinXtn_GeODin_SupportsGeoJSON))
+            Assert.False(Query.State(GeODinQuery.EnumState.Enable))
+            Assert.False(Query.State(GeODinQuery.EnumState.Supported))
+            Assert.NotSame(ConnectedFace, Item.FaceID)
+        Finally
+            Db.resetState(GeODinDatabase.EnumState.DbsUsed)
+            ApplySettings(Before.Item1, Before.Item2)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DevelopmentCommandRunsWithoutAGeODinWindow()
+        Dim OpenForms = Application.OpenForms.Count
+        Host.App.Document.CommandBars.Find("ArcMapClassGeODin.GeODinCommandAny").Execute()
+        Assert.Equal(OpenForms, Application.OpenForms.Count)
+        ' No process "geodin": nothing is raised, the window in front (none here) is returned.
+        Assert.Equal(IntPtr.Zero, GeODinObject.GetGeODinObject().ComObjectToTop())
+    End Sub
+
+    <Fact>
+    Public Sub DatabaseFromGeodinIniOpensWithItsTypesProjectsAndQueries()
+        Dim Before = ApplySettings(Host.GeODinRoot, 1)
+        Dim Db = Demo()
+        Try
+            Dim Def = GeODinConfiguration.getGeODinConfiguration().Databases().Single(Function(D) D.Name = "Demo")
+            Assert.Equal("Provider=MSDASQL;Data Source=GeODinDemo", Def.ADOConnection)
+            Assert.Equal(oxModul.geodinDBSource.SYS, CType(Db.Source, oxModul.geodinDBSource))
+
+            ' As the Explorer's "Open": open, then validate (which refreshes).
+            Db.setState(GeODinDatabase.EnumState.DbsOpen)
+            Db.Validate()
+            Assert.Equal(GeODinDatabase.EnumState.DbsUsed Or GeODinDatabase.EnumState.DbsOpen, Db.State)
+            Assert.Equal(GeODinDatabase.EnumDbTyp.ODBC, Db.DbTyp)
+            Dim GenTypes = CType(GetType(GeODinDatabase).GetField("_GenTypes", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Db), IList)
+            Assert.Equal(4 + 6, GenTypes.Count)
+            Assert.Equal({"PRJ001", "PRJ002"}, Db.Projects.Select(Function(P) P.ID))
+            Assert.Equal({"DBDEF LocNode All boreholes", "DBDEF LocNode Shallow locations",
+                          "PRJ001 GlqGType Top of sand [1]", "PRJ001 LocNode Deep boreholes", "PRJ001 LocNode Quay wall", "PRJ001 MesNode Samples",
+                          "PRJ002 GlqGType Base of fill [2]", "PRJ002 LocNode Wells", "PRJ002 MesNode Groundwater levels"},
+                         Db.Queries.Select(Function(Q) Q.PrjID & " " & Q.QryDesc.ToString() & " " & Q.Name).OrderBy(Function(S) S, StringComparer.Ordinal))
+            Assert.True(Db.Queries.All(Function(Q) Q.State(GeODinQuery.EnumState.AvailableAndUnique)))
+        Finally
+            Db.resetState(GeODinDatabase.EnumState.DbsUsed)
+            ApplySettings(Before.Item1, Before.Item2)
+        End Try
+    End Sub
+
 End Class
