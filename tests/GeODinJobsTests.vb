@@ -181,4 +181,67 @@ Public Class GeODinJobsTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Another GeODin folder whose geodin.ini lists other databases and not Demo: one behind a data
+    ''' source that is not there (no password: login form), one with a user and an encrypted
+    ''' password, one whose tables (prefix NOGEODIN) are not a GeODin database's.
+    ''' </summary>
+    <Fact>
+    Public Sub DatabaseLoginEncryptedPasswordAndErrorPaths()
+        Dim Folder = Path.Combine(Path.GetTempPath(), "GeODinJobsTests_" & Path.GetRandomFileName())
+        Directory.CreateDirectory(Folder)
+        Dim Encrypt = GetType(GeODinDatabase).GetMethod("Encrypt", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim Crypted = CStr(Encrypt.Invoke(New GeODinDatabase(), New Object() {"geheim", 666}))
+        File.WriteAllText(Path.Combine(Folder, "geodin.ini"), String.Join(vbCrLf,
+            "[Database]", "UserADODataBases=false", "[Systemdatabases]", "A=NoDsn", "B=Secured", "C=NotGeODin",
+            "[NoDsn]", "ADOConnection=Provider=MSDASQL;Data Source=GeODinJobsTestsNoSuchDsn",
+            "[Secured]", "ADOConnection=Provider=MSDASQL;Data Source=GeODinDemo;User ID=demo;Password=CryptPwd:" & Crypted,
+            "[NotGeODin]", "ADOConnection=Provider=MSDASQL;Data Source=GeODinDemo", "OneTableSetPrefix=NOGEODIN"))
+        Dim Before = ApplySettings(Host.GeODinRoot, 1)
+        Dim Db = Demo()
+        Try
+            ' Demo in use with a query a document keeps: it stays when the folder changes, but
+            ' the new configuration no longer has it.
+            Db.setState(GeODinDatabase.EnumState.DbsOpen)
+            Db.Queries(0).SetState(GeODinQuery.EnumState.atMXD)
+            Dim Texts = AnswerInTurn(Press(DialogResult.OK))
+            ApplySettings(Folder, 1)
+            Assert.Contains("«Demo»", Texts.Single(Function(T) T.Contains("«Demo»")))
+            Assert.Contains(Host.Extension.GetResTerm("excMsg_ConfigDatabaseNotFound"), Texts.Single(Function(T) T.Contains("«Demo»")))
+            Assert.Equal(oxModul.geodinDBSource.LostSYS, CType(Db.Source, oxModul.geodinDBSource))
+
+            Dim Secured = Host.Extension.Databases.Single(Function(D) D.Name = "Secured")
+            Secured.setState(GeODinDatabase.EnumState.DbsOpen)
+            Assert.True((Secured.State And GeODinDatabase.EnumState.DbsOpen) <> 0)
+            Assert.Equal({"demo", "geheim"}, {Secured.AppUsr, Secured.AppPwd})
+
+            Dim NotGeODin = Host.Extension.Databases.Single(Function(D) D.Name = "NotGeODin")
+            NotGeODin.setState(GeODinDatabase.EnumState.DbsOpen)
+            Assert.Equal(GeODinDatabase.EnumState.DbsUsed Or GeODinDatabase.EnumState.DbsFailure, NotGeODin.State)
+
+            ' No password in the connection string: the failed open asks for a login.
+            Dim NoDsn = Host.Extension.Databases.Single(Function(D) D.Name = "NoDsn")
+            Texts = AnswerInTurn(Press(DialogResult.Cancel), Press(DialogResult.OK))
+            NoDsn.setState(GeODinDatabase.EnumState.DbsOpen)
+            Assert.Equal("Database Login", Texts(0))
+            Assert.Contains("NoDsn", Texts)
+            Assert.Contains("The database NoDsn could not be opened.The login to the database NoDsn was cancelled.", Texts)
+            Texts = AnswerInTurn(Sub(Login)
+                                     CType(Login, GeODinDatabaseLogin).txtUsr.Text = "someone"
+                                     CType(Login, GeODinDatabaseLogin).txtPwd.Text = "secret"
+                                     CType(Login, GeODinDatabaseLogin).OK_Button.PerformClick()
+                                 End Sub, Press(DialogResult.OK))
+            NoDsn.setState(GeODinDatabase.EnumState.DbsOpen)
+            Assert.Contains(Texts, Function(T) T.StartsWith("The database NoDsn could not be opened." & vbCrLf) AndAlso T.Contains("Data source name not found"))
+            Assert.Equal({"someone", "secret"}, {NoDsn.AppUsr, NoDsn.AppPwd})
+            Assert.Equal(GeODinDatabase.EnumState.DbsUsed, NoDsn.State)
+        Finally
+            Db.Queries(0).ResetState(GeODinQuery.EnumState.atMXD)
+            ApplySettings(Host.GeODinRoot, 1)
+            Db.resetState(GeODinDatabase.EnumState.DbsUsed)
+            ApplySettings(Before.Item1, Before.Item2)
+            Directory.Delete(Folder, True)
+        End Try
+    End Sub
+
 End Class
