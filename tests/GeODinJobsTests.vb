@@ -181,6 +181,34 @@ Public Class GeODinJobsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub GeoJSONQueryThroughTheServerBecomesFeatures()
+        Dim Before = ApplySettings(Host.GeODinRoot, 1)
+        Dim Db = Demo()
+        Try
+            Db.setState(GeODinDatabase.EnumState.DbsOpen)
+            Dim Query = Db.Queries.Find(Function(Q) Q.Name = "All boreholes")
+            ConnectBehindLicenceCheck()
+            Query.Refresh()
+            Query.FClassUpdate()
+            Dim Features = Query.TryFClass()
+            Assert.NotNull(Features)
+            Dim Names As New List(Of String)
+            Dim Cursor = Features.Search(Nothing, False)
+            Dim Feature = Cursor.NextFeature()
+            While Feature IsNot Nothing
+                Names.Add(Feature.Value(Features.FindField("SHORTNAME")) & " " & CType(Feature.Shape, ESRI.ArcGIS.Geometry.IPoint).X)
+                Feature = Cursor.NextFeature()
+            End While
+            Assert.Equal({"B1 3565120.5", "B2 3565180", "B3 3565242.3", "BK1 3571010.4", "BK2 3571090.9", "BK3 3571650"}, Names.OrderBy(Function(N) N))
+            Assert.Empty(Directory.GetFiles(Host.Extension.TempPath, "anGetGeoJSON_*"))
+        Finally
+            Host.Extension.App.ComObjectReset(True)
+            Db.resetState(GeODinDatabase.EnumState.DbsUsed)
+            ApplySettings(Before.Item1, Before.Item2)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Another GeODin folder whose geodin.ini lists other databases and not Demo: one behind a data
     ''' source that is not there (no password: login form), one with a user and an encrypted

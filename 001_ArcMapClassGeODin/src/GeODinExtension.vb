@@ -998,7 +998,7 @@ Partial Public Class GeODinExtension
                         ' below creates a new one each time.
                         _aoWorkspace = aFact.OpenFromFile(_aoWorkspacePath, 0)
                     Case EnumWorkspaceType.ScratchGDB
-                        aTemp = CType(CType(Activator.CreateInstance(System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("D9652A31-6B85-480D-8637-91A7DBA2FE28"))), _
+                        aTemp = CType(CType(CreateObject("esriDataSourcesGDB.FileGDBScratchWorkspaceFactory"), _
                            ESRI.ArcGIS.DataSourcesGDB.FileGDBScratchWorkspaceFactory), ESRI.ArcGIS.Geodatabase.IScratchWorkspaceFactory2)
                         _aoWorkspace = aTemp.CreateNewScratchWorkspace
                     Case Else

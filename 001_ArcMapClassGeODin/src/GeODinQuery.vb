@@ -2344,7 +2344,7 @@ Public Class GeODinQuery
 
         ' ReleaseComObject is repeated until the count reaches zero, so every .NET reference to
         ' this COM object becomes unusable, not only the caller's.
-        If Not IsNothing(comObj) Then
+        If Not IsNothing(comObj) AndAlso System.Runtime.InteropServices.Marshal.IsComObject(comObj) Then
             Dim refcount As Integer = 0
 
             Do
