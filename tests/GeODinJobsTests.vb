@@ -24,41 +24,6 @@ Public Class GeODinJobsTests
 
 #Region "Helpers"
 
-    ''' <summary>Answers the next dialogs in turn; collects each one's title and texts.</summary>
-    Private Shared Function AnswerInTurn(ParamArray Answers() As Action(Of Form)) As List(Of String)
-        Dim Texts As New List(Of String)
-        Dim AnswerAt As Action(Of Integer) = Nothing
-        AnswerAt = Sub(I)
-                       ModalDialogs.AnswerNext(Sub(Dialog)
-                                                   Texts.Add(Dialog.Text)
-                                                   Texts.AddRange(AllTexts(Dialog))
-                                                   If I + 1 < Answers.Length Then AnswerAt(I + 1)
-                                                   Answers(I)(Dialog)
-                                               End Sub)
-                   End Sub
-        AnswerAt(0)
-        Return Texts
-    End Function
-
-    Private Shared Function Press(Result As DialogResult) As Action(Of Form)
-        Return Sub(Dialog)
-                   Dialog.DialogResult = Result
-                   Dialog.Close()
-               End Sub
-    End Function
-
-    Private Shared Function AllTexts(Parent As Control) As List(Of String)
-        Dim Texts As New List(Of String)
-        ' Mono's message box draws its text itself: it is in the form's field msgbox_text.
-        Dim MsgText = Parent.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-        If MsgText IsNot Nothing Then Texts.Add(CStr(MsgText.GetValue(Parent)))
-        For Each Child As Control In Parent.Controls
-            If Not String.IsNullOrEmpty(Child.Text) Then Texts.Add(Child.Text)
-            Texts.AddRange(AllTexts(Child))
-        Next
-        Return Texts
-    End Function
-
     ''' <summary>
     ''' Sets the GeODin folder and the COM timeout through the extension's own settings (as the
     ''' configuration window applies them); returns the settings that were in force.

@@ -58,7 +58,7 @@ Public Class InfoJobsTests
         Dim Xtn = Host.Extension
         Dim Keyboard = Type.GetType("System.Windows.Forms.XplatUIX11, System.Windows.Forms").GetField("Keyboard", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
         Dim KeyStates = CType(Keyboard.GetType().GetField("key_state_table", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Keyboard), Byte())
-        Dim Shown = MessageBoxText.AnswerNext()
+        Dim Shown = ModalDialogs.Answer(DialogResult.OK)
         KeyStates(Keys.ShiftKey) = &H80
         Try
             Run("ArcMapClassGeODin.cmdXtnSupport")
@@ -68,8 +68,8 @@ Public Class InfoJobsTests
 
         Dim Licences = String.Join(vbCrLf, TELVIRIX.ArcGisModul.GetArcGisLicenceInfo(), "GeODin (Software is installed)", GeODinExtension.GetLicenceInfo())
         Dim Expected = String.Format(Xtn.GetResTerm("cmdXtnSupport_Prompt"), vbCrLf, vbTab, Xtn.GetResTerm("cmdXtnSupport_MailTo"), Xtn.GetResTerm("cmdXtnSupport_Subject"), Licences)
-        Assert.Equal(Expected, Shown(0))
-        Assert.Equal("Support", Shown(1))
+        Assert.Equal("Support", Shown(0))
+        Assert.Equal(Expected, Shown(1))
         Assert.StartsWith("ArcGIS (Build ", TELVIRIX.ArcGisModul.GetArcGisLicenceInfo())
     End Sub
 
@@ -84,20 +84,3 @@ Public Class InfoJobsTests
     End Sub
 
 End Class
-
-''' <summary>Mono's message box draws its text (kept in a private field) instead of showing it in a
-''' control; this answers the next one with OK and returns its text and caption.</summary>
-Friend Module MessageBoxText
-
-    Public Function AnswerNext() As List(Of String)
-        Dim Shown As New List(Of String)
-        ModalDialogs.AnswerNext(Sub(Box)
-                                    Shown.Add(CStr(Box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Box)))
-                                    Shown.Add(Box.Text)
-                                    Box.DialogResult = DialogResult.OK
-                                    Box.Close()
-                                End Sub)
-        Return Shown
-    End Function
-
-End Module

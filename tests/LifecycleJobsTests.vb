@@ -147,9 +147,9 @@ Public Class LifecycleJobsTests
             Assert.False(Command("ArcMapClassGeODin.cmdQryMinScaleZoom").Enabled)
 
             ' Run without a minimum scale (from another menu), the zoom says so and leaves the map.
-            Dim Shown = MessageBoxText.AnswerNext()
+            Dim Shown = ModalDialogs.Answer(DialogResult.OK)
             Item("ArcMapClassGeODin.cmdQryMinScaleZoom").Execute()
-            Assert.Equal("Zoom To Query MinScale konnte nicht ausgeführt werden!", Shown(0))
+            Assert.Contains("Zoom To Query MinScale konnte nicht ausgeführt werden!", Shown)
             Assert.Equal(Scale, Map.MapScale, 6)
         Finally
             Settings.QryMinScale = OldMinScale

@@ -1,8 +1,9 @@
+Imports System.Reflection
 Imports System.Windows.Forms
 
 ''' <summary>
-''' Answers the next modal dialog the code under test shows (a form or a message box), as a user
-''' would: the action gets the dialog and closes it, e.g. by setting its DialogResult.
+''' Answers the modal dialogs the code under test shows (forms and message boxes), as a user
+''' would: each answer gets the next dialog and closes it, e.g. by pressing a button.
 ''' </summary>
 Public Module ModalDialogs
 
@@ -21,25 +22,44 @@ Public Module ModalDialogs
         Poll.Start()
     End Sub
 
-    ''' <summary>Closes the next dialog with the given result; returns the texts it showed.</summary>
-    Public Function Answer(Result As DialogResult) As List(Of String)
+    ''' <summary>Answers the next dialogs in turn; returns each one's title and the texts it showed.</summary>
+    Public Function AnswerInTurn(ParamArray Answers() As Action(Of Form)) As List(Of String)
         Dim Texts As New List(Of String)
-        AnswerNext(Sub(Dialog)
-                       Texts.Add(Dialog.Text)
-                       Texts.AddRange(AllControls(Dialog).Select(Function(C) C.Text).Where(Function(T) Not String.IsNullOrEmpty(T)))
-                       Dialog.DialogResult = Result
-                       Dialog.Close()
-                   End Sub)
+        Dim AnswerAt As Action(Of Integer) = Nothing
+        AnswerAt = Sub(I)
+                       AnswerNext(Sub(Dialog)
+                                      Texts.Add(Dialog.Text)
+                                      Texts.AddRange(AllTexts(Dialog))
+                                      If I + 1 < Answers.Length Then AnswerAt(I + 1)
+                                      Answers(I)(Dialog)
+                                  End Sub)
+                   End Sub
+        AnswerAt(0)
         Return Texts
     End Function
 
-    Private Iterator Function AllControls(Parent As Control) As IEnumerable(Of Control)
+    ''' <summary>Closes the next dialog with the given result; returns its title and texts.</summary>
+    Public Function Answer(Result As DialogResult) As List(Of String)
+        Return AnswerInTurn(Press(Result))
+    End Function
+
+    Public Function Press(Result As DialogResult) As Action(Of Form)
+        Return Sub(Dialog)
+                   Dialog.DialogResult = Result
+                   Dialog.Close()
+               End Sub
+    End Function
+
+    Private Function AllTexts(Parent As Control) As List(Of String)
+        Dim Texts As New List(Of String)
+        ' Mono's message box draws its text itself: it is in the form's field msgbox_text.
+        Dim MsgText = Parent.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        If MsgText IsNot Nothing Then Texts.Add(CStr(MsgText.GetValue(Parent)))
         For Each Child As Control In Parent.Controls
-            Yield Child
-            For Each Grandchild In AllControls(Child)
-                Yield Grandchild
-            Next
+            If Not String.IsNullOrEmpty(Child.Text) Then Texts.Add(Child.Text)
+            Texts.AddRange(AllTexts(Child))
         Next
+        Return Texts
     End Function
 
 End Module
