@@ -36,6 +36,7 @@ Partial Public Class GeODinFrmProperty
     Private _application As IApplication
     Private _CPropSet As ArcMapClassGeODin.TELVIRIX.CPropertyUI.ICPropertySet
     Private _BntCancelEnabled As Boolean = True
+    Private _GridValues As New Dictionary(Of String, Object)
 
 #Region "COM Registration Function(s)"
     ''' <summary>
@@ -220,10 +221,27 @@ Partial Public Class GeODinFrmProperty
 
     Private Sub PropGrid_PropertyValueChanged(ByVal s As Object, ByVal e As PropertyValueChangedEventArgs) Handles PropGrid.PropertyValueChanged
         ' The grid only ever shows _CPropSet, so value changes arrive only while a set is
-        ' selected.
-        _CPropSet.OnPropertyValueChanged(s, e)
+        ' selected. Mono's grid hands the new value as e.OldValue, so the value the grid showed
+        ' before is passed instead.
+        _CPropSet.OnPropertyValueChanged(s, New PropertyValueChangedEventArgs(e.ChangedItem, _GridValues(e.ChangedItem.PropertyDescriptor.Name)))
+        PropGrid_SelectedObjectsChanged(s, e)
         BtnApply.Enabled = _CPropSet.IsChanged
         BtnCancel.Enabled = _BntCancelEnabled Or _CPropSet.IsChanged
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the values the grid shows (it reloads them on every Refresh), the old values of the
+    ''' next change.
+    ''' </summary>
+    Private Sub PropGrid_SelectedObjectsChanged(ByVal sender As Object, ByVal e As EventArgs) Handles PropGrid.SelectedObjectsChanged
+        _GridValues.Clear()
+        If PropGrid.SelectedObject Is Nothing Then Return
+        For Each aProperty As System.ComponentModel.PropertyDescriptor In System.ComponentModel.TypeDescriptor.GetProperties(PropGrid.SelectedObject)
+            Try
+                _GridValues(aProperty.Name) = aProperty.GetValue(PropGrid.SelectedObject)
+            Catch ex As Exception
+            End Try
+        Next
     End Sub
 
     Public Sub OpenGDBBrowser()

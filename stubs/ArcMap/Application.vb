@@ -162,7 +162,8 @@ Public Class HostApplication
     End Property
 
     ''' <summary>The window of the class with this GUID or ProgID, created once: the definition's
-    ''' OnCreate gets the application, its UserData is docked beside the map.</summary>
+    ''' OnCreate gets the application, its UserData (else the control of its ChildHWND) is docked
+    ''' beside the map.</summary>
     Public Function GetDockableWindow(guid As UID) As IDockableWindow Implements IDockableWindowManager.GetDockableWindow
         Dim id As String = IdOf(guid)
         Dim t As Type = If(IsGuid(id) AndAlso New Guid(id) = TocWindowID, Nothing, FindClass(id))
@@ -175,7 +176,7 @@ Public Class HostApplication
         ElseIf t IsNot Nothing Then
             Dim def As IDockableWindowDef = CType(Activator.CreateInstance(t), IDockableWindowDef)
             def.OnCreate(Me)
-            dw = New HostDockableWindow(def, def.Caption, CType(def.UserData, Control))
+            dw = New HostDockableWindow(def, def.Caption, If(CType(def.UserData, Control), Control.FromHandle(New IntPtr(def.ChildHWND))))
         Else
             Return Nothing
         End If
