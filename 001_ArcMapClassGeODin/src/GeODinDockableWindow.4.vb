@@ -373,7 +373,7 @@ Partial Public Class GeODinDockableWindow
 
 #Region "Drag & Drop"
     'add database by drag and drop    
-    Private Sub TVwDatabases_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub TVwDatabases_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TVwDatabases.DragDrop
         If e.Data.GetDataPresent(DataFormats.FileDrop) = True Then
             Dim aFileList() As String
             Dim aFileName As String
@@ -395,7 +395,7 @@ Partial Public Class GeODinDockableWindow
         End If
     End Sub
 
-    Private Sub TVwDatabases_DragEnter(ByVal sender As Object, ByVal e As DragEventArgs)
+    Private Sub TVwDatabases_DragEnter(ByVal sender As Object, ByVal e As DragEventArgs) Handles TVwDatabases.DragEnter
         If e.Data.GetDataPresent(DataFormats.FileDrop) = True Then
             ' Only file drops get the Link effect. Anything else keeps the default effect, so the
             ' drop is refused.
@@ -405,15 +405,15 @@ Partial Public Class GeODinDockableWindow
 #End Region
 
 #Region "TreeView Events"
-    Private Sub TVwDatabases_AfterCollapse(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub TVwDatabases_AfterCollapse(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TVwDatabases.AfterCollapse
         isClickEvent = True
     End Sub
 
-    Private Sub TVwDatabases_AfterExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub TVwDatabases_AfterExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TVwDatabases.AfterExpand
         isClickEvent = True
     End Sub
 
-    Private Sub TVwDatabases_AfterLabelEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.NodeLabelEditEventArgs)
+    Private Sub TVwDatabases_AfterLabelEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.NodeLabelEditEventArgs) Handles TVwDatabases.AfterLabelEdit
         If e.Label IsNot Nothing Then
             Try
                 ' This placeholder makes a node tagged with neither a query nor a database fall
@@ -461,13 +461,13 @@ Partial Public Class GeODinDockableWindow
         End If
     End Sub
 
-    Private Sub TVwDatabases_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub TVwDatabases_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TVwDatabases.AfterSelect
         If frmProperty.IsVisible Then
             ShowFrmProperty()
         End If
     End Sub
 
-    Friend Sub TVwDatabases_DrawNode(ByVal sender As Object, ByVal e As DrawTreeNodeEventArgs)
+    Friend Sub TVwDatabases_DrawNode(ByVal sender As Object, ByVal e As DrawTreeNodeEventArgs) Handles TVwDatabases.DrawNode
         e.DrawDefault = True
 
         If e.State = TreeNodeStates.Selected Then
@@ -480,14 +480,14 @@ Partial Public Class GeODinDockableWindow
         End If
     End Sub
 
-    Private Sub TVwDatabases_BeforeCollapse(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs)
+    Private Sub TVwDatabases_BeforeCollapse(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles TVwDatabases.BeforeCollapse
         ' isClickEvent stays False from BeforeCollapse/BeforeExpand until the matching After
         ' event. If an expand is cancelled, no After event is raised, so the pending timer tick
         ' fires neither OnClick nor OnDoubleClick.
         isClickEvent = False
     End Sub
 
-    Private Sub TVwDatabases_BeforeExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs)
+    Private Sub TVwDatabases_BeforeExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles TVwDatabases.BeforeExpand
         isClickEvent = False
 
         Dim gNode = TryCast(e.Node.Tag, IGeODinTreeNode)
@@ -524,7 +524,7 @@ Partial Public Class GeODinDockableWindow
 #End Region
 
 #Region "TreeView Internal Events Handlers"
-    Private Sub TVwDatabases_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub TVwDatabases_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TVwDatabases.MouseDown
         'Check for left click.
         Dim aPoint = New System.Drawing.Point(e.X, e.Y)
         Dim aNode = TVwDatabases.GetNodeAt(aPoint)
@@ -562,7 +562,7 @@ Partial Public Class GeODinDockableWindow
         End Select
     End Sub
 
-    Public Sub doubleClickTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Public Sub doubleClickTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles doubleClickTimer.Tick
         ' Counts 100 per tick, so it tracks elapsed time only while the timer interval is 100 ms.
         ' For example, with a DoubleClickTime of 500 ms the click is resolved on the fifth tick.
         milliseconds += 100
@@ -685,7 +685,7 @@ Partial Public Class GeODinDockableWindow
         TSItemDatabaseRootExtentUpdate.ImageIndex = ImgGeODin_16.QueryExtentCurrent
     End Sub
 
-    Private Sub ConMenDatabaseRoot_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub ConMenDatabaseRoot_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles ConMenDatabaseRoot.Opening
         Dim tsItem As ToolStripItem
 
         TSItemDatabaseRootLyrUpdate.Enabled = (GeODinModule.gGeODin.Databases.CountFClasses > 0)
@@ -698,7 +698,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 #End Region
 
-    Private Sub TSItemDatabaseRootLyrUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TSItemDatabaseRootLyrUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSItemDatabaseRootLyrUpdate.Click
         Dim obj As IntPtr
         Dim msgEx As GoQueryUpdateException = Nothing
 

@@ -25,7 +25,7 @@ Partial Public Class GeODinDockableWindow
 
 #Region "Database"
 
-    Private Sub TSItemDatabaseLyrUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemDatabaseLyrUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemDatabaseLyrUpdate.Click
         Try
             Dim db As GeODinDatabase
             Dim qry As GeODinQuery
@@ -72,7 +72,7 @@ Partial Public Class GeODinDockableWindow
         End Try
     End Sub
 
-    Private Sub TSItemDatabaseExtentUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemDatabaseExtentUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemDatabaseExtentUpdate.Click
         Dim lExt As String = ""
         Try
             'Aktuelle Ausdehnung der GeODin-Abfragen mit aktueller Ausdehung der Ansicht überschreiben
@@ -109,7 +109,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
 
-    Private Sub TSItemDatabaseUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemDatabaseUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemDatabaseUpdate.Click
         Dim db As GeODinDatabase
         Dim node As TreeNode
         Dim ItemNode As TreeNode
@@ -145,7 +145,7 @@ Partial Public Class GeODinDockableWindow
         End Try
     End Sub
 
-    Private Sub TSItemDatabaseAppSelLoc_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemDatabaseAppSelLoc_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemDatabaseAppSelLoc.Click
         ' Nothing happens when Startup returns True.
         If GeODinObject.Startup() Then Exit Sub
 
@@ -178,7 +178,7 @@ Partial Public Class GeODinDockableWindow
 
     End Sub
 
-    Private Sub ConMenProject_Opening(ByVal sender As System.Object, ByVal e As CancelEventArgs)
+    Private Sub ConMenProject_Opening(ByVal sender As System.Object, ByVal e As CancelEventArgs) Handles ConMenProject.Opening
         Dim lPrj As GeODinProject
         Dim lPrjImport As Boolean
 
@@ -218,11 +218,11 @@ Partial Public Class GeODinDockableWindow
         TSItemProjectRemove.Enabled = Not (lPrjImport)
     End Sub
 
-    Private Sub TSItemProjectOpen_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemProjectOpen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemProjectOpen.Click
         TVwDatabases.SelectedNode.Expand()
     End Sub
 
-    Private Sub TSItemProjectUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemProjectUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemProjectUpdate.Click
         Dim lPrj As GeODinProject
         Dim lNode As TreeNode
         Dim ItemNode As TreeNode
@@ -255,7 +255,7 @@ Partial Public Class GeODinDockableWindow
     ''' <summary>
     ''' Clearing PrjOpen before rebuilding the project node makes the node reflect the closed state.
     ''' </summary>
-    Private Sub TSItemProjectClose_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemProjectClose_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemProjectClose.Click
         Try
             Dim lPrj As GeODinProject = CType(TVwDatabases.SelectedNode.Tag, GeODinProject)
 
@@ -271,7 +271,7 @@ Partial Public Class GeODinDockableWindow
     ''' lMxDoc is read from the application document before the Try block, so a failing cast there
     ''' is not caught.
     ''' </summary>
-    Private Sub TSItemProjectRemove_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemProjectRemove_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemProjectRemove.Click
         Dim lPrj As GeODinProject
         Dim lMxDoc As IMxDocument = CType(gGeODin.Application.Document, IMxDocument)
 
@@ -287,7 +287,7 @@ Partial Public Class GeODinDockableWindow
         End Try
     End Sub
 
-    Private Sub TSItemProjectLyrUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemProjectLyrUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemProjectLyrUpdate.Click
         Try
             'Layer im ACT aktualisieren und transformieren
             Dim lPrj As GeODinProject
@@ -328,7 +328,7 @@ Partial Public Class GeODinDockableWindow
         End Try
     End Sub
 
-    Private Sub TSItemProjectExtentUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemProjectExtentUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemProjectExtentUpdate.Click
         Dim lExt As String = ""
         Dim lMxD As IMap
 
@@ -359,7 +359,7 @@ Partial Public Class GeODinDockableWindow
         End Try
     End Sub
 
-    Private Sub TSItemProjectComSelLoc_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemProjectComSelLoc_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemProjectComSelLoc.Click
         If GeODinObject.Startup() Then Exit Sub
 
         Dim node As IGeODinTreeNode
@@ -409,7 +409,7 @@ Partial Public Class GeODinDockableWindow
     ''' shown again. A node tagged with an EnumDesc value is a grouping node. A node tagged with a
     ''' GeODinQuery is a single query.
     ''' </summary>
-    Private Sub ConMenQuery_Opening(ByVal sender As System.Object, ByVal e As CancelEventArgs)
+    Private Sub ConMenQuery_Opening(ByVal sender As System.Object, ByVal e As CancelEventArgs) Handles ConMenQuery.Opening
         Dim qry As GeODinQuery
 
         ConMenProject.Name = TVwDatabases.SelectedNode.Name

@@ -83,7 +83,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' Select Menu Query All
-    Private Sub TSItemQueryAppSelLocAll_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryAppSelLocAll_Click(sender As Object, e As EventArgs) Handles TSItemQueryAppSelLocAll.Click
         Dim GeObjectFType As GeODinQuery.EnumDesc
         Dim GeObjectGlqFType As Integer
 
@@ -136,20 +136,20 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' Select Menu Query App Sel Loc
-    Private Sub TSItemQueryAppSelLoc_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryAppSelLoc_Click(sender As Object, e As EventArgs) Handles TSItemQueryAppSelLoc.Click
         If GeODinObject.Startup <> 0 Then Exit Sub
         Call CType(TVwDatabases.SelectedNode.Tag, GeODinQuery).OnAppSelectLocation()
     End Sub
 
     ' Select Menu Query Reload
-    Private Sub TSItemQueryReload_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryReload_Click(sender As Object, e As EventArgs) Handles TSItemQueryReload.Click
         ' There is no Try here, so MxRefresh runs only if Refresh returns without throwing.
         Call CType(TVwDatabases.SelectedNode.Tag, GeODinQuery).Refresh(-1)
         Call MxRefresh()
     End Sub
 
     ' Select Menu Query Copy
-    Private Sub TSItemQueryCopy_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryCopy_Click(sender As Object, e As EventArgs) Handles TSItemQueryCopy.Click
         Dim CurrentQuery As GeODinQuery
         Dim NewQuery As GeODinQuery
 
@@ -169,7 +169,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' Select Menu Query New
-    Private Sub TSItemQueryNew_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryNew_Click(sender As Object, e As EventArgs) Handles TSItemQueryNew.Click
         Dim CurrDatabase As GeODinDatabase
         Dim PrjId, PrjName As String
         Dim NewQuery As GeODinQuery
@@ -203,7 +203,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' Select Menu Query Edt
-    Private Sub TSItemQueryEdt_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryEdt_Click(sender As Object, e As EventArgs) Handles TSItemQueryEdt.Click
         Dim doc As IMxDocument = CType(gGeODin.Application.Document, IMxDocument)
 
         Try
@@ -235,7 +235,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' Select Menu Query Lyr
-    Private Sub TSItemQueryLyr_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryLyr_Click(sender As Object, e As EventArgs) Handles TSItemQueryLyr.Click
         Try
             TELVIRIX.telvirixCommon.SetMouseCursor(Nothing)
             Dim ObjQuery As GeODinQuery
@@ -248,7 +248,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' Select Menu Query Rename 
-    Private Sub TSItemQueryRename_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryRename_Click(sender As Object, e As EventArgs) Handles TSItemQueryRename.Click
         Dim CurrentQuery As GeODinQuery
         Try
             CurrentQuery = CType(TVwDatabases.SelectedNode.Tag, GeODinQuery)
@@ -264,7 +264,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' Select Menu Query Remove 
-    Private Sub TSItemQueryRm_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryRm_Click(sender As Object, e As EventArgs) Handles TSItemQueryRm.Click
         Dim doc As IMxDocument = CType(gGeODin.Application.Document, IMxDocument)
         Dim pCaption As String = ""
         Dim pText As String = TSItemQueryRm.Text
@@ -308,7 +308,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' Select Menu Query Remove All
-    Private Sub TSItemQueryRmAll_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryRmAll_Click(sender As Object, e As EventArgs) Handles TSItemQueryRmAll.Click
         Dim doc As IMxDocument = CType(gGeODin.Application.Document, IMxDocument)
         Dim CurrDatabase As GeODinDatabase
         Dim CurrGeODinPrj As GeODinProject
@@ -369,7 +369,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' Select Menu Query Update All
-    Private Sub TSItemQueryUpdAll_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryUpdAll_Click(sender As Object, e As EventArgs) Handles TSItemQueryUpdAll.Click
         Dim itemGeODinType As GeODinQuery.EnumDesc = CType(TVwDatabases.SelectedNode.Tag, GeODinQuery.EnumDesc)
 
         ' Get Database and PrjID
@@ -392,7 +392,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' Select Menu Query Lyr Update
-    Private Sub TSItemQueryLyrUpdate_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryLyrUpdate_Click(sender As Object, e As EventArgs) Handles TSItemQueryLyrUpdate.Click
         TELVIRIX.telvirixCommon.SetMouseCursor(Nothing)
         Dim ObjQuery As GeODinQuery
         Dim String_TelvirixException As String = ""
@@ -418,7 +418,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' Select Menu View Select
-    Private Sub TSItemQueryLyrSelect_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryLyrSelect_Click(sender As Object, e As EventArgs) Handles TSItemQueryLyrSelect.Click
         Try
             XtnControls.Log.Debug(String.Format("{0}.{1}", Me.GetType().Name, System.Reflection.MethodBase.GetCurrentMethod().Name))
             Dim ObjQuery As GeODinQuery
@@ -432,7 +432,7 @@ Partial Public Class GeODinDockableWindow
 
 
     ' Select Menu Reload All
-    Private Sub TSItemQueryReloadAll_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryReloadAll_Click(sender As Object, e As EventArgs) Handles TSItemQueryReloadAll.Click
         Dim itemGeODinType As GeODinQuery.EnumDesc = CType(TVwDatabases.SelectedNode.Tag, GeODinQuery.EnumDesc)
 
         ' Get Database and PrjID
@@ -466,7 +466,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' Select Menu Query Lyr Update All
-    Private Sub TSItemQueryLyrUpdateAll_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryLyrUpdateAll_Click(sender As Object, e As EventArgs) Handles TSItemQueryLyrUpdateAll.Click
         Dim itemGeODinType As GeODinQuery.EnumDesc = CType(TVwDatabases.SelectedNode.Tag, GeODinQuery.EnumDesc)
         Dim CurrDatabase As GeODinDatabase
         Dim pPrjId As String
@@ -531,7 +531,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' convert to Current Extent
-    Private Sub TSItemQueryExtentCurrent_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryExtentCurrent_Click(sender As Object, e As EventArgs) Handles TSItemQueryExtentCurrent.Click
         ' The three extent handlers differ only in the extent type. A GoQueryUpdateException is
         ' held until after MxRefresh so the map is redrawn before the modal message appears.
         Dim ObjException As GoQueryUpdateException = Nothing
@@ -552,7 +552,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' convert to Fixed Extent
-    Private Sub TSItemQueryExtentFixed_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryExtentFixed_Click(sender As Object, e As EventArgs) Handles TSItemQueryExtentFixed.Click
         Dim ObjException As GoQueryUpdateException = Nothing
         Call TELVIRIX.telvirixCommon.SetMouseCursor(Nothing)
         Dim ObjQuery As GeODinQuery
@@ -571,7 +571,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' convert to full extent
-    Private Sub TSItemQueryExtentFull_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryExtentFull_Click(sender As Object, e As EventArgs) Handles TSItemQueryExtentFull.Click
         Dim ObjException As GoQueryUpdateException = Nothing
         Call TELVIRIX.telvirixCommon.SetMouseCursor(Nothing)
         Dim ObjQuery As GeODinQuery
@@ -590,7 +590,7 @@ Partial Public Class GeODinDockableWindow
     End Sub
 
     ' update all queries with current extent
-    Private Sub TSItemQueryExtentUpdate_Click(sender As Object, e As EventArgs)
+    Private Sub TSItemQueryExtentUpdate_Click(sender As Object, e As EventArgs) Handles TSItemQueryExtentUpdate.Click
         Dim String_QueryExceptions As String = ""
         Dim ObjQuery As GeODinQuery
 

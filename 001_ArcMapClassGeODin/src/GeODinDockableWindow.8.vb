@@ -16,7 +16,7 @@ Partial Public Class GeODinDockableWindow
     Implements ESRI.ArcGIS.Framework.IDockableWindowImageDef
     Implements IXtnExplorer
 
-    Private Sub TVwDatabases_HelpRequested(ByVal sender As Object, ByVal hlpevent As System.Windows.Forms.HelpEventArgs)
+    Private Sub TVwDatabases_HelpRequested(ByVal sender As Object, ByVal hlpevent As System.Windows.Forms.HelpEventArgs) Handles TVwDatabases.HelpRequested
         ' Reset to the table of contents first, so that any node without a topic of its own falls
         ' back to it.
         HelpProvider1.SetHelpNavigator(TVwDatabases, HelpNavigator.TableOfContents)
@@ -55,22 +55,22 @@ Partial Public Class GeODinDockableWindow
         End Select
     End Sub
 
-    Private Sub TSItemDatabaseRootAppSelLoc_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemDatabaseRootAppSelLoc_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemDatabaseRootAppSelLoc.Click
         If GeODinObject.Startup = 0 Then
             gGeODin.App.SelectObject(Nothing, 0, "", "")
             gGeODin.App.ComObjectToTop()
         End If
     End Sub
 
-    Private Sub TSItemProps_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemProps_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemProps.Click
         gGeODin.ShowFrmProperty()
     End Sub
 
-    Private Sub TSItemDatabaseProps_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemDatabaseProps_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemDatabaseProps.Click
         ShowFrmProperty()
     End Sub
 
-    Private Sub TSItemQueryProps_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemQueryProps_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemQueryProps.Click
         ShowFrmProperty()
     End Sub
 
@@ -97,7 +97,7 @@ Partial Public Class GeODinDockableWindow
         End Try
     End Sub
 
-    Private Sub TSItemProjectProps_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSItemProjectProps_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSItemProjectProps.Click
         ShowFrmProperty()
     End Sub
 
@@ -136,7 +136,7 @@ Partial Public Class GeODinDockableWindow
         End Try
     End Sub
 
-    Private Sub labelPlaceholder_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub labelPlaceholder_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles labelPlaceholder.Click
     End Sub
 
     ''' <summary>
