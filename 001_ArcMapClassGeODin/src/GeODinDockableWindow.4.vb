@@ -310,7 +310,7 @@ Partial Public Class GeODinDockableWindow
                             aNode.Nodes.Item(.PrjID & "::" & type).Nodes.Clear()
 
                             Dim qryList As List(Of GeODinQuery)
-                            qryList = .Database.Queries.FindAll(Function(qry) (qry.QryDesc = type AndAlso qry.PrjID = .PrjID))
+                            qryList = .Database.Queries.FindAll(Function(qry) ((qry.QryDesc And GeODinQuery.EnumDesc.ClsMask) = type AndAlso qry.PrjID = .PrjID))
                             For Each qry As IGeODinTreeNode In qryList
                                 aNode.Nodes.Item(.PrjID & "::" & type).Nodes.Add(qry.GetNode)
                             Next
