@@ -470,13 +470,15 @@ Partial Public Class GeODinDockableWindow
     Friend Sub TVwDatabases_DrawNode(ByVal sender As Object, ByVal e As DrawTreeNodeEventArgs) Handles TVwDatabases.DrawNode
         e.DrawDefault = True
 
+        ' A colour is set only when it changes: under Mono every set repaints the node, which
+        ' would draw it again without end.
         If e.State = TreeNodeStates.Selected Then
-            e.Node.BackColor = SystemColors.Highlight
-            e.Node.ForeColor = SystemColors.HighlightText
+            If e.Node.BackColor <> SystemColors.Highlight Then e.Node.BackColor = SystemColors.Highlight
+            If e.Node.ForeColor <> SystemColors.HighlightText Then e.Node.ForeColor = SystemColors.HighlightText
 
         Else
-            e.Node.BackColor = CType(sender, TreeView).BackColor
-            e.Node.ForeColor = CType(sender, TreeView).ForeColor
+            If e.Node.BackColor <> CType(sender, TreeView).BackColor Then e.Node.BackColor = CType(sender, TreeView).BackColor
+            If e.Node.ForeColor <> CType(sender, TreeView).ForeColor Then e.Node.ForeColor = CType(sender, TreeView).ForeColor
         End If
     End Sub
 
