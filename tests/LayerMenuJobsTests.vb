@@ -21,7 +21,7 @@ Public Class LayerMenuJobsTests
     Implements IDisposable
 
     Private ReadOnly Host As HostFixture
-    Private ReadOnly Before As String
+    Private ReadOnly Before As Tuple(Of String, Integer)
     Private ReadOnly QNode As TreeNode
     Private ReadOnly Query As GeODinQuery
     Private ReadOnly Layer As ILayer
@@ -31,8 +31,9 @@ Public Class LayerMenuJobsTests
     Public Sub New(Host As HostFixture)
         Me.Host = Host
         Dim Settings As New GeODinExtension.Settings(Host.Extension)
-        Before = Settings.MxdFullAF
+        Before = Tuple.Create(Settings.MxdFullAF, Settings.TimeOut)
         Settings.MxdFullAF = Host.GeODinRoot
+        Settings.TimeOut = 1
         Settings.Apply()
         Item("ArcMapClassGeODin.GeODinCommand").Execute()
         Dim Opening = GetType(GeODinDockableWindow).GetMethod("ConMenDatabaseAdd_Opening", BindingFlags.NonPublic Or BindingFlags.Instance)
@@ -54,7 +55,8 @@ Public Class LayerMenuJobsTests
         End While
         Query.Database.resetState(GeODinDatabase.EnumState.DbsUsed)
         Dim Settings As New GeODinExtension.Settings(Host.Extension)
-        Settings.MxdFullAF = Before
+        Settings.MxdFullAF = Before.Item1
+        Settings.TimeOut = Before.Item2
         Settings.Apply()
     End Sub
 
