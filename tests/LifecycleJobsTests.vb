@@ -76,6 +76,11 @@ Public Class LifecycleJobsTests
     <Fact>
     Public Sub DocumentKeepsUsedDatabasesWithTheirQueriesAndAnEmptyList()
         Dim Xtn = Host.Extension
+        ' The databases of the GeODin folder, as the configuration window applies it.
+        Dim Settings As New GeODinExtension.Settings(Xtn)
+        Dim Folder = Settings.MxdFullAF
+        Settings.MxdFullAF = Host.GeODinRoot
+        Settings.Apply()
         Dim Demo = Xtn.Databases.Find(Function(d) d.Name = "Demo")
         Demo.setState(GeODinDatabase.EnumState.DbsUsed Or GeODinDatabase.EnumState.DbsOpen)
         Dim Query As New GeODinQuery(Demo, Demo.PrjID, Demo.Name, GeODinQuery.EnumDesc.XtnQuery)
@@ -102,6 +107,9 @@ Public Class LifecycleJobsTests
 
         Host.App.OpenDocument(Empty)
         Assert.Equal(0, Xtn.Databases.CountUsed)
+        Settings = New GeODinExtension.Settings(Xtn)
+        Settings.MxdFullAF = Folder
+        Settings.Apply()
     End Sub
 
     <Fact>
