@@ -125,6 +125,9 @@ Partial Public Class GeODinDatabase
                         _State = _State Or EnumState.DbsFailure
                         Throw New ApplicationException(xMsg)
                     End Try
+                    ' A data link file holds the connection string that OLE DB reads for "File Name"
+                    ' (its last line); Mono has no OLE DB to read it, so it is read here.
+                    If xCsb.ContainsKey("file name") Then xCsb.ConnectionString = IO.File.ReadAllLines(CStr(xCsb("file name"))).Last()
                     For Each xKey In xCsb.Keys
                         Select Case xKey.ToLower
                             Case "provider"

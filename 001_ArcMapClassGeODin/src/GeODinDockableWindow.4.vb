@@ -1,4 +1,4 @@
-Option Compare Text
+﻿Option Compare Text
 
 #Region "Imports"
 Imports System.Drawing
@@ -427,7 +427,7 @@ Partial Public Class GeODinDockableWindow
                     name = qry.Name
 
                 ElseIf TypeOf e.Node.Tag Is GeODinDatabase Then
-                    If m_extension.Databases.Exists(Function(db) ReferenceEquals(db.Label, e.Label)) Then
+                    If m_extension.Databases.Exists(Function(db) db.Label = e.Label) Then
                         MsgBox(String.Format(m_extension.GetResTerm("ocxXtnExplorer_e001"), vbNewLine, e.Label), MsgBoxStyle.Exclamation, Caption)
 
                     Else
@@ -470,13 +470,15 @@ Partial Public Class GeODinDockableWindow
     Friend Sub TVwDatabases_DrawNode(ByVal sender As Object, ByVal e As DrawTreeNodeEventArgs) Handles TVwDatabases.DrawNode
         e.DrawDefault = True
 
+        ' A colour is set only when it changes: Mono redraws the node on every assignment, which
+        ' raised DrawNode again without end.
         If e.State = TreeNodeStates.Selected Then
-            e.Node.BackColor = SystemColors.Highlight
-            e.Node.ForeColor = SystemColors.HighlightText
+            If e.Node.BackColor <> SystemColors.Highlight Then e.Node.BackColor = SystemColors.Highlight
+            If e.Node.ForeColor <> SystemColors.HighlightText Then e.Node.ForeColor = SystemColors.HighlightText
 
         Else
-            e.Node.BackColor = CType(sender, TreeView).BackColor
-            e.Node.ForeColor = CType(sender, TreeView).ForeColor
+            If e.Node.BackColor <> CType(sender, TreeView).BackColor Then e.Node.BackColor = CType(sender, TreeView).BackColor
+            If e.Node.ForeColor <> CType(sender, TreeView).ForeColor Then e.Node.ForeColor = CType(sender, TreeView).ForeColor
         End If
     End Sub
 
