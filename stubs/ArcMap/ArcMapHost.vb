@@ -433,6 +433,8 @@ Public Class MainForm
             If Not m_dock.TabPages.Contains(page) Then m_dock.TabPages.Add(page)
             m_dock.SelectedTab = page
         ElseIf m_pages.TryGetValue(window, page) Then
+            ' Mono's tab control fails to paint once its last page is gone: it is hidden first.
+            If m_dock.TabPages.Count = 1 Then m_viewSplit.Panel2Collapsed = True
             m_dock.TabPages.Remove(page)
         End If
         m_viewSplit.Panel2Collapsed = m_dock.TabPages.Count = 0
