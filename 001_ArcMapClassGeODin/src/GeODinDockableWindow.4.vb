@@ -427,7 +427,7 @@ Partial Public Class GeODinDockableWindow
                     name = qry.Name
 
                 ElseIf TypeOf e.Node.Tag Is GeODinDatabase Then
-                    If m_extension.Databases.Exists(Function(db) ReferenceEquals(db.Label, e.Label)) Then
+                    If m_extension.Databases.Exists(Function(db) db.Label = e.Label) Then
                         MsgBox(String.Format(m_extension.GetResTerm("ocxXtnExplorer_e001"), vbNewLine, e.Label), MsgBoxStyle.Exclamation, Caption)
 
                     Else
