@@ -1,0 +1,145 @@
+Imports System.ComponentModel
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports ArcMapClassGeODin
+Imports ArcMapClassGeODin.GeODin
+Imports Drametix.GeODinXtn
+Imports Xunit
+
+''' <summary>
+''' The Explorer's GeODin jobs: show a query, a class node, a project, the database or the root in
+''' GeODin (J23), and the property window of a tree item (J25), clicked in the items' context
+''' menus after their Opening handler ran, on the demo database.
+''' </summary>
+<Collection("Host")>
+Public Class ExplorerGeODinJobsTests
+
+    Private ReadOnly Host As HostFixture
+
+    Public Sub New(Host As HostFixture)
+        Me.Host = Host
+    End Sub
+
+#Region "Helpers"
+
+    Private Shared ReadOnly ProgField As FieldInfo = GetType(ocGeODinApplication).GetField("Prog", BindingFlags.NonPublic Or BindingFlags.Static)
+
+    ''' <summary>Sets the GeODin folder (COM timeout 1 s), shows the Explorer and adds Demo; returns the settings before.</summary>
+    Private Function OpenDemo(ByRef DW As GeODinDockableWindow) As Tuple(Of String, Integer)
+        Dim Settings As New GeODinExtension.Settings(Host.Extension)
+        Dim Before = Tuple.Create(Settings.MxdFullAF, Settings.TimeOut)
+        Settings.MxdFullAF = Host.GeODinRoot
+        Settings.TimeOut = 1
+        Settings.Apply()
+        Host.App.Document.CommandBars.Find("ArcMapClassGeODin.GeODinCommand").Execute()
+        DW = Host.Extension.DockWin
+        Opening(DW, "ConMenDatabaseAdd")
+        DW.ConMenDatabaseAdd.Items.Cast(Of ToolStripItem).First(Function(I) I.Text.Contains(GeODin.GeODinInstall.DatabaseName)).PerformClick()
+        DW.TVwDatabases.SelectedNode.Nodes("PRJ001").Expand()
+        Return Before
+    End Function
+
+    Private Sub CloseDemo(Before As Tuple(Of String, Integer))
+        Host.Extension.Databases.Find(Function(Db) Db.Name = GeODin.GeODinInstall.DatabaseName).resetState(GeODinDatabase.EnumState.DbsUsed)
+        Dim Settings As New GeODinExtension.Settings(Host.Extension)
+        Settings.MxdFullAF = Before.Item1
+        Settings.TimeOut = Before.Item2
+        Settings.Apply()
+    End Sub
+
+    ''' <summary>A right-click: the node is selected and under the mouse, the menu's Opening handler runs.</summary>
+    Private Shared Sub RightClick(DW As GeODinDockableWindow, Node As TreeNode, Menu As String)
+        DW.TVwDatabases.SelectedNode = Node
+        Cursor.Position = DW.TVwDatabases.PointToScreen(New Drawing.Point(Node.Bounds.X + 2, Node.Bounds.Y + Node.Bounds.Height \ 2))
+        Opening(DW, Menu)
+    End Sub
+
+    Private Shared Sub Opening(DW As GeODinDockableWindow, Menu As String)
+        Dim Handler = GetType(GeODinDockableWindow).GetMethod(Menu & "_Opening", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim Sender = GetType(GeODinDockableWindow).GetProperty(Menu, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(DW)
+        Handler.Invoke(DW, {Sender, New CancelEventArgs()})
+    End Sub
+
+    ''' <summary>How many objects the GeODin server has selected (its FeatureCollection export), or its message.</summary>
+    Private Shared Function Selected() As Object
+        Dim Server = CType(ProgField.GetValue(Nothing), GeODin.GeODinApplication)
+        Dim FileName = Path.GetTempFileName()
+        If Server.ExecuteMethodParams(60, "[Params]" & vbCrLf & "Method=FeatureCollection" & vbCrLf & "Filename=" & FileName) <> 0 Then Return Server.ExceptionMsg
+        Return Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(FileName))("features").Count()
+    End Function
+
+#End Region
+
+    <Fact>
+    Public Sub ShowInGeODinStopsAtTheLicenceCheckAndBehindItSelectsOnTheServer()
+        Dim DW As GeODinDockableWindow = Nothing
+        Dim Before = OpenDemo(DW)
+        Try
+            Dim DbNode = DW.TVwDatabases.SelectedNode
+            Dim PrjNode = DbNode.Nodes("PRJ001")
+            Dim ClsNode = PrjNode.Nodes("PRJ001::256")
+            Dim QryNode = ClsNode.Nodes.Cast(Of TreeNode).First(Function(N) N.Text = "Borehole")
+
+            RightClick(DW, QryNode, "ConMenQuery")
+            Dim Texts = ModalDialogs.AnswerInTurn(ModalDialogs.Press(DialogResult.Cancel), ModalDialogs.Press(DialogResult.OK))
+            DW.TSItemQueryAppSelLoc.PerformClick()
+            Assert.Equal({"GeODin", "GeODin - Module/Licence could not be found!" & vbCrLf & vbCrLf, "Retry", "Cancel",
+                          "GeODin", "GeODin-Modul - ArcGIS Extension is not licenced!" & vbCrLf & vbCrLf, "OK"}, Texts)
+            Assert.Equal(enumProgState.Available, Host.Extension.App.ComState)
+
+            ' Behind the check: the server object where openProg leaves it after a passed check.
+            ProgField.SetValue(Nothing, Activator.CreateInstance(ocGeODinApplication.getProgType()))
+            XtnBase.State.Activate(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
+            ' The query's objects (3 boreholes of PRJ001), the class node's (all 7 locations of
+            ' PRJ001), the project's (SelectLocation -1), the database's (all 12), the root's (the
+            ' database node only, nothing selected).
+            For Each Click In {Tuple.Create(QryNode, "ConMenQuery", CType(DW.TSItemQueryAppSelLoc, ToolStripItem), CObj(3)),
+                               Tuple.Create(ClsNode, "ConMenQuery", CType(DW.TSItemQueryAppSelLocAll, ToolStripItem), CObj(7)),
+                               Tuple.Create(PrjNode, "ConMenProject", CType(DW.TSItemProjectComSelLoc, ToolStripItem), CObj(7)),
+                               Tuple.Create(DbNode, "ConMenDatabase", CType(DW.TSItemDatabaseAppSelLoc, ToolStripItem), CObj(12)),
+                               Tuple.Create(DbNode.Parent, "ConMenDatabaseRoot", CType(DW.TSItemDatabaseRootAppSelLoc, ToolStripItem), CObj("No objects are selected."))}
+                RightClick(DW, Click.Item1, Click.Item2)
+                Assert.True(Click.Item3.Available AndAlso Click.Item3.Enabled, Click.Item3.Name)
+                Click.Item3.PerformClick()
+                Assert.Equal(Click.Item4, Selected())
+            Next
+        Finally
+            Host.Extension.App.ComObjectReset(True)
+            CloseDemo(Before)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PropertiesShowTheItemAndFollowTheSelection()
+        Dim DW As GeODinDockableWindow = Nothing
+        Dim Before = OpenDemo(DW)
+        Dim Window = GeODinFrmProperty.GetDockableWindow(Host.App)
+        Try
+            Dim DbNode = DW.TVwDatabases.SelectedNode
+            Dim PrjNode = DbNode.Nodes("PRJ001")
+            Dim QryNode = PrjNode.Nodes("PRJ001::256").Nodes.Cast(Of TreeNode).First(Function(N) N.Text = "Borehole")
+            Dim Grid = Host.Extension.FrmProp.PropGrid
+
+            RightClick(DW, QryNode, "ConMenQuery")
+            DW.TSItemQueryProps.PerformClick()
+            Assert.True(Window.IsVisible())
+            Dim Query = Assert.IsType(Of GeODinQuery.Settings)(Grid.SelectedObject)
+            Assert.Equal({"GeODin - Query Properties", "PRJ001", "Borehole"}, {Host.Extension.FrmProp.LabTitle.Text, Query.PrjID, CType(QryNode.Tag, GeODinQuery).Name})
+            Assert.Equal(CType(QryNode.Tag, GeODinQuery).QryExtent, Query.QryExtentType)
+            Assert.Matches("^\(-?\d+\.\d{3}, -?\d+\.\d{3}\), \(-?\d+\.\d{3}, -?\d+\.\d{3}\)$", TypeDescriptor.GetConverter(Query.QryExtent).ConvertToString(Query.QryExtent))
+
+            ' While the window is visible, selecting another node shows that node's properties.
+            DW.TVwDatabases.SelectedNode = PrjNode
+            Assert.Equal("PRJ001", Assert.IsType(Of GeODinProject.Settings)(Grid.SelectedObject).PrjID)
+            DW.TVwDatabases.SelectedNode = DbNode
+            Assert.IsType(Of GeODinDatabase.Settings)(Grid.SelectedObject)
+            DW.TVwDatabases.SelectedNode = DbNode.Parent
+            Assert.IsType(Of GeODinExtension.Settings)(Grid.SelectedObject)
+        Finally
+            Window.Show(False)
+            CloseDemo(Before)
+        End Try
+    End Sub
+
+End Class
