@@ -158,12 +158,11 @@ Partial Public Class GeODinDockableWindow
             ' NewQuery is not added to any list here. The tree rebuild below must show it, and its
             ' node is then found by GUID.
             NewQuery = New GeODinQuery(CurrentQuery)
-            ' The copy is rebuilt under the grandparent as an XtnQuery, whatever kind the source
-            ' query is.
-            Call TVwDatabases_UpdateQryTree(TVwDatabases.SelectedNode.Parent.Parent, GeODinQuery.EnumDesc.XtnQuery)
+            ' The copy is an XtnQuery, whatever kind the source query is: the grandparent's
+            ' Extension Queries class node is rebuilt and the copy's node selected there.
+            Call TVwDatabases_UpdateQryTree(TVwDatabases.SelectedNode.Parent.Parent, GeODinQuery.EnumDesc.XtnClass)
             Call TVwDatabases.SelectedNode.Expand()
-            ' If no child has the GUID as key, Item returns Nothing and the selection is cleared.
-            TVwDatabases.SelectedNode = TVwDatabases.SelectedNode.Nodes.Item(NewQuery.GUID)
+            TVwDatabases.SelectedNode = NewQuery.GetNode()
         Catch exApp As Exception
         End Try
     End Sub
@@ -340,7 +339,7 @@ Partial Public Class GeODinDockableWindow
             End If
 
             ' Get Query Refrence
-            ObjColQuery = CurrDatabase.Queries.FindAll(Function(X As GeODinQuery) (X.QryDesc = itemGeODinType And X.PrjID = pPrjId))
+            ObjColQuery = CurrDatabase.Queries.FindAll(Function(X As GeODinQuery) ((X.QryDesc And GeODinQuery.EnumDesc.ClsMask) = itemGeODinType And X.PrjID = pPrjId))
 
             ' 0 matches or 2 and more pick the plural text. Only exactly 1 picks the singular
             ' text.

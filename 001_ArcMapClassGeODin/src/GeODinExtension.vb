@@ -1675,7 +1675,9 @@ Partial Public Class GeODinExtension
 
         Dim aRect As Rectangle
 
-        GetWindowRect(CType(CType(_aoApplication.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).ActiveView.ScreenDisplay.hWnd, IntPtr), aRect)
+        ' The view's screen rectangle from WinForms (user32 GetWindowRect is not there under Mono); no view leaves it empty.
+        Dim aView = Control.FromHandle(CType(CType(_aoApplication.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).ActiveView.ScreenDisplay.hWnd, IntPtr))
+        If aView IsNot Nothing Then aRect = aView.RectangleToScreen(aView.ClientRectangle)
         Return aRect
 
     End Function

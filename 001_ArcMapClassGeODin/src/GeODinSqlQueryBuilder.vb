@@ -147,6 +147,8 @@ Public Class GeODinSqlQueryBuilder
                QueryUpdateException = exUpdate
             End Try
 
+            ' The caller redraws the map only for OK.
+            Me.DialogResult = DialogResult.OK
             Me.Close()
 
             If QueryUpdateException IsNot Nothing Then

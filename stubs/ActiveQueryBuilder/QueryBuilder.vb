@@ -16,7 +16,7 @@ Namespace ActiveDatabaseSoftware.ActiveQueryBuilder
     Public Class QueryBuilder
         Inherits UserControl
 
-        Private ReadOnly m_Tables As New ListBox With {.Dock = DockStyle.Left, .Width = 200}
+        Private ReadOnly m_Tables As New TreeView With {.Dock = DockStyle.Left, .Width = 200}
         Private ReadOnly m_Sql As New TextBox With {.Dock = DockStyle.Fill, .Multiline = True, .ScrollBars = ScrollBars.Both}
 
         ''' <summary>Raised whenever the SQL text changes.</summary>
@@ -49,20 +49,65 @@ Namespace ActiveDatabaseSoftware.ActiveQueryBuilder
         End Property
 
         ''' <summary>
-        ''' Lists the tables of the provider's connection that pass the filter. A driver without
-        ''' schema information (Mono's ODBC) leaves the list empty.
+        ''' Lists the tables of the provider's connection that pass the filter, each with its columns.
+        ''' The table names come from the ODBC catalog (SQLTables: Mono's GetSchema has no ODBC
+        ''' metadata), the columns from a schema-only read of each table.
         ''' </summary>
         Public Sub RefreshMetadata()
-            m_Tables.Items.Clear()
-            Try
-                For Each row As DataRow In DirectCast(MetadataProvider.Connection, DbConnection).GetSchema("Tables").Rows
-                    ' ODBC names the schema column TABLE_SCHEM, OLE DB TABLE_SCHEMA.
-                    Dim schema = row(If(row.Table.Columns.Contains("TABLE_SCHEM"), "TABLE_SCHEM", "TABLE_SCHEMA")).ToString
-                    If MetadataFilter.Passes(schema, row("TABLE_NAME").ToString) Then m_Tables.Items.Add(row("TABLE_NAME"))
-                Next
-            Catch ex As Exception When TypeOf ex Is NotImplementedException OrElse TypeOf ex Is NotSupportedException
-            End Try
+            m_Tables.Nodes.Clear()
+            For Each table In OdbcTables(MetadataProvider.Connection.ConnectionString)
+                If Not MetadataFilter.Passes(table.Item1, table.Item2) Then Continue For
+                Dim node = m_Tables.Nodes.Add(table.Item2)
+                Using cmd = MetadataProvider.Connection.CreateCommand()
+                    cmd.CommandText = "SELECT * FROM " & table.Item2 & " WHERE 0=1"
+                    Using reader = cmd.ExecuteReader(CommandBehavior.SchemaOnly)
+                        For Each row As DataRow In reader.GetSchemaTable().Rows
+                            node.Nodes.Add(row("ColumnName").ToString)
+                        Next
+                    End Using
+                End Using
+            Next
         End Sub
+
+        ''' <summary>The tables (schema, name) the ODBC catalog lists for a connection string.</summary>
+        Private Shared Function OdbcTables(aConnectionString As String) As List(Of Tuple(Of String, String))
+            Dim tables As New List(Of Tuple(Of String, String))
+            Dim env, dbc, stmt As IntPtr
+            Dim outLength As Short
+            SQLAllocHandle(1, IntPtr.Zero, env)
+            SQLSetEnvAttr(env, 200, New IntPtr(3), 0)
+            SQLAllocHandle(2, env, dbc)
+            If SQLDriverConnect(dbc, IntPtr.Zero, aConnectionString, -3, Nothing, 0, outLength, 0) >= 0 Then
+                SQLAllocHandle(3, dbc, stmt)
+                If SQLTables(stmt, Nothing, 0, Nothing, 0, Nothing, 0, "TABLE", -3) >= 0 Then
+                    Dim buffer(255) As Byte
+                    Dim size As IntPtr
+                    While SQLFetch(stmt) = 0
+                        ' Columns 2 and 3 of the catalog: TABLE_SCHEM, TABLE_NAME (as text).
+                        Dim names(1) As String
+                        For i = 0 To 1
+                            names(i) = If(SQLGetData(stmt, CUShort(i + 2), 1, buffer, New IntPtr(buffer.Length), size) = 0 AndAlso size.ToInt64 > 0,
+                                          System.Text.Encoding.UTF8.GetString(buffer, 0, CInt(size)), "")
+                        Next
+                        tables.Add(Tuple.Create(names(0), names(1)))
+                    End While
+                End If
+                SQLFreeHandle(3, stmt)
+                SQLDisconnect(dbc)
+            End If
+            SQLFreeHandle(2, dbc)
+            SQLFreeHandle(1, env)
+            Return tables
+        End Function
+
+        Private Declare Function SQLAllocHandle Lib "odbc32.dll" (aType As Short, aInput As IntPtr, ByRef aOutput As IntPtr) As Short
+        Private Declare Function SQLSetEnvAttr Lib "odbc32.dll" (aEnv As IntPtr, aAttribute As Integer, aValue As IntPtr, aLength As Integer) As Short
+        Private Declare Ansi Function SQLDriverConnect Lib "odbc32.dll" (aDbc As IntPtr, aWnd As IntPtr, aIn As String, aInLength As Short, aOut As Byte(), aOutMax As Short, ByRef aOutLength As Short, aCompletion As UShort) As Short
+        Private Declare Ansi Function SQLTables Lib "odbc32.dll" (aStmt As IntPtr, aCatalog As String, aCatalogLength As Short, aSchema As String, aSchemaLength As Short, aName As String, aNameLength As Short, aType As String, aTypeLength As Short) As Short
+        Private Declare Function SQLFetch Lib "odbc32.dll" (aStmt As IntPtr) As Short
+        Private Declare Function SQLGetData Lib "odbc32.dll" (aStmt As IntPtr, aColumn As UShort, aCType As Short, aBuffer As Byte(), aBufferLength As IntPtr, ByRef aLength As IntPtr) As Short
+        Private Declare Function SQLDisconnect Lib "odbc32.dll" (aDbc As IntPtr) As Short
+        Private Declare Function SQLFreeHandle Lib "odbc32.dll" (aType As Short, aHandle As IntPtr) As Short
 
 #Region "Appearance (kept, not drawn)"
         Public ReadOnly Property AddObjectFormOptions As New AddObjectFormOptions
