@@ -102,8 +102,13 @@ Namespace ActiveDatabaseSoftware.ActiveQueryBuilder
 
         Private Declare Function SQLAllocHandle Lib "odbc32.dll" (aType As Short, aInput As IntPtr, ByRef aOutput As IntPtr) As Short
         Private Declare Function SQLSetEnvAttr Lib "odbc32.dll" (aEnv As IntPtr, aAttribute As Integer, aValue As IntPtr, aLength As Integer) As Short
-        Private Declare Ansi Function SQLDriverConnect Lib "odbc32.dll" (aDbc As IntPtr, aWnd As IntPtr, aIn As String, aInLength As Short, aOut As Byte(), aOutMax As Short, ByRef aOutLength As Short, aCompletion As UShort) As Short
-        Private Declare Ansi Function SQLTables Lib "odbc32.dll" (aStmt As IntPtr, aCatalog As String, aCatalogLength As Short, aSchema As String, aSchemaLength As Short, aName As String, aNameLength As Short, aType As String, aTypeLength As Short) As Short
+        ' DllImport, not Declare: a Declare passes a String by reference (and Nothing then fails).
+        <Runtime.InteropServices.DllImport("odbc32.dll", CharSet:=Runtime.InteropServices.CharSet.Ansi)>
+        Private Shared Function SQLDriverConnect(aDbc As IntPtr, aWnd As IntPtr, aIn As String, aInLength As Short, aOut As Byte(), aOutMax As Short, ByRef aOutLength As Short, aCompletion As UShort) As Short
+        End Function
+        <Runtime.InteropServices.DllImport("odbc32.dll", CharSet:=Runtime.InteropServices.CharSet.Ansi)>
+        Private Shared Function SQLTables(aStmt As IntPtr, aCatalog As String, aCatalogLength As Short, aSchema As String, aSchemaLength As Short, aName As String, aNameLength As Short, aType As String, aTypeLength As Short) As Short
+        End Function
         Private Declare Function SQLFetch Lib "odbc32.dll" (aStmt As IntPtr) As Short
         Private Declare Function SQLGetData Lib "odbc32.dll" (aStmt As IntPtr, aColumn As UShort, aCType As Short, aBuffer As Byte(), aBufferLength As IntPtr, ByRef aLength As IntPtr) As Short
         Private Declare Function SQLDisconnect Lib "odbc32.dll" (aDbc As IntPtr) As Short
