@@ -29,6 +29,9 @@ Public Class ExplorerDatabaseJobsTests
     Private Function ShowExplorer() As String
         Dim Settings As New GeODinExtension.Settings(Host.Extension)
         Dim Before = Settings.MxdFullAF
+        ' Without a folder first, so that the databases are read afresh from geodin.ini.
+        Settings.MxdFullAF = ""
+        Settings.Apply()
         Settings.MxdFullAF = Host.GeODinRoot
         Settings.Apply()
         Host.App.Document.CommandBars.Find("ArcMapClassGeODin.GeODinCommand").Execute()

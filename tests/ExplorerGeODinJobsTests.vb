@@ -41,7 +41,9 @@ Public Class ExplorerGeODinJobsTests
     End Function
 
     Private Sub CloseDemo(Before As Tuple(Of String, Integer))
-        Host.Extension.Databases.Find(Function(Db) Db.Name = GeODin.GeODinInstall.DatabaseName).resetState(GeODinDatabase.EnumState.DbsUsed)
+        Dim Db = Host.Extension.Databases.Find(Function(D) D.Name = GeODin.GeODinInstall.DatabaseName)
+        Db.resetState(GeODinDatabase.EnumState.DbsUsed)
+        Host.Extension.DockWin.TVwDatabases_RemoveNode(Db)
         Dim Settings As New GeODinExtension.Settings(Host.Extension)
         Settings.MxdFullAF = Before.Item1
         Settings.TimeOut = Before.Item2

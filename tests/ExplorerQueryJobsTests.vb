@@ -53,6 +53,7 @@ Public Class ExplorerQueryJobsTests
         Dim Db = Demo()
         Db.Queries.RemoveAll(Function(Q) Q.QryDesc = GeODinQuery.EnumDesc.XtnQuery)
         Db.resetState(GeODinDatabase.EnumState.DbsUsed)
+        Host.Extension.DockWin.TVwDatabases_RemoveNode(Db)
     End Sub
 
     Private Sub Raise(Handler As String, Menu As ContextMenuStrip)

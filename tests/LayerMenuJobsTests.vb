@@ -54,6 +54,7 @@ Public Class LayerMenuJobsTests
             Map.DeleteLayer(Map.Layers().Next())
         End While
         Query.Database.resetState(GeODinDatabase.EnumState.DbsUsed)
+        Host.Extension.DockWin.TVwDatabases_RemoveNode(Query.Database)
         Dim Settings As New GeODinExtension.Settings(Host.Extension)
         Settings.MxdFullAF = Before.Item1
         Settings.TimeOut = Before.Item2

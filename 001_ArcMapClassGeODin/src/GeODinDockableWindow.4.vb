@@ -261,8 +261,8 @@ Partial Public Class GeODinDockableWindow
             dbNode.Collapse()
 
         Else
-            ' A database that is neither failed, open nor used loses its node entirely.
-            dbNode.Nodes.Clear()
+            ' A database that is neither failed, open nor used loses its node; the node keeps its
+            ' class nodes, so that it opens again on expanding when the database is added again.
             dbNode.Remove()
         End If
     End Sub
