@@ -54,22 +54,9 @@ Public Class ExplorerDatabaseJobsTests
         Settings.Apply()
     End Sub
 
-    ''' <summary>Runs a menu's Opening handler, as the menu does before it shows.</summary>
-    Private Shared Sub Opening(Handler As String, Menu As ContextMenuStrip)
-        GetType(GeODinDockableWindow).GetMethod(Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Host_DW(), {Menu, New CancelEventArgs()})
-    End Sub
-
     Private Shared Function Host_DW() As GeODinDockableWindow
         Return GeODinModule.gGeODin.DockWin
     End Function
-
-    ''' <summary>Opens the database menu on a node: the mouse over the node, the node selected.</summary>
-    Private Shared Sub DatabaseMenu(Node As TreeNode)
-        Dim Tree = Host_DW().TVwDatabases
-        Tree.SelectedNode = Node
-        Cursor.Position = Tree.PointToScreen(New Drawing.Point(Node.Bounds.X + 4, Node.Bounds.Y + 4))
-        Opening("ConMenDatabase_Opening", Host_DW().ConMenDatabase)
-    End Sub
 
     ''' <summary>Raises a tree event (DragEnter, DragDrop, AfterLabelEdit, ...) as the tree does.</summary>
     Private Shared Sub TreeEvent(Name As String, Args As EventArgs)
@@ -86,7 +73,7 @@ Public Class ExplorerDatabaseJobsTests
 
     ''' <summary>Adds the configured demo database from the add menu, as the user clicks it.</summary>
     Private Shared Function AddDemo() As TreeNode
-        Opening("ConMenDatabaseAdd_Opening", Host_DW().ConMenDatabaseAdd)
+        Opening("ConMenDatabaseAdd")
         Host_DW().ConMenDatabaseAdd.Items.Cast(Of ToolStripItem).First(Function(I) I.Text = GeODin.GeODinInstall.DatabaseName).PerformClick()
         Return Host_DW().TVwDatabases.SelectedNode
     End Function
@@ -136,7 +123,7 @@ Public Class ExplorerDatabaseJobsTests
             Assert.Equal(DragDropEffects.Link, Args.Effect)
             TreeEvent("DragDrop", Args)
             Dim UdlNode = DbNodes().Cast(Of TreeNode).Single(Function(N) N.Text = "Boreholes (udl)")
-            DatabaseMenu(UdlNode)
+            RightClick(UdlNode, "ConMenDatabase")
             Host.Extension.DockWin.TSItemDatabaseOpen.PerformClick()
             Assert.Equal(2, UdlNode.Nodes.Cast(Of TreeNode).Count(Function(N) TypeOf N.Tag Is GeODinProject))
 
@@ -162,14 +149,14 @@ Public Class ExplorerDatabaseJobsTests
             Dim Node = DbNodes()(Db.GUID)
 
             ' Edit: the connection dialog shows the string, the new one is kept.
-            DatabaseMenu(Node)
+            RightClick(Node, "ConMenDatabase")
             Assert.True(DW.TSItemDatabaseCnnEdit.Enabled)
             TypeConnection(DemoDsn)
             DW.TSItemDatabaseCnnEdit.PerformClick()
             Assert.Equal(DemoDsn, Db.ADOConnection)
 
             ' Rename: the label edit starts from the menu and is committed by the tree.
-            DatabaseMenu(Node)
+            RightClick(Node, "ConMenDatabase")
             Assert.True(DW.TSItemDatabaseCnnRename.Enabled)
             DW.TSItemDatabaseCnnRename.PerformClick()
             TreeEvent("AfterLabelEdit", New NodeLabelEditEventArgs(Node, "Boreholes"))
@@ -177,7 +164,7 @@ Public Class ExplorerDatabaseJobsTests
             Assert.False(DW.TVwDatabases.LabelEdit)
 
             ' Remove one: asked first, then gone from the tree and no longer in use.
-            DatabaseMenu(Node)
+            RightClick(Node, "ConMenDatabase")
             Dim Texts = ModalDialogs.Answer(DialogResult.OK)
             DW.TSItemDatabaseCnnRm.PerformClick()
             Assert.Contains("Remove the database connection »Boreholes«?", Texts)
@@ -214,11 +201,11 @@ Public Class ExplorerDatabaseJobsTests
             Dim Node = AddDemo()
             Dim Db = CType(Node.Tag, GeODinDatabase)
 
-            DatabaseMenu(Node)
+            RightClick(Node, "ConMenDatabase")
             Assert.True(DW.TSItemDatabaseClose.Available)
             DW.TSItemDatabaseClose.PerformClick()
             Assert.Equal(0, Db.State And GeODinDatabase.EnumState.DbsOpen)
-            DatabaseMenu(Node)
+            RightClick(Node, "ConMenDatabase")
             Assert.True(DW.TSItemDatabaseOpen.Available)
             DW.TSItemDatabaseOpen.PerformClick()
             Assert.NotEqual(0, Db.State And GeODinDatabase.EnumState.DbsOpen)
@@ -231,7 +218,7 @@ Public Class ExplorerDatabaseJobsTests
             Assert.Equal(GeODinProject.StateEnum.PrjOpen, CType(Prj.Tag, GeODinProject).State And GeODinProject.StateEnum.PrjOpen)
             Assert.Contains("Borehole", Prj.Nodes("PRJ001::256").Nodes.Cast(Of TreeNode).Select(Function(N) N.Text))
             DW.TVwDatabases.SelectedNode = Prj
-            Opening("ConMenProject_Opening", DW.ConMenProject)
+            Opening("ConMenProject")
             Assert.True(DW.TSItemProjectUpdate.Enabled)
             Assert.False(DW.TSItemProjectRemove.Enabled)
             Prj.Nodes("PRJ001::256").Nodes.Clear()
@@ -264,7 +251,7 @@ Public Class ExplorerDatabaseJobsTests
             DW.TSItemDatabaseNew.PerformClick()
             Dim Node = DbNodes().Cast(Of TreeNode).Single(Function(N) TypeOf N.Tag Is GeODinDatabase)
             Texts = ModalDialogs.Answer(DialogResult.OK)
-            DatabaseMenu(Node)
+            RightClick(Node, "ConMenDatabase")
             DW.TSItemDatabaseCnnRename.PerformClick()
             Dim Args As New NodeLabelEditEventArgs(Node, GeODin.GeODinInstall.DatabaseName)
             TreeEvent("AfterLabelEdit", Args)

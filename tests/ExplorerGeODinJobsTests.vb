@@ -34,7 +34,7 @@ Public Class ExplorerGeODinJobsTests
         Settings.Apply()
         Host.App.Document.CommandBars.Find("ArcMapClassGeODin.GeODinCommand").Execute()
         DW = Host.Extension.DockWin
-        Opening(DW, "ConMenDatabaseAdd")
+        Opening("ConMenDatabaseAdd")
         DW.ConMenDatabaseAdd.Items.Cast(Of ToolStripItem).First(Function(I) I.Text.Contains(GeODin.GeODinInstall.DatabaseName)).PerformClick()
         DW.TVwDatabases.SelectedNode.Nodes("PRJ001").Expand()
         Return Before
@@ -51,17 +51,6 @@ Public Class ExplorerGeODinJobsTests
     End Sub
 
     ''' <summary>A right-click: the node is selected and under the mouse, the menu's Opening handler runs.</summary>
-    Private Shared Sub RightClick(DW As GeODinDockableWindow, Node As TreeNode, Menu As String)
-        DW.TVwDatabases.SelectedNode = Node
-        Cursor.Position = DW.TVwDatabases.PointToScreen(New Drawing.Point(Node.Bounds.X + 2, Node.Bounds.Y + Node.Bounds.Height \ 2))
-        Opening(DW, Menu)
-    End Sub
-
-    Private Shared Sub Opening(DW As GeODinDockableWindow, Menu As String)
-        Dim Handler = GetType(GeODinDockableWindow).GetMethod(Menu & "_Opening", BindingFlags.NonPublic Or BindingFlags.Instance)
-        Dim Sender = GetType(GeODinDockableWindow).GetProperty(Menu, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(DW)
-        Handler.Invoke(DW, {Sender, New CancelEventArgs()})
-    End Sub
 
     ''' <summary>How many objects the GeODin server has selected (its FeatureCollection export), or its message.</summary>
     Private Shared Function Selected() As Object
@@ -83,7 +72,7 @@ Public Class ExplorerGeODinJobsTests
             Dim ClsNode = PrjNode.Nodes("PRJ001::256")
             Dim QryNode = ClsNode.Nodes.Cast(Of TreeNode).First(Function(N) N.Text = "Borehole")
 
-            RightClick(DW, QryNode, "ConMenQuery")
+            RightClick(QryNode, "ConMenQuery")
             Dim Texts = ModalDialogs.AnswerInTurn(ModalDialogs.Press(DialogResult.Cancel), ModalDialogs.Press(DialogResult.OK))
             DW.TSItemQueryAppSelLoc.PerformClick()
             Assert.Equal({"GeODin", "GeODin - Module/Licence could not be found!" & vbCrLf & vbCrLf, "Retry", "Cancel",
@@ -101,7 +90,7 @@ Public Class ExplorerGeODinJobsTests
                                Tuple.Create(PrjNode, "ConMenProject", CType(DW.TSItemProjectComSelLoc, ToolStripItem), CObj(7)),
                                Tuple.Create(DbNode, "ConMenDatabase", CType(DW.TSItemDatabaseAppSelLoc, ToolStripItem), CObj(12)),
                                Tuple.Create(DbNode.Parent, "ConMenDatabaseRoot", CType(DW.TSItemDatabaseRootAppSelLoc, ToolStripItem), CObj("No objects are selected."))}
-                RightClick(DW, Click.Item1, Click.Item2)
+                RightClick(Click.Item1, Click.Item2)
                 Assert.True(Click.Item3.Available AndAlso Click.Item3.Enabled, Click.Item3.Name)
                 Click.Item3.PerformClick()
                 Assert.Equal(Click.Item4, Selected())
@@ -123,7 +112,7 @@ Public Class ExplorerGeODinJobsTests
             Dim QryNode = PrjNode.Nodes("PRJ001::256").Nodes.Cast(Of TreeNode).First(Function(N) N.Text = "Borehole")
             Dim Grid = Host.Extension.FrmProp.PropGrid
 
-            RightClick(DW, QryNode, "ConMenQuery")
+            RightClick(QryNode, "ConMenQuery")
             DW.TSItemQueryProps.PerformClick()
             Assert.True(Window.IsVisible())
             Dim Query = Assert.IsType(Of GeODinQuery.Settings)(Grid.SelectedObject)

@@ -39,7 +39,7 @@ Public Class ExplorerQueryJobsTests
         Settings.MxdFullAF = Host.GeODinRoot
         Settings.Apply()
         Host.App.Document.CommandBars.Find("ArcMapClassGeODin.GeODinCommand").Execute()
-        Raise("ConMenDatabaseAdd_Opening", DW.ConMenDatabaseAdd)
+        Opening("ConMenDatabaseAdd")
         DW.ConMenDatabaseAdd.Items.Cast(Of ToolStripItem).First(Function(I) I.Text = GeODin.GeODinInstall.DatabaseName).PerformClick()
         ' A database closed by an earlier test keeps its node: it is opened again, as "Open" does.
         If (Demo().State And GeODinDatabase.EnumState.DbsOpen) = 0 Then Demo().setState(GeODinDatabase.EnumState.DbsOpen)
@@ -56,14 +56,10 @@ Public Class ExplorerQueryJobsTests
         Host.Extension.DockWin.TVwDatabases_RemoveNode(Db)
     End Sub
 
-    Private Sub Raise(Handler As String, Menu As ContextMenuStrip)
-        GetType(GeODinDockableWindow).GetMethod(Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(DW, {Menu, New CancelEventArgs()})
-    End Sub
-
     ''' <summary>Right-click on a node: it is selected and the query menu opens.</summary>
     Private Sub QueryMenuOn(Node As TreeNode)
         DW.TVwDatabases.SelectedNode = Node
-        Raise("ConMenQuery_Opening", DW.ConMenQuery)
+        Opening("ConMenQuery")
     End Sub
 
     Private Function NewQueryIn(ExtensionQueries As TreeNode) As GeODinQuery
