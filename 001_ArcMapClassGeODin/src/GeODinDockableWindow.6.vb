@@ -496,7 +496,7 @@ Partial Public Class GeODinDockableWindow
                     ' Removing all is offered only for unavailable groups that still hold queries
                     ' with feature classes.
                     TSItemQueryRmAll.Enabled = Not (lPrjImport) AndAlso db.Queries.findQryWihtFClasses(PrjID, eDesc).Count > 0
-                    TSItemQueryUpdAll.Enabled = lPrjImport AndAlso db.Queries.findQryWihtFClasses(PrjID, eDesc).Count > 0
+                    TSItemQueryLyrUpdateAll.Enabled = lPrjImport AndAlso db.Queries.findQryWihtFClasses(PrjID, eDesc).Count > 0
                     TSItemQueryExtentUpdate.Enabled = lPrjImport AndAlso m_extension.GetQueryExtentMap(False) IsNot Nothing AndAlso db.Queries.findQryWihtCurrentExtent(PrjID, eDesc).Count > 0
             End Select
         ElseIf TypeOf TVwDatabases.SelectedNode.Tag Is GeODinQuery Then
