@@ -14,9 +14,7 @@ Public Class GxFilterFileGeODinLayouts
     Private mBasicFilter As IGxObjectFilter
 
     Public Sub New()
-        ' Creates the basic filter through its COM class id. The cast fails if the id does not
-        ' name a GxFilterBasicTypes.
-        mBasicFilter = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("52F78821-299B-11D3-9F5B-00C04F6BC69E"))), GxFilterBasicTypes)
+        mBasicFilter = New GxFilterBasicTypes
     End Sub
 
     Public Function CanChooseObject(ByVal [object] As IGxObject, ByRef result As esriDoubleClickResult) As Boolean Implements IGxObjectFilter.CanChooseObject

@@ -436,10 +436,13 @@ Namespace ESRI.ArcGIS.esriSystem
         Sub Generate()
     End Interface
 
-    ''' <summary>A class or interface id: a GUID in braces or a ProgID.</summary>
+    ''' <summary>A class or interface id: a GUID in braces or a ProgID. As in COM, the ProgID of a
+    ''' class that is there (a loaded class with that ProgId) is kept as its class GUID, read back
+    ''' as "{XXXXXXXX-...}"; any other ProgID is kept as it is.</summary>
     Public Class UID
         Implements IUID
 
+        Private Shared ReadOnly s_classIds As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Private m_value As Object
         Private m_subType As Integer
 
@@ -449,8 +452,34 @@ Namespace ESRI.ArcGIS.esriSystem
             End Get
             Set(value As Object)
                 m_value = value
+                If TypeOf value Is String AndAlso Not Guid.TryParse(CStr(value), Nothing) Then m_value = If(ClassIdOf(CStr(value)), value)
             End Set
         End Property
+
+        ''' <summary>The class GUID of the loaded class with this ProgId (ComClass or Guid attribute).</summary>
+        Private Shared Function ClassIdOf(progId As String) As String
+            Dim found As String = Nothing
+            If s_classIds.TryGetValue(progId, found) Then Return found
+            For Each asm As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
+                If asm.GlobalAssemblyCache OrElse asm.IsDynamic Then Continue For
+                Dim types As Type()
+                Try
+                    types = asm.GetTypes()
+                Catch ex As Reflection.ReflectionTypeLoadException
+                    types = Array.FindAll(ex.Types, Function(t) t IsNot Nothing)
+                End Try
+                For Each t As Type In types
+                    Dim prog = CType(Attribute.GetCustomAttribute(t, GetType(ProgIdAttribute), False), ProgIdAttribute)
+                    If prog Is Nothing OrElse Not String.Equals(prog.Value, progId, StringComparison.OrdinalIgnoreCase) Then Continue For
+                    Dim com = CType(Attribute.GetCustomAttribute(t, GetType(Microsoft.VisualBasic.ComClassAttribute), False), Microsoft.VisualBasic.ComClassAttribute)
+                    Dim g = CType(Attribute.GetCustomAttribute(t, GetType(GuidAttribute), False), GuidAttribute)
+                    Dim id As String = If(com IsNot Nothing AndAlso Guid.TryParse(com.ClassID, Nothing), com.ClassID, If(g Is Nothing, Nothing, g.Value))
+                    If id IsNot Nothing Then found = New Guid(id).ToString("B").ToUpperInvariant()
+                Next
+            Next
+            s_classIds(progId) = found
+            Return found
+        End Function
 
         Public Property SubType As Integer Implements IUID.SubType
             Get

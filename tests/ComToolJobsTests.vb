@@ -1,0 +1,109 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports ArcMapClassGeODin
+Imports ArcMapClassGeODin.GeODin
+Imports Drametix.GeODinXtn
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Carto
+Imports Xunit
+
+''' <summary>
+''' The GeODin tools of the toolbar (combo box cboComTools, layout, selection), on a GeODin layer
+''' made from the demo database through the Explorer. Jobs behind the licence check start behind it.
+''' </summary>
+<Collection("Host")>
+Public Class ComToolJobsTests
+
+    Private ReadOnly Host As HostFixture
+
+    Public Sub New(Host As HostFixture)
+        Me.Host = Host
+    End Sub
+
+#Region "Helpers"
+
+    Private Shared ReadOnly ProgField As FieldInfo = GetType(ocGeODinApplication).GetField("Prog", BindingFlags.NonPublic Or BindingFlags.Static)
+
+    ''' <summary>What openProg leaves after a passed licence check.</summary>
+    Private Shared Sub ConnectBehindLicenceCheck()
+        ProgField.SetValue(Nothing, Activator.CreateInstance(ocGeODinApplication.getProgType()))
+        XtnBase.State.Activate(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
+        XtnBase.State.Activate(DCL.State.Veltavel_GeODinXtn_GeODin_SupportsGeoJSON)
+    End Sub
+
+    ''' <summary>As a user: the Explorer adds Demo, PRJ001 opens, a double click on "Borehole"
+    ''' adds its layer (3 features) to the map.</summary>
+    Private Function BoreholeLayer() As IFeatureLayer
+        Dim Settings As New GeODinExtension.Settings(Host.Extension)
+        Settings.MxdFullAF = Host.GeODinRoot
+        Settings.Apply()
+        Host.App.Document.CommandBars.Find("ArcMapClassGeODin.GeODinCommand").Execute()
+        Dim DW = Host.Extension.DockWin
+        GetType(GeODinDockableWindow).GetMethod("ConMenDatabaseAdd_Opening", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(DW, {DW.ConMenDatabaseAdd, New System.ComponentModel.CancelEventArgs()})
+        DW.ConMenDatabaseAdd.Items.Cast(Of ToolStripItem).First(Function(I) I.Text.Contains("Demo")).PerformClick()
+        Dim DbNode = DW.TVwDatabases.SelectedNode
+        DbNode.Nodes("PRJ001").Expand()
+        Dim QNode = DbNode.Nodes("PRJ001").Nodes("PRJ001::256").Nodes.Cast(Of TreeNode).First(Function(N) N.Text = "Borehole")
+        ModalDialogs.Answer(DialogResult.OK)
+        CType(QNode.Tag, IGeODinTreeNode).OnDoubleClick(QNode)
+        Return CType(CType(Host.App.Document, IMxDocument).FocusMap.Layers().Next(), IFeatureLayer)
+    End Function
+
+    Private Sub RemoveLayer(Layer As IFeatureLayer)
+        CType(Host.App.Document, IMxDocument).FocusMap.DeleteLayer(Layer)
+        Host.Extension.Databases.Find(Function(Db) Db.Name = GeODin.GeODinInstall.DatabaseName).resetState(GeODinDatabase.EnumState.DbsUsed)
+    End Sub
+
+    Private Function Item(Name As String) As ArcMap.HostCommandItem
+        Return CType(Host.App.Document.CommandBars.Find("ArcMapClassGeODin." & Name), ArcMap.HostCommandItem)
+    End Function
+
+#End Region
+
+    ''' <summary>J28: the combo box lists the GeODin tools and keeps the choice; the layout button
+    ''' picks a .glo file for it. Without a connection both are disabled.</summary>
+    <Fact>
+    Public Sub ToolComboListsTheToolsKeepsTheChoiceAndTheLayoutButtonPicksALayout()
+        Dim Layer = BoreholeLayer()
+        Dim Combo = Item("cboComTools")
+        Dim Tools = CType(Combo.Command, cboComTools)
+        Dim Layout = Item("cmdComToolLayout")
+        Dim Glo = Path.Combine(Path.GetTempPath(), "ComToolJobsTests_" & Path.GetRandomFileName() & ".glo")
+        File.WriteAllText(Glo, "")
+        Dim Before = ArcMapClassGeODin.GeODinXtn.ocSettings.GetProperty("comToolDescSelected")
+        Try
+            Assert.False(Tools.Enabled)
+            Assert.False(CType(Layout.Command, cmdComToolLayout).Enabled)
+
+            ConnectBehindLicenceCheck()
+            Assert.True(Tools.Enabled)
+            Assert.Equal(9, Combo.ComboHook.Texts.Count)
+            Assert.Contains("Show Graphic as Picture", Combo.ComboHook.Texts)
+            Combo.ComboHook.UserSelect(Combo.ComboHook.Texts.IndexOf("Show Graphic as Picture"))
+            Assert.Equal(22, CInt(ArcMapClassGeODin.GeODinXtn.ocSettings.GetProperty("comToolDescSelected")))
+            Assert.True(CType(Layout.Command, cmdComToolLayout).Enabled)
+
+            ModalDialogs.AnswerNext(Sub(Dialog)
+                                        Dim All = New List(Of Control)
+                                        Dim Walk As Action(Of Control) = Sub(C)
+                                                                             All.Add(C)
+                                                                             For Each Child As Control In C.Controls : Walk(Child) : Next
+                                                                         End Sub
+                                        Walk(Dialog)
+                                        All.OfType(Of ComboBox).First(Function(C) C.DropDownStyle <> ComboBoxStyle.DropDownList).Text = Glo
+                                        All.OfType(Of Button).First(Function(B) B.Text.Replace("&", "") = "Open").PerformClick()
+                                    End Sub)
+            Layout.Execute()
+            Assert.Equal(Glo, Tools.SelectedTool.Layout)
+            Assert.Equal(0S, Tools.SelectedTool.GloExclamation)
+        Finally
+            Tools.SelectedTool.Layout = ""
+            ArcMapClassGeODin.GeODinXtn.ocSettings.SetProperty("comToolDescSelected", Before)
+            Host.Extension.App.ComObjectReset(True)
+            RemoveLayer(Layer)
+            File.Delete(Glo)
+        End Try
+    End Sub
+
+End Class
