@@ -1,0 +1,98 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports ArcMapClassGeODin
+Imports ArcMapClassGeODin.GeODin
+Imports Drametix.GeODinXtn
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Framework
+Imports ESRI.ArcGIS.Geometry
+Imports ESRI.ArcGIS.SystemUI
+Imports Xunit
+
+<Collection("Host")>
+Public Class IdentifyJobsTests
+    Private ReadOnly Host As HostFixture
+
+    Public Sub New(Host As HostFixture)
+        Me.Host = Host
+    End Sub
+
+    ''' <summary>The Borehole layer from the Explorer, as a double-click on the query adds it.</summary>
+    Private Function AddBoreholeLayer() As IFeatureLayer
+        Host.App.Document.CommandBars.Find("ArcMapClassGeODin.GeODinCommand").Execute()
+        Dim DW = Host.Extension.DockWin
+        GetType(GeODinDockableWindow).GetMethod("ConMenDatabaseAdd_Opening", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(DW, {DW.ConMenDatabaseAdd, New System.ComponentModel.CancelEventArgs()})
+        DW.ConMenDatabaseAdd.Items.Cast(Of ToolStripItem).First(Function(I) I.Text.Contains("Demo")).PerformClick()
+        Dim Db = DW.TVwDatabases.Nodes.Find("PRJ001", True).First()
+        Db.Expand()
+        Dim QNode = Db.Nodes("PRJ001::256").Nodes.Cast(Of TreeNode).First(Function(N) N.Text = "Borehole")
+        ModalDialogs.Answer(DialogResult.OK)
+        CType(QNode.Tag, IGeODinTreeNode).OnDoubleClick(QNode)
+        Return CType(Map.Layers().Next(), IFeatureLayer)
+    End Function
+
+    Private ReadOnly Property Map As IMap
+        Get
+            Return CType(Host.App.Document, IMxDocument).FocusMap
+        End Get
+    End Property
+
+    ''' <summary>The map view's pixel of a map point.</summary>
+    Private Function PixelOf(X As Double, Y As Double) As tagRECT
+        Dim Pixel As New tagRECT, At As New Envelope
+        At.PutCoords(X, Y, X, Y)
+        CType(Map, IActiveView).ScreenDisplay.DisplayTransformation.TransformRect(At, Pixel, 0)
+        Return Pixel
+    End Function
+
+    Private Shared Sub ConnectBehindLicenceCheck()
+        GetType(ocGeODinApplication).GetField("Prog", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Activator.CreateInstance(ocGeODinApplication.getProgType()))
+        XtnBase.State.Activate(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
+    End Sub
+
+    Private Shared Function ComboHook() As ArcMap.HostComboBoxHook
+        Return CType(GetType(cboComTools).GetField("m_CboHook", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(cboComTools.GetCboComTools()), ArcMap.HostComboBoxHook)
+    End Function
+
+    <Fact>
+    Public Sub ClickOnABoreholeIdentifiesItAndRunsTheChosenTool()
+        Dim Settings As New GeODinExtension.Settings(Host.Extension)
+        Dim Before = Settings.MxdFullAF
+        Settings.MxdFullAF = Host.GeODinRoot
+        Settings.Apply()
+        Dim Layer As IFeatureLayer = Nothing
+        Dim Selected = ComboHook().Selected
+        Try
+            Layer = AddBoreholeLayer()
+            ConnectBehindLicenceCheck()
+            Dim Item = Host.App.Document.CommandBars.Find("ArcMapClassGeODin.cmdBaseIdentify")
+            Dim Tool = CType(CType(Item, ArcMap.HostCommandItem).Command, ITool)
+            ' The first tool of the toolbar combo, "Select Object in GeODin", a hotlink.
+            ' The toolbar asks the combo whether it is enabled; that fills its list.
+            cboComTools.GetCboComTools().Enabled.ToString()
+            ComboHook().UserSelect(0)
+
+            Item.Execute()
+            Dim Feature = Layer.FeatureClass.Search(Nothing, False).NextFeature()
+            Dim P As IPoint = Feature.Shape
+            Dim Pixel = PixelOf(P.X, P.Y)
+            Tool.OnMouseDown(1, 0, Pixel.left, Pixel.top)
+            Tool.OnMouseUp(1, 0, Pixel.left, Pixel.top)
+
+            Dim Window = CType(Host.App, IDockableWindowManager).GetDockableWindow(New UID With {.Value = "{5e0d1658-c7f0-4290-b789-1b9f8e7f818e}"})
+            Dim Tree = CType(Window.UserData, ctrBaseIdentify31).tvwIdentified
+            Assert.Equal("Borehole (Harbour extension)", Tree.Nodes.Cast(Of TreeNode).Single().Text)
+            Assert.Equal(Feature.OID, CType(CType(Tree.Nodes(0).Nodes.Cast(Of TreeNode).Single().Tag, IRowIdentifyObject).Row, ESRI.ArcGIS.Geodatabase.IFeature).OID)
+            Assert.True(CType(Window.UserData, Control).Enabled)
+        Finally
+            Host.App.CurrentTool = Nothing
+            If Selected <> -1 Then ComboHook().Select(Selected)
+            If Layer IsNot Nothing Then Map.DeleteLayer(Layer)
+            Host.Extension.App.ComObjectReset(True)
+            Settings.MxdFullAF = Before
+            Settings.Apply()
+        End Try
+    End Sub
+End Class
