@@ -14,11 +14,23 @@ Imports Xunit
 ''' </summary>
 <Collection("Host")>
 Public Class ComToolJobsTests
+    Implements IDisposable
 
     Private ReadOnly Host As HostFixture
+    Private ReadOnly Demo As DemoBorehole
+    Private ReadOnly Layer As IFeatureLayer
 
+    ''' <summary>As a user: Demo added in the Explorer and "Borehole" double-clicked, which adds
+    ''' its layer (3 features) to the map.</summary>
     Public Sub New(Host As HostFixture)
         Me.Host = Host
+        Demo = New DemoBorehole(Host)
+        Layer = Demo.AddLayer()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Host.Extension.App.ComObjectReset(True)
+        Demo.Dispose()
     End Sub
 
 #Region "Helpers"
@@ -32,29 +44,6 @@ Public Class ComToolJobsTests
         XtnBase.State.Activate(DCL.State.Veltavel_GeODinXtn_GeODin_SupportsGeoJSON)
     End Sub
 
-    ''' <summary>As a user: the Explorer adds Demo, PRJ001 opens, a double click on "Borehole"
-    ''' adds its layer (3 features) to the map.</summary>
-    Private Function BoreholeLayer() As IFeatureLayer
-        Dim Settings As New GeODinExtension.Settings(Host.Extension)
-        Settings.MxdFullAF = Host.GeODinRoot
-        Settings.Apply()
-        Host.App.Document.CommandBars.Find("ArcMapClassGeODin.GeODinCommand").Execute()
-        Dim DW = Host.Extension.DockWin
-        GetType(GeODinDockableWindow).GetMethod("ConMenDatabaseAdd_Opening", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(DW, {DW.ConMenDatabaseAdd, New System.ComponentModel.CancelEventArgs()})
-        DW.ConMenDatabaseAdd.Items.Cast(Of ToolStripItem).First(Function(I) I.Text.Contains("Demo")).PerformClick()
-        Dim DbNode = DW.TVwDatabases.SelectedNode
-        DbNode.Nodes("PRJ001").Expand()
-        Dim QNode = DbNode.Nodes("PRJ001").Nodes("PRJ001::256").Nodes.Cast(Of TreeNode).First(Function(N) N.Text = "Borehole")
-        ModalDialogs.Answer(DialogResult.OK)
-        CType(QNode.Tag, IGeODinTreeNode).OnDoubleClick(QNode)
-        Return CType(CType(Host.App.Document, IMxDocument).FocusMap.Layers().Next(), IFeatureLayer)
-    End Function
-
-    Private Sub RemoveLayer(Layer As IFeatureLayer)
-        CType(Host.App.Document, IMxDocument).FocusMap.DeleteLayer(Layer)
-        Host.Extension.Databases.Find(Function(Db) Db.Name = GeODin.GeODinInstall.DatabaseName).resetState(GeODinDatabase.EnumState.DbsUsed)
-    End Sub
-
     Private Function Item(Name As String) As ArcMap.HostCommandItem
         Return CType(Host.App.Document.CommandBars.Find("ArcMapClassGeODin." & Name), ArcMap.HostCommandItem)
     End Function
@@ -65,7 +54,6 @@ Public Class ComToolJobsTests
     ''' picks a .glo file for it. Without a connection both are disabled.</summary>
     <Fact>
     Public Sub ToolComboListsTheToolsKeepsTheChoiceAndTheLayoutButtonPicksALayout()
-        Dim Layer = BoreholeLayer()
         Dim Combo = Item("cboComTools")
         Dim Tools = CType(Combo.Command, cboComTools)
         Dim Layout = Item("cmdComToolLayout")
@@ -100,8 +88,6 @@ Public Class ComToolJobsTests
         Finally
             Tools.SelectedTool.Layout = ""
             ArcMapClassGeODin.GeODinXtn.ocSettings.SetProperty("comToolDescSelected", Before)
-            Host.Extension.App.ComObjectReset(True)
-            RemoveLayer(Layer)
             File.Delete(Glo)
         End Try
     End Sub

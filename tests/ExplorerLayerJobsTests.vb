@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports ArcMapClassGeODin
 Imports ESRI.ArcGIS.ArcMapUI
@@ -17,39 +16,30 @@ Public Class ExplorerLayerJobsTests
     Implements IDisposable
 
     Private ReadOnly Host As HostFixture
-    Private ReadOnly Before As String
-    Private ReadOnly QNode As TreeNode
-    Private ReadOnly Query As GeODinQuery
+    Private Demo As DemoBorehole
 
-    ''' <summary>As a user: the GeODin folder set, the Explorer shown, Demo added, PRJ001 expanded.</summary>
     Public Sub New(Host As HostFixture)
         Me.Host = Host
-        Dim Settings As New GeODinExtension.Settings(Host.Extension)
-        Before = Settings.MxdFullAF
-        Settings.MxdFullAF = Host.GeODinRoot
-        Settings.Apply()
-        Host.App.Document.CommandBars.Find("ArcMapClassGeODin.GeODinCommand").Execute()
-        ExplorerMenus.Opening("ConMenDatabaseAdd")
-        DW.ConMenDatabaseAdd.Items.Cast(Of ToolStripItem).First(Function(I) I.Text = "Demo").PerformClick()
-        Dim Prj = DW.TVwDatabases.SelectedNode.Nodes("PRJ001")
-        Prj.Expand()
-        QNode = Prj.Nodes("PRJ001::256").Nodes.Cast(Of TreeNode).First(Function(N) N.Text = "Borehole")
-        Query = CType(QNode.Tag, GeODinQuery)
+        Demo = New DemoBorehole(Host)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Doc.CurrentContentsView.SelectedItem = Nothing
-        While Map.LayerCount > 0
-            Map.DeleteLayer(Map.Layers().Next())
-        End While
-        Query.Database.resetState(GeODinDatabase.EnumState.DbsUsed)
-        DW.TVwDatabases_RemoveNode(Query.Database)
-        Dim Settings As New GeODinExtension.Settings(Host.Extension)
-        Settings.MxdFullAF = Before
-        Settings.Apply()
+        Demo.Dispose()
     End Sub
 
 #Region "Helpers"
+
+    Private ReadOnly Property QNode As TreeNode
+        Get
+            Return Demo.QNode
+        End Get
+    End Property
+
+    Private ReadOnly Property Query As GeODinQuery
+        Get
+            Return Demo.Query
+        End Get
+    End Property
 
     Private ReadOnly Property DW As GeODinDockableWindow
         Get
@@ -68,27 +58,6 @@ Public Class ExplorerLayerJobsTests
             Return Doc.FocusMap
         End Get
     End Property
-
-    ''' <summary>A double-click on the node: two mouse-downs, then the double-click timer's ticks
-    ''' until the double-click time is up.</summary>
-    Private Sub DoubleClick(Node As TreeNode)
-        Node.EnsureVisible()
-        Dim MouseDown = GetType(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance)
-        Dim At As New MouseEventArgs(MouseButtons.Left, 1, Node.Bounds.X + 2, Node.Bounds.Y + Node.Bounds.Height \ 2, 0)
-        MouseDown.Invoke(DW.TVwDatabases, {At})
-        MouseDown.Invoke(DW.TVwDatabases, {At})
-        For Tick = 1 To CInt(Math.Ceiling(SystemInformation.DoubleClickTime / 100))
-            DW.doubleClickTimer_Tick(Nothing, EventArgs.Empty)
-        Next
-    End Sub
-
-    ''' <summary>The query's layer made by a double-click (the code's note on the unknown
-    ''' coordinate system answered).</summary>
-    Private Function QueryLayer() As IFeatureLayer
-        ModalDialogs.Answer(DialogResult.OK)
-        DoubleClick(QNode)
-        Return CType(Query.MapLyrRefCollection.Last().Layer, IFeatureLayer)
-    End Function
 
     ''' <summary>The LOCIDs of the query's features (B1 is 1).</summary>
     Private Function LocIDs() As String()
@@ -125,7 +94,7 @@ Public Class ExplorerLayerJobsTests
     ''' database were let go gives the points again.</summary>
     <Fact>
     Public Sub QueryRunsIntoALayerByDoubleClickAndFromTheLayerFileList()
-        Dim Layer = QueryLayer()
+        Dim Layer = Demo.AddLayer()
         Assert.Equal("Borehole (Harbour extension)", Layer.Name)
         Assert.Same(Layer, Map.Layers().Next())
         Assert.Equal({"1", "2", "3"}, LocIDs())
@@ -153,8 +122,9 @@ Public Class ExplorerLayerJobsTests
             File.Delete(Template)
         End Try
 
-        Dispose()
-        Dim Again = New ExplorerLayerJobsTests(Host).QueryLayer()
+        Demo.Dispose()
+        Demo = New DemoBorehole(Host)
+        Dim Again = Demo.AddLayer()
         Assert.Equal(3, Again.FeatureClass.FeatureCount(Nothing))
     End Sub
 
@@ -162,7 +132,7 @@ Public Class ExplorerLayerJobsTests
     ''' the project's, the database's and the root's item.</summary>
     <Fact>
     Public Sub LayersAreRefreshedFromQueryClassProjectDatabaseAndRoot()
-        QueryLayer()
+        Demo.AddLayer()
         Dim Refreshes = {Tuple.Create(QNode, "ConMenQuery", CType(DW.TSItemQueryLyrUpdate, ToolStripItem)),
                          Tuple.Create(QNode.Parent, "ConMenQuery", CType(DW.TSItemQueryLyrUpdateAll, ToolStripItem)),
                          Tuple.Create(QNode.Parent.Parent, "ConMenProject", CType(DW.TSItemProjectLyrUpdate, ToolStripItem)),
@@ -181,7 +151,7 @@ Public Class ExplorerLayerJobsTests
     ''' refused with the code's message.</summary>
     <Fact>
     Public Sub QueryExtentFollowsTheViewUntilFixedOrFull()
-        QueryLayer()
+        Demo.AddLayer()
         ViewAround(3565120.5, 5932410.2, 10)
         ' The first extent takes the database's spatial reference as the query's own, which
         ' rebuilds the class with the code's note again.
@@ -230,7 +200,7 @@ Public Class ExplorerLayerJobsTests
     ''' <summary>J24: the query's layer becomes the contents' selected item.</summary>
     <Fact>
     Public Sub QueryLayersAreSelectedInTheContents()
-        Dim Layer = QueryLayer()
+        Dim Layer = Demo.AddLayer()
         Doc.CurrentContentsView.SelectedItem = Nothing
         Run(QNode, "ConMenQuery", DW.TSItemQueryLyrSelect)
         Assert.Same(Layer, Doc.SelectedItem)

@@ -13,25 +13,25 @@ Imports Xunit
 
 <Collection("Host")>
 Public Class IdentifyJobsTests
-    Private ReadOnly Host As HostFixture
+    Implements IDisposable
 
+    Private ReadOnly Host As HostFixture
+    Private ReadOnly Demo As DemoBorehole
+    Private ReadOnly Layer As IFeatureLayer
+
+    ''' <summary>As a user: Demo added in the Explorer and "Borehole" double-clicked, which adds
+    ''' its layer (3 features) to the map.</summary>
     Public Sub New(Host As HostFixture)
         Me.Host = Host
+        Demo = New DemoBorehole(Host)
+        Layer = Demo.AddLayer()
     End Sub
 
-    ''' <summary>The Borehole layer from the Explorer, as a double-click on the query adds it.</summary>
-    Private Function AddBoreholeLayer() As IFeatureLayer
-        Host.App.Document.CommandBars.Find("ArcMapClassGeODin.GeODinCommand").Execute()
-        Dim DW = Host.Extension.DockWin
-        GetType(GeODinDockableWindow).GetMethod("ConMenDatabaseAdd_Opening", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(DW, {DW.ConMenDatabaseAdd, New System.ComponentModel.CancelEventArgs()})
-        DW.ConMenDatabaseAdd.Items.Cast(Of ToolStripItem).First(Function(I) I.Text.Contains("Demo")).PerformClick()
-        Dim Db = DW.TVwDatabases.Nodes.Find("PRJ001", True).First()
-        Db.Expand()
-        Dim QNode = Db.Nodes("PRJ001::256").Nodes.Cast(Of TreeNode).First(Function(N) N.Text = "Borehole")
-        ModalDialogs.Answer(DialogResult.OK)
-        CType(QNode.Tag, IGeODinTreeNode).OnDoubleClick(QNode)
-        Return CType(Map.Layers().Next(), IFeatureLayer)
-    End Function
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Host.App.CurrentTool = Nothing
+        Host.Extension.App.ComObjectReset(True)
+        Demo.Dispose()
+    End Sub
 
     Private ReadOnly Property Map As IMap
         Get
@@ -58,14 +58,8 @@ Public Class IdentifyJobsTests
 
     <Fact>
     Public Sub ClickOnABoreholeIdentifiesItAndRunsTheChosenTool()
-        Dim Settings As New GeODinExtension.Settings(Host.Extension)
-        Dim Before = Settings.MxdFullAF
-        Settings.MxdFullAF = Host.GeODinRoot
-        Settings.Apply()
-        Dim Layer As IFeatureLayer = Nothing
         Dim Selected = ComboHook().Selected
         Try
-            Layer = AddBoreholeLayer()
             ConnectBehindLicenceCheck()
             Dim Item = Host.App.Document.CommandBars.Find("ArcMapClassGeODin.cmdBaseIdentify")
             Dim Tool = CType(CType(Item, ArcMap.HostCommandItem).Command, ITool)
@@ -87,12 +81,7 @@ Public Class IdentifyJobsTests
             Assert.Equal(Feature.OID, CType(CType(Tree.Nodes(0).Nodes.Cast(Of TreeNode).Single().Tag, IRowIdentifyObject).Row, ESRI.ArcGIS.Geodatabase.IFeature).OID)
             Assert.True(CType(Window.UserData, Control).Enabled)
         Finally
-            Host.App.CurrentTool = Nothing
             If Selected <> -1 Then ComboHook().Select(Selected)
-            If Layer IsNot Nothing Then Map.DeleteLayer(Layer)
-            Host.Extension.App.ComObjectReset(True)
-            Settings.MxdFullAF = Before
-            Settings.Apply()
         End Try
     End Sub
 End Class

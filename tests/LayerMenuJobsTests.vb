@@ -21,44 +21,23 @@ Public Class LayerMenuJobsTests
     Implements IDisposable
 
     Private ReadOnly Host As HostFixture
-    Private ReadOnly Before As Tuple(Of String, Integer)
+    Private ReadOnly Demo As DemoBorehole
     Private ReadOnly QNode As TreeNode
     Private ReadOnly Query As GeODinQuery
     Private ReadOnly Layer As ILayer
 
-    ''' <summary>As a user: the GeODin folder set, the Explorer shown, Demo added, PRJ001 expanded
-    ''' and "Borehole" double-clicked, which adds its layer to the map.</summary>
+    ''' <summary>As a user: Demo added in the Explorer and "Borehole" double-clicked, which adds
+    ''' its layer to the map.</summary>
     Public Sub New(Host As HostFixture)
         Me.Host = Host
-        Dim Settings As New GeODinExtension.Settings(Host.Extension)
-        Before = Tuple.Create(Settings.MxdFullAF, Settings.TimeOut)
-        Settings.MxdFullAF = Host.GeODinRoot
-        Settings.TimeOut = 1
-        Settings.Apply()
-        Item("ArcMapClassGeODin.GeODinCommand").Execute()
-        Dim Opening = GetType(GeODinDockableWindow).GetMethod("ConMenDatabaseAdd_Opening", BindingFlags.NonPublic Or BindingFlags.Instance)
-        Opening.Invoke(DW, {DW.ConMenDatabaseAdd, New System.ComponentModel.CancelEventArgs()})
-        DW.ConMenDatabaseAdd.Items.Cast(Of ToolStripItem).First(Function(I) I.Text = "Demo").PerformClick()
-        Dim Prj = DW.TVwDatabases.SelectedNode.Nodes("PRJ001")
-        Prj.Expand()
-        QNode = Prj.Nodes("PRJ001::256").Nodes.Cast(Of TreeNode).First(Function(N) N.Text = "Borehole")
-        Query = CType(QNode.Tag, GeODinQuery)
-        ModalDialogs.Answer(DialogResult.OK)
-        CType(Query, IGeODinTreeNode).OnDoubleClick(QNode)
-        Layer = Map.Layers().Next()
+        Demo = New DemoBorehole(Host)
+        QNode = Demo.QNode
+        Query = Demo.Query
+        Layer = Demo.AddLayer()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Doc.CurrentContentsView.SelectedItem = Nothing
-        While Map.LayerCount > 0
-            Map.DeleteLayer(Map.Layers().Next())
-        End While
-        Query.Database.resetState(GeODinDatabase.EnumState.DbsUsed)
-        Host.Extension.DockWin.TVwDatabases_RemoveNode(Query.Database)
-        Dim Settings As New GeODinExtension.Settings(Host.Extension)
-        Settings.MxdFullAF = Before.Item1
-        Settings.TimeOut = Before.Item2
-        Settings.Apply()
+        Demo.Dispose()
     End Sub
 
 #Region "Helpers"
