@@ -84,4 +84,60 @@ Public Class IdentifyJobsTests
             If Selected <> -1 Then ComboHook().Select(Selected)
         End Try
     End Sub
+    Private Function Feature(OID As Integer) As ESRI.ArcGIS.Geodatabase.IFeature
+        Return Layer.FeatureClass.GetFeature(OID)
+    End Function
+
+    Private Function SelectedIDs() As Integer()
+        Return CType(CType(Layer, IFeatureSelection).SelectionSet, ESRI.ArcGIS.Geodatabase.SelectionSet).IDs.ToArray()
+    End Function
+
+    ''' <summary>A click of the left button (Shift 1: with the shift key) at the feature.</summary>
+    Private Sub ClickAt(Tool As ITool, Feature As ESRI.ArcGIS.Geodatabase.IFeature, Optional Shift As Integer = 0)
+        Dim P As IPoint = Feature.Shape
+        Dim Pixel = PixelOf(P.X, P.Y)
+        Tool.OnMouseDown(1, Shift, Pixel.left, Pixel.top)
+        Tool.OnMouseUp(1, Shift, Pixel.left, Pixel.top)
+    End Sub
+
+    ''' <summary>What the GeODin server stand-in has selected (its SQL).</summary>
+    Private Shared Function ServerSelection() As String
+        Dim Prog = GetType(ocGeODinApplication).GetField("Prog", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Return CStr(Prog.GetType().GetField("m_Selection", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Prog))
+    End Function
+
+    ''' <summary>J30: the hotlink tool is off while GeODin is not connected; connected, a click on B1
+    ''' selects it and jumps to it in GeODin; a shift-click adding B2 asks which one to jump to.</summary>
+    <Fact>
+    Public Sub HotlinkClickJumpsToTheFeatureAndSeveralHitsAskWhichOne()
+        Dim Selected = ComboHook().Selected
+        Dim Item = Host.App.Document.CommandBars.Find("ArcMapClassGeODin.cmdComToolHotlink")
+        Dim Tool = CType(CType(Item, ArcMap.HostCommandItem).Command, ITool)
+        Try
+            Assert.False(CType(Tool, ICommand).Enabled)
+            ConnectBehindLicenceCheck()
+            cboComTools.GetCboComTools().Enabled.ToString()
+            ComboHook().UserSelect(0)
+            Assert.True(CType(Tool, ICommand).Enabled)
+            Item.Execute()
+
+            ClickAt(Tool, Feature(1))
+            Assert.Equal({1}, SelectedIDs())
+            Assert.EndsWith("Q.PRJ_ID = 'PRJ001' AND Q.LOCID = 1", ServerSelection())
+
+            Dim Listed As List(Of String) = Nothing
+            ModalDialogs.AnswerNext(Sub(Dialog)
+                                        Dim List = CType(Dialog.Controls("lstBox"), ListBox)
+                                        Listed = List.Items.Cast(Of Object).Select(Function(I) List.GetItemText(I)).ToList()
+                                        List.SelectedIndex = 1
+                                        CType(Dialog.Controls("btnAccept"), Button).PerformClick()
+                                    End Sub)
+            ClickAt(Tool, Feature(2), 1)
+            Assert.Equal({"1", "2"}, Listed)
+            Assert.Equal({2}, SelectedIDs())
+            Assert.EndsWith("Q.PRJ_ID = 'PRJ001' AND Q.LOCID = 2", ServerSelection())
+        Finally
+            If Selected <> -1 Then ComboHook().Select(Selected)
+        End Try
+    End Sub
 End Class

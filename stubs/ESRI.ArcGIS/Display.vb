@@ -247,7 +247,8 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     ''' <summary>Tracks a rectangle from where the mouse is pressed to where it is let go, on the
-    ''' window of the screen display; gives the rectangle as a polygon in map units.</summary>
+    ''' window of the screen display; gives the rectangle as a polygon in map units (empty for a
+    ''' click).</summary>
     Public Class RubberRectangularPolygon
         Implements IRubberBand2
 
@@ -265,6 +266,8 @@ Namespace ESRI.ArcGIS.Display
             Dim p2 As IPoint = transformation.ToMapPoint(finish.X, finish.Y)
             Dim result As New Polygon()
             result.SpatialReference = p1.SpatialReference
+            ' A click without a drag gives an empty polygon.
+            If start = finish Then Return result
             For Each corner As Double() In {New Double() {p1.X, p1.Y}, New Double() {p2.X, p1.Y}, New Double() {p2.X, p2.Y}, New Double() {p1.X, p2.Y}}
                 Dim p As New Point()
                 p.PutCoords(corner(0), corner(1))
