@@ -6,6 +6,8 @@ Imports ArcMapClassGeODin.GeODin
 Imports Drametix.GeODinXtn
 Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Geometry
+Imports ESRI.ArcGIS.SystemUI
 Imports Xunit
 
 ''' <summary>
@@ -46,6 +48,29 @@ Public Class ComToolJobsTests
 
     Private Function Item(Name As String) As ArcMap.HostCommandItem
         Return CType(Host.App.Document.CommandBars.Find("ArcMapClassGeODin." & Name), ArcMap.HostCommandItem)
+    End Function
+
+    Private ReadOnly Property Map As IMap
+        Get
+            Return CType(Host.App.Document, IMxDocument).FocusMap
+        End Get
+    End Property
+
+    ''' <summary>As the select tool does: a rectangle dragged over the map selects the features
+    ''' in it (B1 and B2 here, or only B1).</summary>
+    Private Sub SelectBoreholes(Optional Both As Boolean = True)
+        Dim Box As New Envelope
+        Box.PutCoords(3565100, If(Both, 5932340, 5932400), 3565200, 5932420)
+        Map.SelectByShape(Box, Nothing, False)
+    End Sub
+
+    ''' <summary>Chooses a tool in the toolbar combo by its text; returns the choice before.</summary>
+    Private Function Choose(Text As String) As Object
+        Dim Before = ArcMapClassGeODin.GeODinXtn.ocSettings.GetProperty("comToolDescSelected")
+        Dim Combo = Item("cboComTools")
+        CType(Combo.Command, cboComTools).Enabled.ToString()
+        Combo.ComboHook.UserSelect(Combo.ComboHook.Texts.IndexOf(Text))
+        Return Before
     End Function
 
 #End Region
@@ -89,6 +114,46 @@ Public Class ComToolJobsTests
             Tools.SelectedTool.Layout = ""
             ArcMapClassGeODin.GeODinXtn.ocSettings.SetProperty("comToolDescSelected", Before)
             File.Delete(Glo)
+        End Try
+    End Sub
+
+    ''' <summary>J29: "Place Graphic on Map" on B1 and B2 selected with a rectangle: after the
+    ''' tool's dialog, the pictures GeODin drew for them are placed in a graphics layer of the map.
+    ''' Without a connection the selection tool is disabled.</summary>
+    <Fact>
+    Public Sub SelectionToolPlacesGeODinPicturesOfTheSelectedFeaturesOnTheMap()
+        Dim Selection = Item("cmdComToolSelection")
+        Assert.False(CType(Selection.Command, ICommand).Enabled)
+        ConnectBehindLicenceCheck()
+        Dim Before = Choose("Place Graphic on Map")
+        Dim Graphics = CType(Map.BasicGraphicsLayer, ICompositeGraphicsLayer2)
+        Dim Glo = Path.Combine(Path.GetTempPath(), "ComToolJobsTests_" & Path.GetRandomFileName() & ".glo")
+        File.WriteAllText(Glo, "")
+        Try
+            Assert.True(CType(Selection.Command, ICommand).Enabled)
+            SelectBoreholes()
+            ' The user types a layer name and a layout file, leaving each field.
+            ModalDialogs.AnswerNext(Sub(Dialog)
+                                        Dim Type = Sub(Name As String, Text As String)
+                                                       Dim Box = Dialog.Controls.Find(Name, True)(0)
+                                                       Box.Focus()
+                                                       Box.Text = Text
+                                                   End Sub
+                                        Type("txtLyrName", "Boreholes")
+                                        Type("txtGloFile", Glo)
+                                        Type("txtGlxScale", "0")
+                                        CType(Dialog.Controls.Find("btnAccept", True)(0), Button).PerformClick()
+                                        Dialog.Close()
+                                    End Sub)
+            Selection.Execute()
+            Dim Pictures = CType(Graphics.FindLayer("Boreholes"), CompositeGraphicsLayer).Elements.Cast(Of EmfPictureElement).ToList()
+            Assert.Equal(2, Pictures.Count)
+            Assert.All(Pictures, Sub(P) Assert.True(File.Exists(P.PicturePath)))
+            Assert.Contains(3565120.5, Pictures.Select(Function(P) P.Geometry.Envelope.XMin))
+        Finally
+            Graphics.DeleteLayer("Boreholes")
+            File.Delete(Glo)
+            ArcMapClassGeODin.GeODinXtn.ocSettings.SetProperty("comToolDescSelected", Before)
         End Try
     End Sub
 

@@ -611,8 +611,11 @@ Namespace ESRI.ArcGIS.Carto
             Return layer
         End Function
 
+        ''' <summary>The sub layer of this name; as ArcObjects does, an error when there is none.</summary>
         Public Function FindLayer(Name As String) As IGraphicsLayer Implements ICompositeGraphicsLayer2.FindLayer
-            Return m_subLayers.Find(Function(l) String.Equals(l.Name, Name, StringComparison.OrdinalIgnoreCase))
+            Dim layer As CompositeGraphicsLayer = m_subLayers.Find(Function(l) String.Equals(l.Name, Name, StringComparison.OrdinalIgnoreCase))
+            If layer Is Nothing Then Throw New COMException("Graphics layer " & Name & " was not found.")
+            Return layer
         End Function
 
         Public Sub DeleteLayer(Name As String) Implements ICompositeGraphicsLayer2.DeleteLayer
