@@ -6,6 +6,8 @@ Imports ArcMapClassGeODin.GeODin
 Imports Drametix.GeODinXtn
 Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.SystemUI
 Imports Xunit
@@ -73,6 +75,14 @@ Public Class ComToolJobsTests
         Return Before
     End Function
 
+    ''' <summary>The map view's pixel of a map point.</summary>
+    Private Function PixelOf(X As Double, Y As Double) As tagRECT
+        Dim Pixel As New tagRECT, At As New Envelope
+        At.PutCoords(X, Y, X, Y)
+        CType(Map, IActiveView).ScreenDisplay.DisplayTransformation.TransformRect(At, Pixel, 0)
+        Return Pixel
+    End Function
+
 #End Region
 
     ''' <summary>J28: the combo box lists the GeODin tools and keeps the choice; the layout button
@@ -123,6 +133,8 @@ Public Class ComToolJobsTests
     <Fact>
     Public Sub SelectionToolPlacesGeODinPicturesOfTheSelectedFeaturesOnTheMap()
         Dim Selection = Item("cmdComToolSelection")
+        ' The toolbar asks the combo first, then the button.
+        Assert.False(CType(Item("cboComTools").Command, cboComTools).Enabled)
         Assert.False(CType(Selection.Command, ICommand).Enabled)
         ConnectBehindLicenceCheck()
         Dim Before = Choose("Place Graphic on Map")
@@ -153,6 +165,69 @@ Public Class ComToolJobsTests
         Finally
             Graphics.DeleteLayer("Boreholes")
             File.Delete(Glo)
+            ArcMapClassGeODin.GeODinXtn.ocSettings.SetProperty("comToolDescSelected", Before)
+        End Try
+    End Sub
+
+    ''' <summary>J31: with "Show Graphic as Picture" chosen, the tool run on B1 as the hotlink tool
+    ''' runs it shows the picture window with B1 listed and GeODin's picture of it; its command hides
+    ''' and shows the window.</summary>
+    <Fact>
+    Public Sub PictureWindowShowsGeODinsPictureOfTheClickedFeatureAndItsCommandTogglesIt()
+        Dim Toggle = Item("OxFrmComToolPictureCommand")
+        Dim Window = CType(CType(Host.App, IDockableWindowManager).GetDockableWindow(New UID With {.Value = "{622bb91c-b846-4577-b4de-dd41e45fae8c}"}), ArcMap.HostDockableWindow)
+        ConnectBehindLicenceCheck()
+        Dim Before = Choose("Show Graphic as Picture")
+        Dim Tool = cboComTools.GetCboComTools().SelectedTool
+        Dim Glo = Path.Combine(Path.GetTempPath(), "ComToolJobsTests_" & Path.GetRandomFileName() & ".glo")
+        File.WriteAllText(Glo, "")
+        Try
+            Tool.Layout = Glo
+            Assert.True(CType(Toggle.Command, ICommand).Enabled)
+            ' What the hotlink tool does on a click at B1 (cmdComToolHotlink, another job's).
+            SelectBoreholes(False)
+            Tool.Execute(Layer)
+
+            Assert.True(Window.IsVisible())
+            Dim Picture = CType(Window.Content, OxComToolFrmPicture)
+            Assert.Equal(1, Picture.lstBox.Items.Count)
+            Assert.Equal(320, Picture.picBox.Image.Width)
+            Toggle.Execute()
+            Assert.False(Window.IsVisible())
+            Toggle.Execute()
+            Assert.True(Window.IsVisible())
+        Finally
+            Window.Show(False)
+            Host.App.CurrentTool = Nothing
+            Tool.Layout = ""
+            ArcMapClassGeODin.GeODinXtn.ocSettings.SetProperty("comToolDescSelected", Before)
+            File.Delete(Glo)
+        End Try
+    End Sub
+
+    ''' <summary>The selection tool's messages for harmless mistakes: nothing selected on the
+    ''' GeODin layer, a cross section of one feature; with no GeODin layer in the map it is disabled.</summary>
+    <Fact>
+    Public Sub SelectionToolTellsOfMissingSelectionAndIsDisabledWithoutAGeODinLayer()
+        Dim Selection = Item("cmdComToolSelection")
+        ConnectBehindLicenceCheck()
+        Dim Before = Choose("Select Objects in GeODin")
+        Try
+            Dim Texts = ModalDialogs.Answer(DialogResult.OK)
+            Selection.Execute()
+            Assert.Contains("No GeODin objects are selected on the map.", Texts)
+
+            Choose("Cross Section")
+            SelectBoreholes(False)
+            Texts = ModalDialogs.Answer(DialogResult.OK)
+            Selection.Execute()
+            Assert.Contains("A cross section needs at least two selected objects.", Texts)
+
+            ' The toolbar asks the combo first, then the button.
+            Map.DeleteLayer(Layer)
+            Assert.False(CType(Item("cboComTools").Command, cboComTools).Enabled)
+            Assert.False(CType(Selection.Command, ICommand).Enabled)
+        Finally
             ArcMapClassGeODin.GeODinXtn.ocSettings.SetProperty("comToolDescSelected", Before)
         End Try
     End Sub

@@ -57,7 +57,7 @@ Public NotInheritable Class OxFrmComToolPictureCommand
   ''' <summary>
   ''' Must equal the GUID of the dockable window to toggle; otherwise the command stays disabled.
   ''' </summary>
-  Const DockableWindowGuid As String = "{f7309da8-9acf-4cbd-afeb-55fb95aa643f}"
+  Const DockableWindowGuid As String = "{622bb91c-b846-4577-b4de-dd41e45fae8c}"
 #End Region
 
   Public Sub New()
