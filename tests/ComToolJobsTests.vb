@@ -6,6 +6,10 @@ Imports ArcMapClassGeODin.GeODin
 Imports Drametix.GeODinXtn
 Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Framework
+Imports ESRI.ArcGIS.Geometry
+Imports ESRI.ArcGIS.SystemUI
 Imports Xunit
 
 ''' <summary>
@@ -46,6 +50,37 @@ Public Class ComToolJobsTests
 
     Private Function Item(Name As String) As ArcMap.HostCommandItem
         Return CType(Host.App.Document.CommandBars.Find("ArcMapClassGeODin." & Name), ArcMap.HostCommandItem)
+    End Function
+
+    Private ReadOnly Property Map As IMap
+        Get
+            Return CType(Host.App.Document, IMxDocument).FocusMap
+        End Get
+    End Property
+
+    ''' <summary>As the select tool does: a rectangle dragged over the map selects the features
+    ''' in it (B1 and B2 here, or only B1).</summary>
+    Private Sub SelectBoreholes(Optional Both As Boolean = True)
+        Dim Box As New Envelope
+        Box.PutCoords(3565100, If(Both, 5932340, 5932400), 3565200, 5932420)
+        Map.SelectByShape(Box, Nothing, False)
+    End Sub
+
+    ''' <summary>Chooses a tool in the toolbar combo by its text; returns the choice before.</summary>
+    Private Function Choose(Text As String) As Object
+        Dim Before = ArcMapClassGeODin.GeODinXtn.ocSettings.GetProperty("comToolDescSelected")
+        Dim Combo = Item("cboComTools")
+        CType(Combo.Command, cboComTools).Enabled.ToString()
+        Combo.ComboHook.UserSelect(Combo.ComboHook.Texts.IndexOf(Text))
+        Return Before
+    End Function
+
+    ''' <summary>The map view's pixel of a map point.</summary>
+    Private Function PixelOf(X As Double, Y As Double) As tagRECT
+        Dim Pixel As New tagRECT, At As New Envelope
+        At.PutCoords(X, Y, X, Y)
+        CType(Map, IActiveView).ScreenDisplay.DisplayTransformation.TransformRect(At, Pixel, 0)
+        Return Pixel
     End Function
 
 #End Region
@@ -89,6 +124,111 @@ Public Class ComToolJobsTests
             Tools.SelectedTool.Layout = ""
             ArcMapClassGeODin.GeODinXtn.ocSettings.SetProperty("comToolDescSelected", Before)
             File.Delete(Glo)
+        End Try
+    End Sub
+
+    ''' <summary>J29: "Place Graphic on Map" on B1 and B2 selected with a rectangle: after the
+    ''' tool's dialog, the pictures GeODin drew for them are placed in a graphics layer of the map.
+    ''' Without a connection the selection tool is disabled.</summary>
+    <Fact>
+    Public Sub SelectionToolPlacesGeODinPicturesOfTheSelectedFeaturesOnTheMap()
+        Dim Selection = Item("cmdComToolSelection")
+        ' The toolbar asks the combo first, then the button.
+        Assert.False(CType(Item("cboComTools").Command, cboComTools).Enabled)
+        Assert.False(CType(Selection.Command, ICommand).Enabled)
+        ConnectBehindLicenceCheck()
+        Dim Before = Choose("Place Graphic on Map")
+        Dim Graphics = CType(Map.BasicGraphicsLayer, ICompositeGraphicsLayer2)
+        Dim Glo = Path.Combine(Path.GetTempPath(), "ComToolJobsTests_" & Path.GetRandomFileName() & ".glo")
+        File.WriteAllText(Glo, "")
+        Try
+            Assert.True(CType(Selection.Command, ICommand).Enabled)
+            SelectBoreholes()
+            ' The user types a layer name and a layout file, leaving each field.
+            ModalDialogs.AnswerNext(Sub(Dialog)
+                                        Dim Type = Sub(Name As String, Text As String)
+                                                       Dim Box = Dialog.Controls.Find(Name, True)(0)
+                                                       Box.Focus()
+                                                       Box.Text = Text
+                                                   End Sub
+                                        Type("txtLyrName", "Boreholes")
+                                        Type("txtGloFile", Glo)
+                                        Type("txtGlxScale", "0")
+                                        CType(Dialog.Controls.Find("btnAccept", True)(0), Button).PerformClick()
+                                        Dialog.Close()
+                                    End Sub)
+            Selection.Execute()
+            Dim Pictures = CType(Graphics.FindLayer("Boreholes"), CompositeGraphicsLayer).Elements.Cast(Of EmfPictureElement).ToList()
+            Assert.Equal(2, Pictures.Count)
+            Assert.All(Pictures, Sub(P) Assert.True(File.Exists(P.PicturePath)))
+            Assert.Contains(3565120.5, Pictures.Select(Function(P) P.Geometry.Envelope.XMin))
+        Finally
+            Graphics.DeleteLayer("Boreholes")
+            File.Delete(Glo)
+            ArcMapClassGeODin.GeODinXtn.ocSettings.SetProperty("comToolDescSelected", Before)
+        End Try
+    End Sub
+
+    ''' <summary>J31: with "Show Graphic as Picture" chosen, the tool run on B1 as the hotlink tool
+    ''' runs it shows the picture window with B1 listed and GeODin's picture of it; its command hides
+    ''' and shows the window.</summary>
+    <Fact>
+    Public Sub PictureWindowShowsGeODinsPictureOfTheClickedFeatureAndItsCommandTogglesIt()
+        Dim Toggle = Item("OxFrmComToolPictureCommand")
+        Dim Window = CType(CType(Host.App, IDockableWindowManager).GetDockableWindow(New UID With {.Value = "{622bb91c-b846-4577-b4de-dd41e45fae8c}"}), ArcMap.HostDockableWindow)
+        ConnectBehindLicenceCheck()
+        Dim Before = Choose("Show Graphic as Picture")
+        Dim Tool = cboComTools.GetCboComTools().SelectedTool
+        Dim Glo = Path.Combine(Path.GetTempPath(), "ComToolJobsTests_" & Path.GetRandomFileName() & ".glo")
+        File.WriteAllText(Glo, "")
+        Try
+            Tool.Layout = Glo
+            Assert.True(CType(Toggle.Command, ICommand).Enabled)
+            ' What the hotlink tool does on a click at B1 (cmdComToolHotlink, another job's).
+            SelectBoreholes(False)
+            Tool.Execute(Layer)
+
+            Assert.True(Window.IsVisible())
+            Dim Picture = CType(Window.Content, OxComToolFrmPicture)
+            Assert.Equal(1, Picture.lstBox.Items.Count)
+            Assert.Equal(320, Picture.picBox.Image.Width)
+            Toggle.Execute()
+            Assert.False(Window.IsVisible())
+            Toggle.Execute()
+            Assert.True(Window.IsVisible())
+        Finally
+            Window.Show(False)
+            Host.App.CurrentTool = Nothing
+            Tool.Layout = ""
+            ArcMapClassGeODin.GeODinXtn.ocSettings.SetProperty("comToolDescSelected", Before)
+            File.Delete(Glo)
+        End Try
+    End Sub
+
+    ''' <summary>The selection tool's messages for harmless mistakes: nothing selected on the
+    ''' GeODin layer, a cross section of one feature; with no GeODin layer in the map it is disabled.</summary>
+    <Fact>
+    Public Sub SelectionToolTellsOfMissingSelectionAndIsDisabledWithoutAGeODinLayer()
+        Dim Selection = Item("cmdComToolSelection")
+        ConnectBehindLicenceCheck()
+        Dim Before = Choose("Select Objects in GeODin")
+        Try
+            Dim Texts = ModalDialogs.Answer(DialogResult.OK)
+            Selection.Execute()
+            Assert.Contains("No GeODin objects are selected on the map.", Texts)
+
+            Choose("Cross Section")
+            SelectBoreholes(False)
+            Texts = ModalDialogs.Answer(DialogResult.OK)
+            Selection.Execute()
+            Assert.Contains("A cross section needs at least two selected objects.", Texts)
+
+            ' The toolbar asks the combo first, then the button.
+            Map.DeleteLayer(Layer)
+            Assert.False(CType(Item("cboComTools").Command, cboComTools).Enabled)
+            Assert.False(CType(Selection.Command, ICommand).Enabled)
+        Finally
+            ArcMapClassGeODin.GeODinXtn.ocSettings.SetProperty("comToolDescSelected", Before)
         End Try
     End Sub
 
