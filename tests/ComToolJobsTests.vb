@@ -169,9 +169,8 @@ Public Class ComToolJobsTests
         End Try
     End Sub
 
-    ''' <summary>J31: with "Show Graphic as Picture" chosen, the tool run on B1 as the hotlink tool
-    ''' runs it shows the picture window with B1 listed and GeODin's picture of it; its command hides
-    ''' and shows the window.</summary>
+    ''' <summary>J31: with "Show Graphic as Picture" chosen, a hotlink click on B1 shows the picture
+    ''' window with B1 listed and GeODin's picture of it; its command hides and shows the window.</summary>
     <Fact>
     Public Sub PictureWindowShowsGeODinsPictureOfTheClickedFeatureAndItsCommandTogglesIt()
         Dim Toggle = Item("OxFrmComToolPictureCommand")
@@ -184,9 +183,15 @@ Public Class ComToolJobsTests
         Try
             Tool.Layout = Glo
             Assert.True(CType(Toggle.Command, ICommand).Enabled)
-            ' What the hotlink tool does on a click at B1 (cmdComToolHotlink, another job's).
-            SelectBoreholes(False)
-            Tool.Execute(Layer)
+            ' A click at B1 with the hotlink tool, as a user shows a feature's picture.
+            Dim Hotlink = Item("cmdComToolHotlink")
+            Hotlink.Execute()
+            Dim B1 As IPoint = Layer.FeatureClass.GetFeature(1).Shape
+            Dim Pixel As New tagRECT, At As New Envelope
+            At.PutCoords(B1.X, B1.Y, B1.X, B1.Y)
+            CType(Map, IActiveView).ScreenDisplay.DisplayTransformation.TransformRect(At, Pixel, 0)
+            CType(Hotlink.Command, ITool).OnMouseDown(1, 0, Pixel.left, Pixel.top)
+            CType(Hotlink.Command, ITool).OnMouseUp(1, 0, Pixel.left, Pixel.top)
 
             Assert.True(Window.IsVisible())
             Dim Picture = CType(Window.Content, OxComToolFrmPicture)
