@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports ArcMapClassGeODin
 Imports ArcMapClassGeODin.GeODin
@@ -38,15 +37,6 @@ Public Class ComToolJobsTests
     End Sub
 
 #Region "Helpers"
-
-    Private Shared ReadOnly ProgField As FieldInfo = GetType(ocGeODinApplication).GetField("Prog", BindingFlags.NonPublic Or BindingFlags.Static)
-
-    ''' <summary>What openProg leaves after a passed licence check.</summary>
-    Private Shared Sub ConnectBehindLicenceCheck()
-        ProgField.SetValue(Nothing, Activator.CreateInstance(ocGeODinApplication.getProgType()))
-        XtnBase.State.Activate(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
-        XtnBase.State.Activate(DCL.State.Veltavel_GeODinXtn_GeODin_SupportsGeoJSON)
-    End Sub
 
     Private Function Item(Name As String) As ArcMap.HostCommandItem
         Return CType(Host.App.Document.CommandBars.Find("ArcMapClassGeODin." & Name), ArcMap.HostCommandItem)
@@ -99,7 +89,7 @@ Public Class ComToolJobsTests
             Assert.False(Tools.Enabled)
             Assert.False(CType(Layout.Command, cmdComToolLayout).Enabled)
 
-            ConnectBehindLicenceCheck()
+            BehindLicenceCheck.Connect()
             Assert.True(Tools.Enabled)
             Assert.Equal(9, Combo.ComboHook.Texts.Count)
             Assert.Contains("Show Graphic as Picture", Combo.ComboHook.Texts)
@@ -136,7 +126,7 @@ Public Class ComToolJobsTests
         ' The toolbar asks the combo first, then the button.
         Assert.False(CType(Item("cboComTools").Command, cboComTools).Enabled)
         Assert.False(CType(Selection.Command, ICommand).Enabled)
-        ConnectBehindLicenceCheck()
+        BehindLicenceCheck.Connect()
         Dim Before = Choose("Place Graphic on Map")
         Dim Graphics = CType(Map.BasicGraphicsLayer, ICompositeGraphicsLayer2)
         Dim Glo = Path.Combine(Path.GetTempPath(), "ComToolJobsTests_" & Path.GetRandomFileName() & ".glo")
@@ -175,7 +165,7 @@ Public Class ComToolJobsTests
     Public Sub PictureWindowShowsGeODinsPictureOfTheClickedFeatureAndItsCommandTogglesIt()
         Dim Toggle = Item("OxFrmComToolPictureCommand")
         Dim Window = CType(CType(Host.App, IDockableWindowManager).GetDockableWindow(New UID With {.Value = "{622bb91c-b846-4577-b4de-dd41e45fae8c}"}), ArcMap.HostDockableWindow)
-        ConnectBehindLicenceCheck()
+        BehindLicenceCheck.Connect()
         Dim Before = Choose("Show Graphic as Picture")
         Dim Tool = cboComTools.GetCboComTools().SelectedTool
         Dim Glo = Path.Combine(Path.GetTempPath(), "ComToolJobsTests_" & Path.GetRandomFileName() & ".glo")
@@ -215,7 +205,7 @@ Public Class ComToolJobsTests
     <Fact>
     Public Sub SelectionToolTellsOfMissingSelectionAndIsDisabledWithoutAGeODinLayer()
         Dim Selection = Item("cmdComToolSelection")
-        ConnectBehindLicenceCheck()
+        BehindLicenceCheck.Connect()
         Dim Before = Choose("Select Objects in GeODin")
         Try
             Dim Texts = ModalDialogs.Answer(DialogResult.OK)

@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports ArcMapClassGeODin
 Imports ArcMapClassGeODin.GeODin
@@ -22,8 +21,6 @@ Public Class ExplorerGeODinJobsTests
     End Sub
 
 #Region "Helpers"
-
-    Private Shared ReadOnly ProgField As FieldInfo = GetType(ocGeODinApplication).GetField("Prog", BindingFlags.NonPublic Or BindingFlags.Static)
 
     ''' <summary>Sets the GeODin folder (COM timeout 1 s), shows the Explorer and adds Demo; returns the settings before.</summary>
     Private Function OpenDemo(ByRef DW As GeODinDockableWindow) As Tuple(Of String, Integer)
@@ -54,7 +51,7 @@ Public Class ExplorerGeODinJobsTests
 
     ''' <summary>How many objects the GeODin server has selected (its FeatureCollection export), or its message.</summary>
     Private Shared Function Selected() As Object
-        Dim Server = CType(ProgField.GetValue(Nothing), GeODin.GeODinApplication)
+        Dim Server = BehindLicenceCheck.Server()
         Dim FileName = Path.GetTempFileName()
         If Server.ExecuteMethodParams(60, "[Params]" & vbCrLf & "Method=FeatureCollection" & vbCrLf & "Filename=" & FileName) <> 0 Then Return Server.ExceptionMsg
         Return Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(FileName))("features").Count()
@@ -80,8 +77,7 @@ Public Class ExplorerGeODinJobsTests
             Assert.Equal(enumProgState.Available, Host.Extension.App.ComState)
 
             ' Behind the check: the server object where openProg leaves it after a passed check.
-            ProgField.SetValue(Nothing, Activator.CreateInstance(ocGeODinApplication.getProgType()))
-            XtnBase.State.Activate(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
+            BehindLicenceCheck.Connect()
             ' The query's objects (3 boreholes of PRJ001), the class node's (all 7 locations of
             ' PRJ001), the project's (SelectLocation -1), the database's (all 12), the root's (the
             ' database node only, nothing selected).

@@ -1,5 +1,4 @@
 Imports System.ComponentModel
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports ArcMapClassGeODin
 Imports Xunit

@@ -37,16 +37,6 @@ Public Class GeODinJobsTests
         Return Before
     End Function
 
-    Private Shared ReadOnly ProgField As FieldInfo = GetType(ocGeODinApplication).GetField("Prog", BindingFlags.NonPublic Or BindingFlags.Static)
-
-    ''' <summary>What openProg leaves after a passed licence check: the server object and the
-    ''' connection state names.</summary>
-    Private Shared Sub ConnectBehindLicenceCheck()
-        ProgField.SetValue(Nothing, Activator.CreateInstance(ocGeODinApplication.getProgType()))
-        XtnBase.State.Activate(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
-        XtnBase.State.Activate(DCL.State.Veltavel_GeODinXtn_GeODin_SupportsGeoJSON)
-    End Sub
-
     Private Function Demo() As GeODinDatabase
         Return Host.Extension.Databases.Find(Function(Db) Db.Name = GeODin.GeODinInstall.DatabaseName)
     End Function
@@ -88,7 +78,7 @@ Public Class GeODinJobsTests
             Dim Query = Db.Queries.Find(Function(Q) Q.Name = "All boreholes")
             Dim Item = Host.App.Document.CommandBars.Find("ArcMapClassGeODin.GeODinCommandApp")
 
-            ConnectBehindLicenceCheck()
+            BehindLicenceCheck.Connect()
             GeODinCommandApp.Sync()
             Dim ConnectedFace = Item.FaceID
             Query.Refresh()
@@ -96,7 +86,7 @@ Public Class GeODinJobsTests
             Assert.True(Query.State(GeODinQuery.EnumState.Executable))
 
             Item.Execute()
-            Assert.Null(ProgField.GetValue(Nothing))
+            Assert.Null(BehindLicenceCheck.Server())
             Assert.Equal(enumProgState.Available, Host.Extension.App.ComState)
             Assert.False(XtnBase.State.Contains(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected))
             Assert.False(XtnBase.State.Contains(DCL.State.Veltavel_GeODinXtn_GeODin_SupportsGeoJSON))
@@ -153,7 +143,7 @@ Public Class GeODinJobsTests
         Try
             Db.setState(GeODinDatabase.EnumState.DbsOpen)
             Dim Query = Db.Queries.Find(Function(Q) Q.Name = "All boreholes")
-            ConnectBehindLicenceCheck()
+            BehindLicenceCheck.Connect()
             Query.Refresh()
             Query.FClassUpdate()
             Dim Features = Query.TryFClass()

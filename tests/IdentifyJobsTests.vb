@@ -52,11 +52,6 @@ Public Class IdentifyJobsTests
         Return Pixel
     End Function
 
-    Private Shared Sub ConnectBehindLicenceCheck()
-        GetType(ocGeODinApplication).GetField("Prog", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Activator.CreateInstance(ocGeODinApplication.getProgType()))
-        XtnBase.State.Activate(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
-    End Sub
-
     Private Shared Function ComboHook() As ArcMap.HostComboBoxHook
         Return CType(GetType(cboComTools).GetField("m_CboHook", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(cboComTools.GetCboComTools()), ArcMap.HostComboBoxHook)
     End Function
@@ -102,7 +97,7 @@ Public Class IdentifyJobsTests
 
     ''' <summary>What the GeODin server stand-in has selected (its SQL), Nothing before any jump.</summary>
     Private Shared Function ServerSelection() As String
-        Dim Prog = GetType(ocGeODinApplication).GetField("Prog", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Dim Prog = BehindLicenceCheck.Server()
         Return CStr(Prog.GetType().GetField("m_Selection", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Prog))
     End Function
 
@@ -120,7 +115,7 @@ Public Class IdentifyJobsTests
 
     <Fact>
     Public Sub ClickOnABoreholeIdentifiesItAndRunsTheChosenTool()
-        ConnectBehindLicenceCheck()
+        BehindLicenceCheck.Connect()
         ChooseFirstTool()
         Dim Tool = Item("cmdBaseIdentify")
         Tool.Execute()
@@ -138,7 +133,7 @@ Public Class IdentifyJobsTests
     ''' and zooms to a borehole, flashes it and jumps to it in GeODin.</summary>
     <Fact>
     Public Sub IdentifyWindowMenuZoomsPansFlashesAndJumps()
-        ConnectBehindLicenceCheck()
+        BehindLicenceCheck.Connect()
         ChooseFirstTool()
         Dim Tool = Item("cmdBaseIdentify")
         Tool.Execute()
@@ -177,7 +172,7 @@ Public Class IdentifyJobsTests
         ' The toolbar asks the combo first; the tools follow its state.
         Assert.False(cboComTools.GetCboComTools().Enabled)
         Assert.False(CType(Tool.Command, ICommand).Enabled)
-        ConnectBehindLicenceCheck()
+        BehindLicenceCheck.Connect()
         ChooseFirstTool()
         Assert.True(CType(Tool.Command, ICommand).Enabled)
         Tool.Execute()
@@ -205,7 +200,7 @@ Public Class IdentifyJobsTests
     ''' node, and a double-click there jumps nowhere.</summary>
     <Fact>
     Public Sub MistakesOnHotlinkAndIdentifyJumpNowhere()
-        ConnectBehindLicenceCheck()
+        BehindLicenceCheck.Connect()
         ChooseFirstTool()
         Dim Hotlink = Item("cmdComToolHotlink")
         Hotlink.Execute()

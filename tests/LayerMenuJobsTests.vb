@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports ArcMapClassGeODin
 Imports ArcMapClassGeODin.GeODin
@@ -154,10 +153,7 @@ Public Class LayerMenuJobsTests
         Assert.Contains("GeODin-Modul - ArcGIS Extension is not licenced!" & vbCrLf & vbCrLf, Texts)
         Assert.NotEqual(enumProgState.Connected, Host.Extension.App.ComState)
 
-        Dim ProgField = GetType(ocGeODinApplication).GetField("Prog", BindingFlags.NonPublic Or BindingFlags.Static)
-        Dim Server = CType(Activator.CreateInstance(ocGeODinApplication.getProgType()), GeODin.GeODinApplication)
-        ProgField.SetValue(Nothing, Server)
-        XtnBase.State.Activate(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
+        Dim Server = BehindLicenceCheck.Connect()
         Dim Export = Path.Combine(Path.GetTempPath(), "LayerMenuJobsTests.geojson")
         Try
             Run("GeODin")
