@@ -164,6 +164,31 @@ Public Class IdentifyJobsTests
         Assert.EndsWith("Q.PRJ_ID = 'PRJ001' AND Q.LOCID = 3", ServerSelection())
     End Sub
 
+    ''' <summary>J32 with a box: a drag from beside B1 to beside B2 identifies both, not B3.</summary>
+    <Fact>
+    Public Sub BoxOverTwoBoreholesIdentifiesThem()
+        BehindLicenceCheck.Connect()
+        ChooseFirstTool()
+        Dim Tool = Item("cmdBaseIdentify")
+        Tool.Execute()
+        Dim View = Control.FromHandle(New IntPtr(CType(Map, IActiveView).ScreenDisplay.hWnd))
+        Dim From = PixelOf(3565110, 5932420), [To] = PixelOf(3565190, 5932340)
+        ' Mono keeps the pressed buttons in its X11 driver: held there while the mouse moves.
+        Dim Buttons = Type.GetType("System.Windows.Forms.XplatUIX11, System.Windows.Forms").GetField("MouseState", BindingFlags.NonPublic Or BindingFlags.Static)
+        Cursor.Position = View.PointToScreen(New Drawing.Point(From.left, From.top))
+        Buttons.SetValue(Nothing, MouseButtons.Left)
+        Dim Release As New Timer With {.Interval = 50}
+        AddHandler Release.Tick, Sub()
+                                     Release.Stop()
+                                     Cursor.Position = View.PointToScreen(New Drawing.Point([To].left, [To].top))
+                                     Buttons.SetValue(Nothing, MouseButtons.None)
+                                 End Sub
+        Release.Start()
+        ClickAt(Tool, From)
+        Dim Group = IdentifyWindow().tvwIdentified.Nodes.Cast(Of TreeNode).Single()
+        Assert.Equal({"1", "2"}, Group.Nodes.Cast(Of TreeNode).Select(Function(N) N.Text))
+    End Sub
+
     ''' <summary>J30: the hotlink tool is off while GeODin is not connected; connected, a click on B1
     ''' selects it and jumps to it in GeODin; a shift-click adding B2 asks which one to jump to.</summary>
     <Fact>
