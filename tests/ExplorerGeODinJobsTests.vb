@@ -13,41 +13,21 @@ Imports Xunit
 ''' </summary>
 <Collection("Host")>
 Public Class ExplorerGeODinJobsTests
+    Implements IDisposable
 
     Private ReadOnly Host As HostFixture
+    Private ReadOnly Demo As DemoBorehole
 
     Public Sub New(Host As HostFixture)
         Me.Host = Host
+        Demo = New DemoBorehole(Host)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Demo.Dispose()
     End Sub
 
 #Region "Helpers"
-
-    ''' <summary>Sets the GeODin folder (COM timeout 1 s), shows the Explorer and adds Demo; returns the settings before.</summary>
-    Private Function OpenDemo(ByRef DW As GeODinDockableWindow) As Tuple(Of String, Integer)
-        Dim Settings As New GeODinExtension.Settings(Host.Extension)
-        Dim Before = Tuple.Create(Settings.MxdFullAF, Settings.TimeOut)
-        Settings.MxdFullAF = Host.GeODinRoot
-        Settings.TimeOut = 1
-        Settings.Apply()
-        Host.App.Document.CommandBars.Find("ArcMapClassGeODin.GeODinCommand").Execute()
-        DW = Host.Extension.DockWin
-        Opening("ConMenDatabaseAdd")
-        DW.ConMenDatabaseAdd.Items.Cast(Of ToolStripItem).First(Function(I) I.Text.Contains(GeODin.GeODinInstall.DatabaseName)).PerformClick()
-        DW.TVwDatabases.SelectedNode.Nodes("PRJ001").Expand()
-        Return Before
-    End Function
-
-    Private Sub CloseDemo(Before As Tuple(Of String, Integer))
-        Dim Db = Host.Extension.Databases.Find(Function(D) D.Name = GeODin.GeODinInstall.DatabaseName)
-        Db.resetState(GeODinDatabase.EnumState.DbsUsed)
-        Host.Extension.DockWin.TVwDatabases_RemoveNode(Db)
-        Dim Settings As New GeODinExtension.Settings(Host.Extension)
-        Settings.MxdFullAF = Before.Item1
-        Settings.TimeOut = Before.Item2
-        Settings.Apply()
-    End Sub
-
-    ''' <summary>A right-click: the node is selected and under the mouse, the menu's Opening handler runs.</summary>
 
     ''' <summary>How many objects the GeODin server has selected (its FeatureCollection export), or its message.</summary>
     Private Shared Function Selected() As Object
@@ -61,13 +41,9 @@ Public Class ExplorerGeODinJobsTests
 
     <Fact>
     Public Sub ShowInGeODinStopsAtTheLicenceCheckAndBehindItSelectsOnTheServer()
-        Dim DW As GeODinDockableWindow = Nothing
-        Dim Before = OpenDemo(DW)
+        Dim DW = Host.Extension.DockWin
+        Dim QryNode = Demo.QNode, ClsNode = QryNode.Parent, PrjNode = ClsNode.Parent, DbNode = PrjNode.Parent
         Try
-            Dim DbNode = DW.TVwDatabases.SelectedNode
-            Dim PrjNode = DbNode.Nodes("PRJ001")
-            Dim ClsNode = PrjNode.Nodes("PRJ001::256")
-            Dim QryNode = ClsNode.Nodes.Cast(Of TreeNode).First(Function(N) N.Text = "Borehole")
 
             RightClick(QryNode, "ConMenQuery")
             Dim Texts = ModalDialogs.AnswerInTurn(ModalDialogs.Press(DialogResult.Cancel), ModalDialogs.Press(DialogResult.OK))
@@ -93,19 +69,15 @@ Public Class ExplorerGeODinJobsTests
             Next
         Finally
             Host.Extension.App.ComObjectReset(True)
-            CloseDemo(Before)
         End Try
     End Sub
 
     <Fact>
     Public Sub PropertiesShowTheItemAndFollowTheSelection()
-        Dim DW As GeODinDockableWindow = Nothing
-        Dim Before = OpenDemo(DW)
+        Dim DW = Host.Extension.DockWin
+        Dim QryNode = Demo.QNode, PrjNode = QryNode.Parent.Parent, DbNode = PrjNode.Parent
         Dim Window = GeODinFrmProperty.GetDockableWindow(Host.App)
         Try
-            Dim DbNode = DW.TVwDatabases.SelectedNode
-            Dim PrjNode = DbNode.Nodes("PRJ001")
-            Dim QryNode = PrjNode.Nodes("PRJ001::256").Nodes.Cast(Of TreeNode).First(Function(N) N.Text = "Borehole")
             Dim Grid = Host.Extension.FrmProp.PropGrid
 
             RightClick(QryNode, "ConMenQuery")
@@ -125,7 +97,6 @@ Public Class ExplorerGeODinJobsTests
             Assert.IsType(Of GeODinExtension.Settings)(Grid.SelectedObject)
         Finally
             Window.Show(False)
-            CloseDemo(Before)
         End Try
     End Sub
 
