@@ -97,16 +97,7 @@ Public Class ComToolJobsTests
             Assert.Equal(22, CInt(ArcMapClassGeODin.GeODinXtn.ocSettings.GetProperty("comToolDescSelected")))
             Assert.True(CType(Layout.Command, cmdComToolLayout).Enabled)
 
-            ModalDialogs.AnswerNext(Sub(Dialog)
-                                        Dim All = New List(Of Control)
-                                        Dim Walk As Action(Of Control) = Sub(C)
-                                                                             All.Add(C)
-                                                                             For Each Child As Control In C.Controls : Walk(Child) : Next
-                                                                         End Sub
-                                        Walk(Dialog)
-                                        All.OfType(Of ComboBox).First(Function(C) C.DropDownStyle <> ComboBoxStyle.DropDownList).Text = Glo
-                                        All.OfType(Of Button).First(Function(B) B.Text.Replace("&", "") = "Open").PerformClick()
-                                    End Sub)
+            ModalDialogs.AnswerNext(ModalDialogs.FileName(Glo))
             Layout.Execute()
             Assert.Equal(Glo, Tools.SelectedTool.Layout)
             Assert.Equal(0S, Tools.SelectedTool.GloExclamation)

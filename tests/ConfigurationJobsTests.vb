@@ -46,25 +46,10 @@ Public Class ConfigurationJobsTests
     ''' still shows, sets up the answer to the dialog that follows.</summary>
     Private Shared Sub AnswerFileDialog(FileName As String, Optional AndThen As Action = Nothing)
         ModalDialogs.AnswerNext(Sub(Dialog)
-                                    Dim Controls = AllControls(Dialog).ToList()
                                     If AndThen IsNot Nothing Then AndThen()
-                                    If FileName Is Nothing Then
-                                        Controls.OfType(Of Button).First(Function(B) B.Text.Replace("&", "") = "Cancel").PerformClick()
-                                        Return
-                                    End If
-                                    Controls.OfType(Of ComboBox).First(Function(C) C.DropDownStyle <> ComboBoxStyle.DropDownList).Text = FileName
-                                    Controls.OfType(Of Button).First(Function(B) B.Text.Replace("&", "") = "Open" OrElse B.Text.Replace("&", "") = "Save").PerformClick()
+                                    ModalDialogs.FileName(FileName)(Dialog)
                                 End Sub)
     End Sub
-
-    Private Shared Iterator Function AllControls(Parent As Control) As IEnumerable(Of Control)
-        For Each Child As Control In Parent.Controls
-            Yield Child
-            For Each Grandchild In AllControls(Child)
-                Yield Grandchild
-            Next
-        Next
-    End Function
 
     ''' <summary>Presses a button of the property window, which docks in the host's window
     ''' (not shown in tests, so PerformClick would not click).</summary>

@@ -93,25 +93,6 @@ Public Class LayerMenuJobsTests
         Return Lyr
     End Function
 
-    ''' <summary>Answers the next file dialog (a form under Mono): the path typed into its file
-    ''' name box and Save pressed.</summary>
-    Private Shared Function SaveAs(FileName As String) As Action(Of Form)
-        Return Sub(Dialog)
-                   Dim Controls = AllControls(Dialog).ToList()
-                   Controls.OfType(Of ComboBox).First(Function(C) C.DropDownStyle <> ComboBoxStyle.DropDownList).Text = FileName
-                   Controls.OfType(Of Button).First(Function(B) B.Text.Replace("&", "") = "Save").PerformClick()
-               End Sub
-    End Function
-
-    Private Shared Iterator Function AllControls(Parent As Control) As IEnumerable(Of Control)
-        For Each Child As Control In Parent.Controls
-            Yield Child
-            For Each Grandchild In AllControls(Child)
-                Yield Grandchild
-            Next
-        Next
-    End Function
-
 #End Region
 
     <Fact>
@@ -178,9 +159,9 @@ Public Class LayerMenuJobsTests
             Dim States = RightClick(Layer)
             Assert.True(States("LyrFile_Conf"))
             Assert.True(States("LyrFile_User"))
-            ModalDialogs.AnswerNext(SaveAs(Saved(0)))
+            ModalDialogs.AnswerNext(ModalDialogs.FileName(Saved(0)))
             Run("LyrFile_Conf")
-            ModalDialogs.AnswerNext(SaveAs(Saved(1)))
+            ModalDialogs.AnswerNext(ModalDialogs.FileName(Saved(1)))
             Run("LyrFile_User")
             Dim Template As New LayerFile()
             Template.Open(Saved(0))
@@ -219,7 +200,7 @@ Public Class LayerMenuJobsTests
 
         Dim Cfg = ArcMapClassGeODin.GeODinXtn.ocSettings.GetSelf()
         Dim Other = Path.Combine(Path.GetTempPath(), "Wells.lyr")
-        Texts = ModalDialogs.AnswerInTurn(SaveAs(Other), ModalDialogs.Press(DialogResult.Abort))
+        Texts = ModalDialogs.AnswerInTurn(ModalDialogs.FileName(Other), ModalDialogs.Press(DialogResult.Abort))
         Run("LyrFile_User")
         Assert.Contains("is not the layer file folder" & vbCrLf & Cfg.UserLyrDir, String.Join(vbLf, Texts))
         Assert.False(File.Exists(Other))

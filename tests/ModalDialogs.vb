@@ -50,6 +50,29 @@ Public Module ModalDialogs
                End Sub
     End Function
 
+    ''' <summary>Answers a file dialog (under Mono a form): types the path into its file name box
+    ''' and presses Open/Save, or presses Cancel for Nothing.</summary>
+    Public Function FileName(Path As String) As Action(Of Form)
+        Return Sub(Dialog)
+                   Dim Controls = AllControls(Dialog).ToList()
+                   If Path Is Nothing Then
+                       Controls.OfType(Of Button).First(Function(B) B.Text.Replace("&", "") = "Cancel").PerformClick()
+                       Return
+                   End If
+                   Controls.OfType(Of ComboBox).First(Function(C) C.DropDownStyle <> ComboBoxStyle.DropDownList).Text = Path
+                   Controls.OfType(Of Button).First(Function(B) B.Text.Replace("&", "") = "Open" OrElse B.Text.Replace("&", "") = "Save").PerformClick()
+               End Sub
+    End Function
+
+    Private Iterator Function AllControls(Parent As Control) As IEnumerable(Of Control)
+        For Each Child As Control In Parent.Controls
+            Yield Child
+            For Each Grandchild In AllControls(Child)
+                Yield Grandchild
+            Next
+        Next
+    End Function
+
     Private Function AllTexts(Parent As Control) As List(Of String)
         Dim Texts As New List(Of String)
         ' Mono's message box draws its text itself: it is in the form's field msgbox_text.
