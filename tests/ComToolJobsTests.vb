@@ -65,14 +65,6 @@ Public Class ComToolJobsTests
         Return Before
     End Function
 
-    ''' <summary>The map view's pixel of a map point.</summary>
-    Private Function PixelOf(X As Double, Y As Double) As tagRECT
-        Dim Pixel As New tagRECT, At As New Envelope
-        At.PutCoords(X, Y, X, Y)
-        CType(Map, IActiveView).ScreenDisplay.DisplayTransformation.TransformRect(At, Pixel, 0)
-        Return Pixel
-    End Function
-
 #End Region
 
     ''' <summary>J28: the combo box lists the GeODin tools and keeps the choice; the layout button
@@ -168,9 +160,7 @@ Public Class ComToolJobsTests
             Dim Hotlink = Item("cmdComToolHotlink")
             Hotlink.Execute()
             Dim B1 As IPoint = Layer.FeatureClass.GetFeature(1).Shape
-            Dim Pixel As New tagRECT, At As New Envelope
-            At.PutCoords(B1.X, B1.Y, B1.X, B1.Y)
-            CType(Map, IActiveView).ScreenDisplay.DisplayTransformation.TransformRect(At, Pixel, 0)
+            Dim Pixel = Demo.PixelOf(B1.X, B1.Y)
             CType(Hotlink.Command, ITool).OnMouseDown(1, 0, Pixel.left, Pixel.top)
             CType(Hotlink.Command, ITool).OnMouseUp(1, 0, Pixel.left, Pixel.top)
 

@@ -3,6 +3,8 @@ Imports System.Windows.Forms
 Imports ArcMapClassGeODin
 Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Geometry
 
 ''' <summary>
 ''' The input of the layer tests, made as a user makes it: the GeODin folder set, the Explorer
@@ -75,6 +77,14 @@ Public Class DemoBorehole
         ModalDialogs.Answer(DialogResult.OK)
         DoubleClick(QNode)
         Return CType(Query.MapLyrRefCollection.Last().Layer, IFeatureLayer)
+    End Function
+
+    ''' <summary>The map view's pixel of a map point.</summary>
+    Public Function PixelOf(X As Double, Y As Double) As tagRECT
+        Dim Pixel As New tagRECT, At As New Envelope
+        At.PutCoords(X, Y, X, Y)
+        CType(CType(Host.App.Document, IMxDocument).FocusMap, IActiveView).ScreenDisplay.DisplayTransformation.TransformRect(At, Pixel, 0)
+        Return Pixel
     End Function
 
 End Class

@@ -44,14 +44,6 @@ Public Class IdentifyJobsTests
         End Get
     End Property
 
-    ''' <summary>The map view's pixel of a map point.</summary>
-    Private Function PixelOf(X As Double, Y As Double) As tagRECT
-        Dim Pixel As New tagRECT, At As New Envelope
-        At.PutCoords(X, Y, X, Y)
-        CType(Map, IActiveView).ScreenDisplay.DisplayTransformation.TransformRect(At, Pixel, 0)
-        Return Pixel
-    End Function
-
     Private Shared Function ComboHook() As ArcMap.HostComboBoxHook
         Return CType(GetType(cboComTools).GetField("m_CboHook", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(cboComTools.GetCboComTools()), ArcMap.HostComboBoxHook)
     End Function
@@ -87,7 +79,7 @@ Public Class IdentifyJobsTests
 
     Private Sub ClickAt(Tool As ArcMap.HostCommandItem, Feature As ESRI.ArcGIS.Geodatabase.IFeature, Optional Shift As Integer = 0)
         Dim P As IPoint = Feature.Shape
-        ClickAt(Tool, PixelOf(P.X, P.Y), Shift)
+        ClickAt(Tool, Demo.PixelOf(P.X, P.Y), Shift)
     End Sub
 
     ''' <summary>A pixel of the map view with no borehole near: its bottom-left corner.</summary>
@@ -172,7 +164,7 @@ Public Class IdentifyJobsTests
         Dim Tool = Item("cmdBaseIdentify")
         Tool.Execute()
         Dim View = Control.FromHandle(New IntPtr(CType(Map, IActiveView).ScreenDisplay.hWnd))
-        Dim From = PixelOf(3565110, 5932420), [To] = PixelOf(3565190, 5932340)
+        Dim From = Demo.PixelOf(3565110, 5932420), [To] = Demo.PixelOf(3565190, 5932340)
         ' Mono keeps the pressed buttons in its X11 driver: held there while the mouse moves.
         Dim Buttons = Type.GetType("System.Windows.Forms.XplatUIX11, System.Windows.Forms").GetField("MouseState", BindingFlags.NonPublic Or BindingFlags.Static)
         Cursor.Position = View.PointToScreen(New Drawing.Point(From.left, From.top))
