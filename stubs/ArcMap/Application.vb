@@ -27,54 +27,9 @@ Public Class HostApplication
     Friend Shared Tool As ICommandItem
     Friend Shared IsInitialized As Boolean
     Private Shared ReadOnly s_selection As New HostSelectionEnvironment()
-    Friend Shared ReadOnly Types As New Dictionary(Of String, Type)(StringComparer.OrdinalIgnoreCase)
 
     ''' <summary>The GUID of ArcMap's own table of contents window.</summary>
     Friend Shared ReadOnly TocWindowID As New Guid("368131A0-F15F-11D3-A67E-0008C7DF97B9")
-
-    ''' <summary>The class of a loaded assembly (not of the framework) whose ProgId or class GUID
-    ''' is id ("{guid}" or a ProgID), as ArcMap finds registered components; Nothing when there
-    ''' is none.</summary>
-    Public Shared Function FindClass(id As String) As Type
-        Dim key As String = If(IsGuid(id), New Guid(id).ToString("B"), id)
-        Dim found As Type = Nothing
-        If Types.TryGetValue(key, found) Then Return found
-        For Each asm As Assembly In AppDomain.CurrentDomain.GetAssemblies()
-            If asm.GlobalAssemblyCache Then Continue For
-            For Each t As Type In LoadableTypes(asm)
-                If String.Equals(ProgIdOf(t), key, StringComparison.OrdinalIgnoreCase) OrElse ClassIdOf(t) = key Then found = t
-            Next
-        Next
-        Types(key) = found
-        Return found
-    End Function
-
-    Friend Shared Function LoadableTypes(asm As Assembly) As Type()
-        If asm.IsDynamic Then Return New Type() {}
-        Try
-            Return asm.GetTypes()
-        Catch ex As ReflectionTypeLoadException
-            Return Array.FindAll(ex.Types, Function(t) t IsNot Nothing)
-        End Try
-    End Function
-
-    Friend Shared Function ProgIdOf(t As Type) As String
-        Dim a As ProgIdAttribute = CType(Attribute.GetCustomAttribute(t, GetType(ProgIdAttribute), False), ProgIdAttribute)
-        Return If(a Is Nothing, Nothing, a.Value)
-    End Function
-
-    ''' <summary>The class GUID as "{...}" from ComClassAttribute's ClassID or GuidAttribute.</summary>
-    Friend Shared Function ClassIdOf(t As Type) As String
-        Dim com As Microsoft.VisualBasic.ComClassAttribute = CType(Attribute.GetCustomAttribute(t, GetType(Microsoft.VisualBasic.ComClassAttribute), False), Microsoft.VisualBasic.ComClassAttribute)
-        If com IsNot Nothing AndAlso IsGuid(com.ClassID) Then Return New Guid(com.ClassID).ToString("B")
-        Dim g As GuidAttribute = CType(Attribute.GetCustomAttribute(t, GetType(GuidAttribute), False), GuidAttribute)
-        Return If(g Is Nothing, Nothing, New Guid(g.Value).ToString("B"))
-    End Function
-
-    Friend Shared Function IsGuid(id As String) As Boolean
-        Dim g As Guid
-        Return id IsNot Nothing AndAlso Guid.TryParse(id, g)
-    End Function
 
     ''' <summary>The string in a UID, or the identifier itself when it is a string.</summary>
     Friend Shared Function IdOf(identifier As Object) As String
@@ -107,7 +62,7 @@ Public Class HostApplication
     End Property
 
     Public Function FindExtensionByCLSID(extensionCLSID As UID) As IExtension Implements IApplication.FindExtensionByCLSID
-        Dim t As Type = FindClass(IdOf(extensionCLSID))
+        Dim t As Type = ClassRegistry.FindClass(IdOf(extensionCLSID))
         Return CType(Extensions.Find(Function(x) x.GetType() Is t), IExtension)
     End Function
 
@@ -174,8 +129,8 @@ Public Class HostApplication
     ''' beside the map.</summary>
     Public Function GetDockableWindow(guid As UID) As IDockableWindow Implements IDockableWindowManager.GetDockableWindow
         Dim id As String = IdOf(guid)
-        Dim t As Type = If(IsGuid(id) AndAlso New Guid(id) = TocWindowID, Nothing, FindClass(id))
-        Dim key As Guid = If(t Is Nothing, If(IsGuid(id), New Guid(id), Nothing), New Guid(ClassIdOf(t)))
+        Dim t As Type = If(ClassRegistry.IsGuid(id) AndAlso New Guid(id) = TocWindowID, Nothing, ClassRegistry.FindClass(id))
+        Dim key As Guid = If(t Is Nothing, If(ClassRegistry.IsGuid(id), New Guid(id), Nothing), New Guid(ClassRegistry.ClassIdOf(t)))
         If key = Nothing Then Return Nothing
         Dim dw As HostDockableWindow = Nothing
         If DockWindows.TryGetValue(key, dw) Then Return dw
@@ -290,7 +245,7 @@ Public Class HostDocument
             If TypeOf layer Is IPersistStream Then parts.Add(Part("layer", layer))
         Next
         For Each x As Object In HostApplication.Extensions
-            If TypeOf x Is IPersistStream Then parts.Add(Part(HostApplication.ClassIdOf(x.GetType()), x))
+            If TypeOf x Is IPersistStream Then parts.Add(Part(ClassRegistry.ClassIdOf(x.GetType()), x))
         Next
         StreamValues.WriteInt32(stream, parts.Count)
         For Each p As KeyValuePair(Of String, Byte()) In parts
@@ -326,7 +281,7 @@ Public Class HostDocument
             If key = "layer" Then
                 Map.AddLayer(CType(StreamValues.ReadValue(s), ILayer))
             Else
-                Dim x As IPersistStream = TryCast(HostApplication.Extensions.Find(Function(e) HostApplication.ClassIdOf(e.GetType()) = key), IPersistStream)
+                Dim x As IPersistStream = TryCast(HostApplication.Extensions.Find(Function(e) ClassRegistry.ClassIdOf(e.GetType()) = key), IPersistStream)
                 If x IsNot Nothing Then x.Load(s)
             End If
         Next

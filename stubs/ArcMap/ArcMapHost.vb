@@ -46,8 +46,8 @@ Public NotInheritable Class ArcMapHost
         HostApplication.IsInitialized = False
         HostApplication.Window = New MainForm()
         HostApplication.ExtensionAssembly = Assembly.LoadFrom(dllPath)
-        HostApplication.Types.Clear()
-        For Each t As Type In HostApplication.LoadableTypes(HostApplication.ExtensionAssembly)
+        ClassRegistry.Types.Clear()
+        For Each t As Type In ClassRegistry.LoadableTypes(HostApplication.ExtensionAssembly)
             If Not t.IsClass OrElse t.IsAbstract OrElse Not GetType(IExtension).IsAssignableFrom(t) Then Continue For
             Dim extension As Object = Activator.CreateInstance(t)
             HostApplication.Extensions.Add(extension)
@@ -185,8 +185,8 @@ Public Class MainForm
         Dim host As New ToolStrip()
         host.Items.Add("Full Extent", Nothing, Sub() HostApplication.Doc.Map.ZoomToFull())
         Controls.Add(host)
-        For Each t As Type In HostApplication.LoadableTypes(HostApplication.ExtensionAssembly)
-            Dim id As String = HostApplication.ProgIdOf(t)
+        For Each t As Type In ClassRegistry.LoadableTypes(HostApplication.ExtensionAssembly)
+            Dim id As String = ClassRegistry.ProgIdOf(t)
             If id Is Nothing OrElse t.IsAbstract Then Continue For
             If GetType(IRootLevelMenu).IsAssignableFrom(t) AndAlso GetType(IMenuDef).IsAssignableFrom(t) Then
                 Dim root As HostCommandItem = CType(HostApplication.Bars.Find(id), HostCommandItem)
@@ -342,8 +342,8 @@ Public Class MainForm
     ''' <summary>Every command and menu of the extension that sits on no bar, by category.</summary>
     Private Sub FillCustomize(customize As ToolStripMenuItem)
         customize.DropDownItems.Clear()
-        For Each t As Type In HostApplication.LoadableTypes(HostApplication.ExtensionAssembly)
-            Dim id As String = HostApplication.ProgIdOf(t)
+        For Each t As Type In ClassRegistry.LoadableTypes(HostApplication.ExtensionAssembly)
+            Dim id As String = ClassRegistry.ProgIdOf(t)
             If id Is Nothing OrElse t.IsAbstract OrElse Not (GetType(ICommand).IsAssignableFrom(t) OrElse GetType(IMenuDef).IsAssignableFrom(t)) Then Continue For
             Dim item As HostCommandItem = CType(HostApplication.Bars.Find(id), HostCommandItem)
             If item.Parent IsNot Nothing OrElse m_roots.Contains(item) Then Continue For

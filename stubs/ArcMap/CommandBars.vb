@@ -30,9 +30,9 @@ Public Class HostCommandBars
         Dim id As String = HostApplication.IdOf(identifier)
         Dim item As HostCommandItem = Nothing
         If Items.TryGetValue(id, item) Then Return item
-        Dim t As Type = HostApplication.FindClass(id)
+        Dim t As Type = ClassRegistry.FindClass(id)
         If t Is Nothing Then Return Nothing
-        id = If(HostApplication.ProgIdOf(t), id)
+        id = If(ClassRegistry.ProgIdOf(t), id)
         If Items.TryGetValue(id, item) OrElse noCreate Then Return item
         item = New HostCommandItem(id, Activator.CreateInstance(t))
         Items(id) = item
@@ -120,8 +120,8 @@ Public Class HostCommandItem
     ''' <summary>The item with this ProgID or class GUID on this bar or (unless noRecurse) its menus.</summary>
     Public Function Find(identifier As Object, Optional noRecurse As Boolean = False) As ICommandItem Implements ICommandBar.Find
         Dim id As String = HostApplication.IdOf(identifier)
-        Dim t As Type = If(HostApplication.IsGuid(id), HostApplication.FindClass(id), Nothing)
-        If t IsNot Nothing Then id = HostApplication.ProgIdOf(t)
+        Dim t As Type = If(ClassRegistry.IsGuid(id), ClassRegistry.FindClass(id), Nothing)
+        If t IsNot Nothing Then id = ClassRegistry.ProgIdOf(t)
         For Each item As HostCommandItem In Items
             If String.Equals(item.Id, id, StringComparison.OrdinalIgnoreCase) Then Return item
             Dim inner As ICommandItem = If(noRecurse, Nothing, item.Find(id))

@@ -1,6 +1,6 @@
 ' Stands in for ArcObjects' namespace ESRI.ArcGIS.esriSystem, written from this project's calls:
-' property sets that save to and load from a stream, UIDs, a memory blob stream, arrays, the
-' extension interfaces and IPersistStream.
+' property sets that save to and load from a stream, UIDs and the class registry they read
+' ProgIDs from, a memory blob stream, arrays, the extension interfaces and IPersistStream.
 Imports System.IO
 Imports System.Runtime.InteropServices
 
@@ -436,13 +436,63 @@ Namespace ESRI.ArcGIS.esriSystem
         Sub Generate()
     End Interface
 
+    ''' <summary>The classes of the loaded assemblies as the COM registry knows them: a class by its
+    ''' ProgID or class GUID, and a class's ProgID and GUID (shared by the host and UID).</summary>
+    Public NotInheritable Class ClassRegistry
+
+        Public Shared ReadOnly Types As New Dictionary(Of String, Type)(StringComparer.OrdinalIgnoreCase)
+
+        ''' <summary>The class of a loaded assembly (not of the framework) whose ProgId or class GUID
+        ''' is id ("{guid}" or a ProgID), as ArcMap finds registered components; Nothing when there
+        ''' is none.</summary>
+        Public Shared Function FindClass(id As String) As Type
+            Dim key As String = If(IsGuid(id), New Guid(id).ToString("B"), id)
+            Dim found As Type = Nothing
+            If Types.TryGetValue(key, found) Then Return found
+            For Each asm As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
+                If asm.GlobalAssemblyCache Then Continue For
+                For Each t As Type In LoadableTypes(asm)
+                    If String.Equals(ProgIdOf(t), key, StringComparison.OrdinalIgnoreCase) OrElse ClassIdOf(t) = key Then found = t
+                Next
+            Next
+            Types(key) = found
+            Return found
+        End Function
+
+        Public Shared Function LoadableTypes(asm As Reflection.Assembly) As Type()
+            If asm.IsDynamic Then Return New Type() {}
+            Try
+                Return asm.GetTypes()
+            Catch ex As Reflection.ReflectionTypeLoadException
+                Return Array.FindAll(ex.Types, Function(t) t IsNot Nothing)
+            End Try
+        End Function
+
+        Public Shared Function ProgIdOf(t As Type) As String
+            Dim a As ProgIdAttribute = CType(Attribute.GetCustomAttribute(t, GetType(ProgIdAttribute), False), ProgIdAttribute)
+            Return If(a Is Nothing, Nothing, a.Value)
+        End Function
+
+        ''' <summary>The class GUID as "{...}" from ComClassAttribute's ClassID or GuidAttribute.</summary>
+        Public Shared Function ClassIdOf(t As Type) As String
+            Dim com As Microsoft.VisualBasic.ComClassAttribute = CType(Attribute.GetCustomAttribute(t, GetType(Microsoft.VisualBasic.ComClassAttribute), False), Microsoft.VisualBasic.ComClassAttribute)
+            If com IsNot Nothing AndAlso IsGuid(com.ClassID) Then Return New Guid(com.ClassID).ToString("B")
+            Dim g As GuidAttribute = CType(Attribute.GetCustomAttribute(t, GetType(GuidAttribute), False), GuidAttribute)
+            Return If(g Is Nothing, Nothing, New Guid(g.Value).ToString("B"))
+        End Function
+
+        Public Shared Function IsGuid(id As String) As Boolean
+            Dim g As Guid
+            Return id IsNot Nothing AndAlso Guid.TryParse(id, g)
+        End Function
+    End Class
+
     ''' <summary>A class or interface id: a GUID in braces or a ProgID. As in COM, the ProgID of a
     ''' class that is there (a loaded class with that ProgId) is kept as its class GUID, read back
     ''' as "{XXXXXXXX-...}"; any other ProgID is kept as it is.</summary>
     Public Class UID
         Implements IUID
 
-        Private Shared ReadOnly s_classIds As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Private m_value As Object
         Private m_subType As Integer
 
@@ -452,34 +502,12 @@ Namespace ESRI.ArcGIS.esriSystem
             End Get
             Set(value As Object)
                 m_value = value
-                If TypeOf value Is String AndAlso Not Guid.TryParse(CStr(value), Nothing) Then m_value = If(ClassIdOf(CStr(value)), value)
+                If TypeOf value Is String AndAlso Not ClassRegistry.IsGuid(CStr(value)) Then
+                    Dim found As Type = ClassRegistry.FindClass(CStr(value))
+                    If found IsNot Nothing AndAlso ClassRegistry.ClassIdOf(found) IsNot Nothing Then m_value = ClassRegistry.ClassIdOf(found).ToUpperInvariant()
+                End If
             End Set
         End Property
-
-        ''' <summary>The class GUID of the loaded class with this ProgId (ComClass or Guid attribute).</summary>
-        Private Shared Function ClassIdOf(progId As String) As String
-            Dim found As String = Nothing
-            If s_classIds.TryGetValue(progId, found) Then Return found
-            For Each asm As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
-                If asm.GlobalAssemblyCache OrElse asm.IsDynamic Then Continue For
-                Dim types As Type()
-                Try
-                    types = asm.GetTypes()
-                Catch ex As Reflection.ReflectionTypeLoadException
-                    types = Array.FindAll(ex.Types, Function(t) t IsNot Nothing)
-                End Try
-                For Each t As Type In types
-                    Dim prog = CType(Attribute.GetCustomAttribute(t, GetType(ProgIdAttribute), False), ProgIdAttribute)
-                    If prog Is Nothing OrElse Not String.Equals(prog.Value, progId, StringComparison.OrdinalIgnoreCase) Then Continue For
-                    Dim com = CType(Attribute.GetCustomAttribute(t, GetType(Microsoft.VisualBasic.ComClassAttribute), False), Microsoft.VisualBasic.ComClassAttribute)
-                    Dim g = CType(Attribute.GetCustomAttribute(t, GetType(GuidAttribute), False), GuidAttribute)
-                    Dim id As String = If(com IsNot Nothing AndAlso Guid.TryParse(com.ClassID, Nothing), com.ClassID, If(g Is Nothing, Nothing, g.Value))
-                    If id IsNot Nothing Then found = New Guid(id).ToString("B").ToUpperInvariant()
-                Next
-            Next
-            s_classIds(progId) = found
-            Return found
-        End Function
 
         Public Property SubType As Integer Implements IUID.SubType
             Get
