@@ -48,12 +48,14 @@ Public Class ComToolJobsTests
         End Get
     End Property
 
-    ''' <summary>As the select tool does: a rectangle dragged over the map selects the features
-    ''' in it (B1 and B2 here, or only B1).</summary>
+    ''' <summary>As a user selects: the host's Select Features tool dragged over the map, across a
+    ''' box around B1 and B2 (or only B1).</summary>
     Private Sub SelectBoreholes(Optional Both As Boolean = True)
-        Dim Box As New Envelope
-        Box.PutCoords(3565100, If(Both, 5932340, 5932400), 3565200, 5932420)
-        Map.SelectByShape(Box, Nothing, False)
+        Dim Tool = CType(Host.App.Document.CommandBars.Find("esriArcMapUI.SelectFeaturesTool"), ArcMap.HostCommandItem)
+        Dim From = Demo.PixelOf(3565100, 5932420), [To] = Demo.PixelOf(3565200, If(Both, 5932340, 5932400))
+        Tool.Execute()
+        CType(Tool.Command, ITool).OnMouseDown(1, 0, From.left, From.top)
+        CType(Tool.Command, ITool).OnMouseUp(1, 0, [To].left, [To].top)
     End Sub
 
     ''' <summary>Chooses a tool in the toolbar combo by its text; returns the choice before.</summary>
@@ -100,8 +102,9 @@ Public Class ComToolJobsTests
         End Try
     End Sub
 
-    ''' <summary>J29: "Place Graphic on Map" on B1 and B2 selected with a rectangle: after the
-    ''' tool's dialog, the pictures GeODin drew for them are placed in a graphics layer of the map.
+    ''' <summary>J29: "Place Graphic on Map" on B1 and B2 selected with the Select Features tool:
+    ''' after the tool's dialog, the pictures GeODin drew for them are placed in a graphics layer of
+    ''' the map, and the map view draws them.
     ''' Without a connection the selection tool is disabled.</summary>
     <Fact>
     Public Sub SelectionToolPlacesGeODinPicturesOfTheSelectedFeaturesOnTheMap()
@@ -135,6 +138,17 @@ Public Class ComToolJobsTests
             Assert.Equal(2, Pictures.Count)
             Assert.All(Pictures, Sub(P) Assert.True(File.Exists(P.PicturePath)))
             Assert.Contains(3565120.5, Pictures.Select(Function(P) P.Geometry.Envelope.XMin))
+            ' Zoomed to them, the map view draws each picture in its place: GeODin's brown bar at its right.
+            CType(Map, IActiveView).Extent = CType(Graphics.FindLayer("Boreholes"), ESRI.ArcGIS.Geodatabase.IGeoDataset).Extent
+            Dim Size = ArcMap.HostApplication.Doc.Map.DeviceSize()
+            Using View As New Drawing.Bitmap(Size.Width, Size.Height), Canvas = Drawing.Graphics.FromImage(View)
+                ArcMap.HostApplication.Doc.Map.Draw(Canvas)
+                For Each P In Pictures
+                    Dim Box = P.Geometry.Envelope
+                    Dim Bar = Demo.PixelOf(Box.XMin + Box.Width * 275 / 320, Box.YMax - Box.Height * 120 / 240)
+                    Assert.Equal(Drawing.Color.SaddleBrown.ToArgb(), View.GetPixel(Bar.left, Bar.top).ToArgb())
+                Next
+            End Using
         Finally
             Graphics.DeleteLayer("Boreholes")
             File.Delete(Glo)

@@ -173,7 +173,7 @@ Public Class LifecycleJobsTests
         Toggle.Execute()
         Assert.True(CType(Toggle.Command, ICommand).Checked)
         Dim Page = Window.Parent
-        Assert.IsType(Of TabControl)(Page.Parent)
+        Assert.IsType(Of TableLayoutPanel)(Page.Parent)
 
         Toggle.Execute()
         Assert.False(CType(Toggle.Command, ICommand).Checked)

@@ -1,6 +1,7 @@
 ' Stands in for ArcMap (ArcMap.exe): the main window with the extension's root menus and
-' toolbars, a table of contents, a plain map view, docked windows and a Customize menu; it
-' loads the extension's dll and starts its extensions.
+' toolbars, Full Extent and the Select Features tool, a table of contents, a plain map view, the
+' docked windows stacked beside it (all that show are in view) and a Customize menu; it loads the
+' extension's dll and starts its extensions.
 Imports System.Drawing
 Imports System.IO
 Imports System.Reflection
@@ -141,10 +142,10 @@ Public Class MainForm
     Friend ReadOnly MapView As New MapView With {.Dock = DockStyle.Fill}
     Friend ReadOnly Status As New ToolStripStatusLabel()
     Private ReadOnly m_menu As New MenuStrip()
-    Private ReadOnly m_dock As New TabControl With {.Dock = DockStyle.Fill}
+    Private ReadOnly m_dock As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 1}
     Private ReadOnly m_split As New SplitContainer With {.Dock = DockStyle.Fill, .FixedPanel = FixedPanel.Panel1}
     Private ReadOnly m_viewSplit As New SplitContainer With {.Dock = DockStyle.Fill, .Panel2Collapsed = True, .FixedPanel = FixedPanel.Panel2}
-    Private ReadOnly m_pages As New Dictionary(Of HostDockableWindow, TabPage)
+    Private ReadOnly m_panes As New Dictionary(Of HostDockableWindow, Panel)
     Private ReadOnly m_roots As New List(Of HostCommandItem)
     Private ReadOnly m_buttons As New List(Of ToolStripItem)
     Private WithEvents m_timer As New Timer With {.Interval = 500}
@@ -180,10 +181,11 @@ Public Class MainForm
     End Sub
 
     ''' <summary>The root menus (IRootLevelMenu) go on the menu bar, each toolbar on its own strip,
-    ''' beside the host's Full Extent button.</summary>
+    ''' beside the host's Full Extent button and Select Features tool.</summary>
     Friend Sub BuildBars()
         Dim host As New ToolStrip()
         host.Items.Add("Full Extent", Nothing, Sub() HostApplication.Doc.Map.ZoomToFull())
+        host.Items.Add(ToolItemFor(CType(HostApplication.Bars.Find(HostCommandBars.SelectFeaturesTool), HostCommandItem)))
         Controls.Add(host)
         For Each t As Type In ClassRegistry.LoadableTypes(HostApplication.ExtensionAssembly)
             Dim id As String = ClassRegistry.ProgIdOf(t)
@@ -419,25 +421,29 @@ Public Class MainForm
         HostApplication.Current.SaveDocument(file)
     End Sub
 
-    ''' <summary>A docked window is a tab beside the map while it shows (the TOC always shows).</summary>
+    ''' <summary>A docked window shows beside the map under its caption; the windows that show are
+    ''' stacked there, each in an equal share of the height (the TOC always shows).</summary>
     Friend Sub ShowDocked(window As HostDockableWindow, show As Boolean)
         If window.Content Is Nothing OrElse window.Content Is Toc Then Return
-        Dim page As TabPage = Nothing
-        If show AndAlso Not m_pages.TryGetValue(window, page) Then
-            page = New TabPage(window.Caption)
+        Dim pane As Panel = Nothing
+        If show AndAlso Not m_panes.TryGetValue(window, pane) Then
+            pane = New Panel With {.Dock = DockStyle.Fill}
             window.Content.Dock = DockStyle.Fill
-            page.Controls.Add(window.Content)
-            m_pages(window) = page
+            pane.Controls.Add(window.Content)
+            pane.Controls.Add(New Label With {.Text = window.Caption, .Dock = DockStyle.Top, .BackColor = SystemColors.ActiveCaption, .ForeColor = SystemColors.ActiveCaptionText})
+            m_panes(window) = pane
         End If
-        If show Then
-            If Not m_dock.TabPages.Contains(page) Then m_dock.TabPages.Add(page)
-            m_dock.SelectedTab = page
-        ElseIf m_pages.TryGetValue(window, page) Then
-            ' Mono's tab control fails to paint once its last page is gone: it is hidden first.
-            If m_dock.TabPages.Count = 1 Then m_viewSplit.Panel2Collapsed = True
-            m_dock.TabPages.Remove(page)
+        If show AndAlso Not m_dock.Controls.Contains(pane) Then
+            m_dock.Controls.Add(pane)
+        ElseIf Not show AndAlso m_panes.TryGetValue(window, pane) Then
+            m_dock.Controls.Remove(pane)
         End If
-        m_viewSplit.Panel2Collapsed = m_dock.TabPages.Count = 0
+        m_dock.RowStyles.Clear()
+        m_dock.RowCount = Math.Max(m_dock.Controls.Count, 1)
+        For Each shown As Control In m_dock.Controls
+            m_dock.RowStyles.Add(New RowStyle(SizeType.Percent, 100.0F / m_dock.Controls.Count))
+        Next
+        m_viewSplit.Panel2Collapsed = m_dock.Controls.Count = 0
         If Not m_viewSplit.Panel2Collapsed Then m_viewSplit.SplitterDistance = Math.Max(100, m_viewSplit.Width - 380)
     End Sub
 

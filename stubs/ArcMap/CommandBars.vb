@@ -1,6 +1,7 @@
 ' Stands in for ArcMap's command bars (esriFramework.CommandBars, CommandItem, ComboBoxHook): each
 ' command, menu and toolbar is created once by its ProgID or class GUID, gets OnCreate with the
-' application, and is found again by its ID.
+' application, and is found again by its ID. ArcMap's own commands here: a few of the feature
+' layer context menu's and the Select Features tool.
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.SystemUI
@@ -9,10 +10,13 @@ Public Class HostCommandBars
     Implements ICommandBars
 
     Friend Const FeatureLayerContextMenu As String = "esriArcMapUI.FeatureLayerContextMenu"
+    Friend Const SelectFeaturesTool As String = "esriArcMapUI.SelectFeaturesTool"
     Friend ReadOnly Items As New Dictionary(Of String, HostCommandItem)(StringComparer.OrdinalIgnoreCase)
 
-    ''' <summary>ArcMap's own feature layer context menu with a few of its commands.</summary>
+    ''' <summary>ArcMap's own feature layer context menu with a few of its commands, and its
+    ''' Select Features tool.</summary>
     Public Sub New()
+        Items(SelectFeaturesTool) = New HostCommandItem(SelectFeaturesTool, New HostSelectTool())
         Dim context As New HostCommandItem(FeatureLayerContextMenu, Nothing)
         Items(FeatureLayerContextMenu) = context
         AddHostCommand(context, "esriArcMapUI.ZoomToLayerCommand", "Zoom To Layer", Sub(layer) HostApplication.Doc.Map.ZoomToFull())
@@ -230,9 +234,54 @@ Public Class HostCommand
     End Property
 
     Public Sub OnClick() Implements ICommand.OnClick
-        m_action(HostApplication.Doc.SelectedItem)
+        m_action?.Invoke(HostApplication.Doc.SelectedItem)
     End Sub
 
     Public Sub OnCreate(hook As Object) Implements ICommand.OnCreate
+    End Sub
+End Class
+
+''' <summary>ArcMap's Select Features tool: a click or a box dragged on the map selects the features
+''' of the visible feature layers under it, anew (a click beside them all clears the selection).</summary>
+Public Class HostSelectTool
+    Inherits HostCommand
+    Implements ITool
+
+    Private m_start As Drawing.Point
+
+    Public Sub New()
+        MyBase.New("Select Features", Nothing)
+    End Sub
+
+    Public ReadOnly Property Cursor As Integer Implements ITool.Cursor
+
+    Public Function Deactivate() As Boolean Implements ITool.Deactivate
+        Return True
+    End Function
+
+    Public Sub OnMouseDown(button As Integer, shift As Integer, x As Integer, y As Integer) Implements ITool.OnMouseDown
+        m_start = New Drawing.Point(x, y)
+    End Sub
+
+    ''' <summary>The box from the press to here selects through the map (which widens it by the
+    ''' search tolerance, so a click selects what is under the pointer).</summary>
+    Public Sub OnMouseUp(button As Integer, shift As Integer, x As Integer, y As Integer) Implements ITool.OnMouseUp
+        Dim map As HostMap = HostApplication.Doc.Map
+        Dim p1 As ESRI.ArcGIS.Geometry.IPoint = map.ToMapPoint(m_start.X, m_start.Y), p2 As ESRI.ArcGIS.Geometry.IPoint = map.ToMapPoint(x, y)
+        Dim box As New ESRI.ArcGIS.Geometry.Envelope()
+        box.PutCoords(p1.X, p1.Y, p2.X, p2.Y)
+        map.SelectByShape(box, HostApplication.Current.SelectionEnvironment, False)
+    End Sub
+
+    Public Sub OnMouseMove(button As Integer, shift As Integer, x As Integer, y As Integer) Implements ITool.OnMouseMove
+    End Sub
+
+    Public Sub OnDblClick() Implements ITool.OnDblClick
+    End Sub
+
+    Public Sub OnKeyDown(keyCode As Integer, shift As Integer) Implements ITool.OnKeyDown
+    End Sub
+
+    Public Sub OnKeyUp(keyCode As Integer, shift As Integer) Implements ITool.OnKeyUp
     End Sub
 End Class

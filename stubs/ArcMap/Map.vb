@@ -1,6 +1,7 @@
 ' Stands in for ArcMap's map and its view (esriCarto.Map with its screen display and display
 ' transformation): a list of layers, an extent, a spatial reference, a graphics layer, and the
-' conversion between the map view's pixels (96 per inch) and map units (taken as meters).
+' conversion between the map view's pixels (96 per inch) and map units (taken as meters). The view
+' draws point layers and the pictures placed in the graphics layer and its sub layers.
 Imports System.Drawing
 Imports Point = System.Drawing.Point
 Imports ESRI.ArcGIS.Carto
@@ -191,8 +192,19 @@ Public Class HostMap
         RaiseEvent ViewRefreshed(Me, phase, data, envelope)
     End Sub
 
-    ''' <summary>Draws the visible point layers as small circles, selected features in red.</summary>
+    ''' <summary>Draws the visible graphics layers' pictures, each in its envelope, and over them the
+    ''' visible point layers as small circles, selected features in red.</summary>
     Friend Sub Draw(g As Graphics)
+        For Each layer As CompositeGraphicsLayer In m_graphics.SubLayers.Concat({m_graphics}).Where(Function(l) l.Visible)
+            For Each picture As EmfPictureElement In layer.Elements.OfType(Of EmfPictureElement)().Where(Function(p) p.PicturePath IsNot Nothing AndAlso p.Geometry IsNot Nothing)
+                Dim box As IEnvelope = picture.Geometry.Envelope
+                Dim topLeft As Point = FromMapPoint(New ESRI.ArcGIS.Geometry.Point With {.X = box.XMin, .Y = box.YMax})
+                Dim bottomRight As Point = FromMapPoint(New ESRI.ArcGIS.Geometry.Point With {.X = box.XMax, .Y = box.YMin})
+                Using image As Image = Image.FromFile(picture.PicturePath)
+                    g.DrawImage(image, Rectangle.FromLTRB(topLeft.X, topLeft.Y, bottomRight.X, bottomRight.Y))
+                End Using
+            Next
+        Next
         For i As Integer = LayerList.Count - 1 To 0 Step -1
             Dim fl As IFeatureLayer = TryCast(LayerList(i), IFeatureLayer)
             If fl Is Nothing OrElse fl.FeatureClass Is Nothing OrElse Not fl.Visible Then Continue For
