@@ -132,6 +132,11 @@ Public Class LifecycleJobsTests
         Assert.NotEqual(Workspace, Xtn.Workspace.PathName)
         Assert.True(LayerMenuShown())
         Assert.False(GeODinExtension.OpenDoc)
+        ' After an open, the toolbar's poll of the GeODin button renews its face.
+        Dim App = Item("ArcMapClassGeODin.GeODinCommandApp")
+        Dim Face = App.FaceID
+        Assert.True(CType(App.Command, ICommand).Enabled)
+        Assert.NotSame(Face, App.FaceID)
     End Sub
 
     <Fact>

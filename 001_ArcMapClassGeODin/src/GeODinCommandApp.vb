@@ -98,6 +98,8 @@ Imports ESRI.ArcGIS.esriSystem
 			If mGdExtension Is Nothing Then mGdExtension = GeODinExtension.GetGeODinExtension()
 			If mGdExtension IsNot Nothing Then
 				If mGdExtension.State = ESRI.ArcGIS.esriSystem.esriExtensionState.esriESEnabled Then
+					' Each poll also refreshes the button face, as cmdComToolLayout does.
+					ChangeCmdBitmap()
 					' Extension is enabled, Enabled = True
 					Return True
 				End If
@@ -158,7 +160,7 @@ Imports ESRI.ArcGIS.esriSystem
 
 	Private Sub ChangeCmdBitmap()
 		Dim IsConnected As Boolean = XtnBase.State.Contains(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected)
-		If (m_Connected Xor IsConnected) OrElse XtnBase.State.Contains("Furgo_GeODinXtn_OnOpenDocument") Then
+		If (m_Connected Xor IsConnected) OrElse XtnBase.State.Contains("Veltavel_GeODinXtn_OnOpenDocument") Then
 			m_Connected = IsConnected
 			With mApplication.Document.CommandBars
 				Dim lGeODinCommandAppStrUid As New UID

@@ -469,6 +469,9 @@ Partial Public Class GeODinDockableWindow
 
     Friend Sub TVwDatabases_DrawNode(ByVal sender As Object, ByVal e As DrawTreeNodeEventArgs) Handles TVwDatabases.DrawNode
         e.DrawDefault = True
+        ' Mono's TreeView fills no highlight behind an owner-drawn label, yet writes a selected
+        ' label in the highlight text colour: the highlight is filled here.
+        If (e.State And TreeNodeStates.Selected) <> 0 Then e.Graphics.FillRectangle(SystemBrushes.Highlight, e.Node.Bounds)
 
         ' A colour is set only when it changes: under Mono every set repaints the node, which
         ' would draw it again without end.
