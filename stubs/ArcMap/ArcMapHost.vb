@@ -426,21 +426,20 @@ Public Class MainForm
     Friend Sub ShowDocked(window As HostDockableWindow, show As Boolean)
         If window.Content Is Nothing OrElse window.Content Is Toc Then Return
         Dim pane As Panel = Nothing
-        If show AndAlso Not m_panes.TryGetValue(window, pane) Then
+        If Not m_panes.TryGetValue(window, pane) Then
+            If Not show Then Return
             pane = New Panel With {.Dock = DockStyle.Fill}
             window.Content.Dock = DockStyle.Fill
             pane.Controls.Add(window.Content)
             pane.Controls.Add(New Label With {.Text = window.Caption, .Dock = DockStyle.Top, .BackColor = SystemColors.ActiveCaption, .ForeColor = SystemColors.ActiveCaptionText})
             m_panes(window) = pane
         End If
-        If show AndAlso Not m_dock.Controls.Contains(pane) Then
-            m_dock.Controls.Add(pane)
-        ElseIf Not show AndAlso m_panes.TryGetValue(window, pane) Then
-            m_dock.Controls.Remove(pane)
-        End If
+        ' Showing a window that shows (as each property refresh does) changes nothing.
+        If m_dock.Controls.Contains(pane) = show Then Return
+        If show Then m_dock.Controls.Add(pane) Else m_dock.Controls.Remove(pane)
         m_dock.RowStyles.Clear()
         m_dock.RowCount = Math.Max(m_dock.Controls.Count, 1)
-        For Each shown As Control In m_dock.Controls
+        For row As Integer = 1 To m_dock.Controls.Count
             m_dock.RowStyles.Add(New RowStyle(SizeType.Percent, 100.0F / m_dock.Controls.Count))
         Next
         m_viewSplit.Panel2Collapsed = m_dock.Controls.Count = 0
