@@ -9,6 +9,8 @@ Public Class FgFileGDBEditor
 
     Private service As System.Windows.Forms.Design.IWindowsFormsEditorService
 
+    Private selectedPath As String
+
     Public Sub New()
         MyBase.New()
     End Sub
@@ -31,8 +33,10 @@ Public Class FgFileGDBEditor
             Dim editor As GxDialog = New GxDialog
             ' Display the UI editor.
             If (Not service Is Nothing) Then
-                Dim geodinPs As GxDialog = CType(context.Instance, GxDialog)
+                Dim geodinPs As GxDialog = TryCast(context.Instance, GxDialog)
+                selectedPath = Nothing
                 Excute()
+                If selectedPath IsNot Nothing Then value = selectedPath
             End If
         End If
         Return value
@@ -65,6 +69,7 @@ Public Class FgFileGDBEditor
             Dim pGxObject As IGxObject = pEnumGxObject.Next
             Dim fInfo As IO.FileInfo = New IO.FileInfo(pGxObject.FullName)
             Dim fileGdbPath As String = fInfo.FullName
+            selectedPath = fileGdbPath
             Return fileGdbPath
         End If
     End Function
