@@ -277,7 +277,7 @@ Namespace FW
         FLayer = Item
         ' Data is cleared only while the layer still uses this query's feature class. A layer
         ' pointed elsewhere keeps its data.
-        If FLayer.FeatureClass.Equals(Qry.FClass) Then
+        If Not FLayer.FeatureClass Is Nothing AndAlso FLayer.FeatureClass.Equals(Qry.FClass) Then
           Call ReplaceDataSource(FLayer, Nothing)
         End If
       End If
