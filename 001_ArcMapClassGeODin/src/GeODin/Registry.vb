@@ -15,7 +15,7 @@ Namespace GeODin
                 ' GetValue returns Nothing when the key is missing and "" when only the value is
                 ' missing. A relative path is resolved against the current directory.
                 Dim db As Object = Microsoft.Win32.Registry.GetValue(Registry.Key.System, "RootDir", "")
-                If db Is Nothing Then
+                If db Is Nothing OrElse Convert.ToString(db) = "" Then
                     Return ""
                 Else
                     db = Convert.ToString(db)
