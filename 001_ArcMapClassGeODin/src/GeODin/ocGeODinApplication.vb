@@ -756,8 +756,11 @@ Public Class ocGeODinApplication
                     ' A temporary object is used so that Prog is left unchanged when not
                     ' connected. It is released fully afterwards.
                     Dim ComObj As Object = createComObject()
-                    requestProgInfo(ComObj)
-                    releaseComObject(ComObj)
+                    Try
+                        requestProgInfo(ComObj)
+                    Finally
+                        releaseComObject(ComObj)
+                    End Try
                 End If
 
             End If
@@ -1019,7 +1022,11 @@ Public Class ocGeODinApplication
             Dim logArgs As Object() = CType(args.Clone(), Object())
             logArgs(2) = "***"
             logCOM(Me.ProgID & ".GetImage", Join(logArgs, ", "))
-            ReturnValue = Int(ProgType.InvokeMember("GetImage", BindingFlags.InvokeMethod, Nothing, Prog, args))
+            Dim msCalls As New ParameterModifier(14)
+            msCalls(13) = True
+            Dim msCallss As ParameterModifier() = {msCalls}
+            ReturnValue = Int(ProgType.InvokeMember("GetImage", BindingFlags.InvokeMethod, Nothing, Prog, args, msCallss, Nothing, Nothing))
+            PageCount = Convert.ToInt32(args(13))
         End If
         Return ReturnValue
 
@@ -1046,7 +1053,7 @@ Public Class ocGeODinApplication
             End If
             Dim Params As String = "[Params]"
             Params = String.Format("{1}{0}Database={2}{0}UserName={3}{0}Password={4}", vbNewLine, Params, Qry.Database.AppName, Qry.Database.AppUsr, Qry.Database.AppPwd)
-            Params = String.Format("{1}{0}ObjectType={2}{0}ParentNode={3}{0}ObjectID={4}", vbNewLine, Params, 1, parentNode, objectID)
+            Params = String.Format("{1}{0}ObjectType={2}{0}ParentNode={3}{0}ObjectID={4}", vbNewLine, Params, IIf(Qry.QryDesc = GeODinQuery.EnumDesc.MesNode, 2, 1), parentNode, objectID)
             Params = String.Format("{1}{0}Query={2}{0}Expand={3}", vbNewLine, Params, Qry.Name, "false")
 
             GDErr = SelectObject(Params)
