@@ -192,11 +192,12 @@ Imports ESRI.ArcGIS.esriSystem
 					Dim lBitmap As Bitmap
 					' The face follows the extension's connected flag, not ComState.
 					If XtnBase.State.Contains(DCL.State.Veltavel_GeODinXtn_GeODin_IsConnected) Then
-						lBitmap = New Bitmap(My.Resources.GeODinXtnStandardConnection)
+						lBitmap = My.Resources.GeODinXtnStandardConnection
 					Else
-						lBitmap = New Bitmap(My.Resources.GeODinXtnStandardConnectionBroken)
+						lBitmap = My.Resources.GeODinXtnStandardConnectionBroken
 					End If
 					lGeODinCommandItem.FaceID = COMSupport.OLE.GetIPictureDispFromBitmap(lBitmap)
+					lBitmap.Dispose()
 				End If
 			End With
 		End If

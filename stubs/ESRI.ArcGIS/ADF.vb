@@ -306,9 +306,9 @@ Namespace ESRI.ArcGIS.ADF.COMSupport
         Private Sub New()
         End Sub
 
-        ''' <summary>A picture that keeps the bitmap (for a command's face).</summary>
+        ''' <summary>A picture holding a copy of the bitmap (for a command's face).</summary>
         Public Shared Function GetIPictureDispFromBitmap(bitmap As Bitmap) As stdole.IPictureDisp
-            Return New stdole.StdPicture(bitmap)
+            Return New stdole.StdPicture(New Bitmap(bitmap))
         End Function
     End Class
 

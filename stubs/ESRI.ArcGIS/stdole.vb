@@ -8,7 +8,7 @@ Namespace stdole
         ReadOnly Property Height As Integer
     End Interface
 
-    ''' <summary>A picture that keeps the bitmap it was made from.</summary>
+    ''' <summary>A picture that keeps its own copy of the bitmap it was made from.</summary>
     Public Class StdPicture
         Implements IPictureDisp
 
