@@ -74,8 +74,8 @@ Public Class GeODinConfiguration
             ' A failed read always triggers UpdateConfig.
             _GeODinIniAltered = _GeODinIniAltered OrElse
                                 _GeODinIniFailure OrElse
-                                Not _GeODinAFolder = tGeODinAFolder OrElse
-                                _GeODinIniText = tGeODinIni
+                                Not _GeODinAFolder = Value OrElse
+                                Not String.Equals(_GeODinIniText, tGeODinIni)
             _GeODinAFolder = Value
             _GeODinIniText = tGeODinIni
             ' ProgramData and UserDataBasesEnabled are refreshed only here, so they reflect the
