@@ -182,7 +182,7 @@ Partial Public Class GeODinDatabase
                         Res._Name = CStr(aPropSet.GetProperty("Name"))
 
                     Case "CSrc"
-                        Res._ADOCnn = CStr(CInt(aPropSet.GetProperty("CSrc")))
+                        Res._Source = CInt(aPropSet.GetProperty("CSrc"))
 
                     Case "CStr"
                         Res._ADOCnn = CStr(aPropSet.GetProperty("CStr"))
