@@ -358,8 +358,8 @@ Partial Public Class GeODinDatabase
     ''' </summary>
     Private Sub readDBGenTypes(aKind As GeODinGenTypeEnum)
 
-        Dim xCmd As IDbCommand
-        Dim xReader As IDataReader
+        Dim xCmd As IDbCommand = Nothing
+        Dim xReader As IDataReader = Nothing
         Dim xSql As String
         Dim xItem As GeODinGenType
         Dim xPos As Long
@@ -385,9 +385,10 @@ Partial Public Class GeODinDatabase
                     Call _GenTypes(xPos).overwrite(xItem)
                 End If
             End While
-            xReader.Dispose()
-            xCmd.Dispose()
         Catch
+        Finally
+            If (xReader IsNot Nothing) Then xReader.Dispose()
+            If (xCmd IsNot Nothing) Then xCmd.Dispose()
         End Try
 
     End Sub
