@@ -143,7 +143,7 @@ Partial Public Class GeODinDatabase
             If aPrjID = PrjID Then
                 sqlstr = "SELECT '' AS PRJ_NAME, GEODIN_SYS_PRJDEFS.PRJ_ID, GEODIN_SYS_PRJDEFS.OBJ_DESC, GEODIN_SYS_PRJDEFS.OBJ_ID, GEODIN_SYS_PRJDEFS.OBJ_NAME, " & _
                          "GEODIN_SYS_PRJDEFS.OBJ_OWNER " & _
-                         "FROM GEODIN_SYS_PRJDEFS AS SYS_PRJDEFS" & _
+                         "FROM GEODIN_SYS_PRJDEFS " & _
                          "WHERE ( GEODIN_SYS_PRJDEFS.PRJ_ID = '{0}' ) " & _
                          "AND ( GEODIN_SYS_PRJDEFS.OBJ_DESC LIKE '{1}' ) " & _
                          "ORDER BY GEODIN_SYS_PRJDEFS.PRJ_ID DESC , GEODIN_SYS_PRJDEFS.OBJ_DESC, GEODIN_SYS_PRJDEFS.OBJ_ID, GEODIN_SYS_PRJDEFS.OBJ_NAME DESC"
@@ -244,16 +244,18 @@ Partial Public Class GeODinDatabase
     Friend Function ReadDbLocBasTab(ByVal aLOCID As Object) As String
         Dim pLocBasTab As String
         Dim sqlstr As String
+        Dim dbCmd As System.Data.IDbCommand = Nothing
+        Dim pScalar As Object
         '
         Try
             sqlstr = getDbSql(EnumDbSql.SYS_LOC_BASTAB_OPT, aLOCID)
-            Dim dbCmd As System.Data.IDbCommand = createDBCommand(sqlstr)
+            dbCmd = createDBCommand(sqlstr)
             ' ExecuteScalar returns Nothing when no row matches and DBNull for a NULL value. Both
             ' count as "no optional table".
-            pLocBasTab = dbCmd.ExecuteScalar
-            If Not pLocBasTab Is Nothing AndAlso pLocBasTab IsNot DBNull.Value Then
+            pScalar = dbCmd.ExecuteScalar
+            If Not pScalar Is Nothing AndAlso Not IsDBNull(pScalar) Then
                 ' The stored name is prefixed, so "ABC" becomes "LOC_ABC".
-                pLocBasTab = "LOC_" & pLocBasTab
+                pLocBasTab = "LOC_" & CStr(pScalar)
             Else
                 'Read the default baustein-table default
                 dbCmd.Dispose()
@@ -261,16 +263,17 @@ Partial Public Class GeODinDatabase
                 ' that is empty too.
                 sqlstr = getDbSql(EnumDbSql.SYS_LOC_BASTAB, aLOCID)
                 dbCmd = createDBCommand(sqlstr)
-                pLocBasTab = dbCmd.ExecuteScalar
-                If Not pLocBasTab Is Nothing AndAlso pLocBasTab IsNot DBNull.Value Then
-                    pLocBasTab = "LOC_" & pLocBasTab
+                pScalar = dbCmd.ExecuteScalar
+                If Not pScalar Is Nothing AndAlso Not IsDBNull(pScalar) Then
+                    pLocBasTab = "LOC_" & CStr(pScalar)
                 Else
                     pLocBasTab = Nothing
                 End If
             End If
-            dbCmd.Dispose()
         Catch ex As Exception
             gGeODin.Log.Critical(String.Format("GeODinDatabase.ReadDbLocBasTab(""{0}"")", aLOCID), ex.Message, ex.StackTrace)
+        Finally
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
         End Try
         '
         Return pLocBasTab
@@ -296,7 +299,8 @@ Partial Public Class GeODinDatabase
             sqlstr = getDbSql(EnumDbSql.LOC_LOCREG_INVID, sqlclause)
             ' The returned keys are split at commas. With no matching rows, "".Split(",") yields
             ' one empty-string element, not an empty array.
-            Dim dbReader As IDataReader = createDBCommand(sqlstr).ExecuteReader
+            Dim dbCmd As System.Data.IDbCommand = createDBCommand(sqlstr)
+            Dim dbReader As IDataReader = dbCmd.ExecuteReader
             '
             nodekey = ""
             Try
@@ -313,12 +317,14 @@ Partial Public Class GeODinDatabase
                 nodekey = Nothing
             Finally
                 dbReader.Dispose()
+                dbCmd.Dispose()
             End Try
         Catch ex As Exception
             gGeODin.Log.Critical(String.Format("GeODinDatabase.ReadDbLocBasTab(""{0}"")", "xxxx"), ex.Message, ex.StackTrace)
             nodekey = Nothing
         End Try
         '
+        If nodekey Is Nothing Then Return New String() {}
         Return nodekey.Split(",")
         '
     End Function
@@ -336,7 +342,8 @@ Partial Public Class GeODinDatabase
         sqlclause = sqlclause.TrimStart(",")
         Try
             sqlstr = getDbSql(EnumDbSql.LOC_LOCREG_INVID, sqlclause)
-            Dim dbReader As IDataReader = createDBCommand(sqlstr).ExecuteReader
+            Dim dbCmd As System.Data.IDbCommand = createDBCommand(sqlstr)
+            Dim dbReader As IDataReader = dbCmd.ExecuteReader
             '
             nodekey = ""
             Try
@@ -352,12 +359,14 @@ Partial Public Class GeODinDatabase
                 nodekey = Nothing
             Finally
                 dbReader.Dispose()
+                dbCmd.Dispose()
             End Try
         Catch ex As Exception
             gGeODin.Log.Critical(String.Format("GeODinDatabase.ReadDbLocBasTab(""{0}"")", "xxxx"), ex.Message, ex.StackTrace)
             nodekey = Nothing
         End Try
         '
+        If nodekey Is Nothing Then Return New String() {}
         Return nodekey.Split(",")
         '
     End Function
@@ -428,7 +437,7 @@ Partial Public Class GeODinDatabase
                     pSourceCnt = -1
                 End If
             Else
-                pSqlStr = "SELECT Count(*) AS qCnt FROM {10} WHERE ({10}.PRJ_ID)=""{11}"") AND ({10}.INVID<>"""")"""
+                pSqlStr = "SELECT Count(*) AS qCnt FROM {1} WHERE ({1}.PRJ_ID)=""{2}"") AND ({1}.INVID<>"""")"""
                 pSqlStr = String.Format(pSqlStr, mSqlSettings, pSourceTab, aPrjID)
                 Try
                     pSourceCnt = CInt(createDBCommand(pSqlStr).ExecuteScalar)
