@@ -369,14 +369,14 @@ Partial Public Class GeODinDatabase
             Case EnumDbTyp.MSDAORA, EnumDbTyp.Oracle, EnumDbTyp.OraOLEDB
                 _CoArg = 1
             Case Else
-                _CoArg = 0
+                _CoArg = 1
         End Select
 
         If mSqlSettings(2) = mSqlSettings(3) Then
 
             If mSqlSettings(2) <> "" Then
-                ' For Oracle types one character, the "." appended at load, is cut: "GEO." is
-                ' written as "GEO". For other types the prefix is written unchanged.
+                ' One character, the "." appended at load, is cut: "GEO." is
+                ' written as "GEO".
                 _Config = String.Format("{1}{0}OWNER={2}", vbNewLine, _Config, mSqlSettings(2).Substring(0, mSqlSettings(2).Length - _CoArg))
             End If
 
