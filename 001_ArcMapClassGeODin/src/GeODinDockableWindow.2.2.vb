@@ -190,6 +190,7 @@ Partial Public Class GeODinDockableWindow
             Next
             'copy transparent image in bitmap file using a temporary bitmap (transparency 255 to 0)
             grTarget.DrawImage(Dummy1, New RectangleF(0, 0, wd, ht))
+            Dummy1.Dispose()
         End If
 
         Image2.MakeTransparent() 'make color of pixel(0,0) the transparent color
@@ -354,7 +355,7 @@ NextScanDatabase:
                 Next
 
                 '--- add all databases ---
-                For Each m_DB In gGeODin.Databases.FindAll(Function(x As GeODinDatabase) ((x.State And GeODinDatabase.EnumState.DbsUsed) = GeODinDatabase.EnumState.DbsUsed) = True Or x.DbsProjectCount > 0 And x.ConfigXtnHideDatabase = False)
+                For Each m_DB In gGeODin.Databases.FindAll(Function(x As GeODinDatabase) (((x.State And GeODinDatabase.EnumState.DbsUsed) = GeODinDatabase.EnumState.DbsUsed) = True Or x.DbsProjectCount > 0) And x.ConfigXtnHideDatabase = False)
                     Try
                         ' A missing key returns Nothing, so Expand throws for a database that has
                         ' no node yet; the empty Catch skips it.
