@@ -84,14 +84,14 @@ Partial Public Class GeODinDockableWindow
             ' Or evaluates both sides, so both Tags are checked for Nothing before any Tag is read
             ' below.
             If tx.Tag Is Nothing Or ty.Tag Is Nothing Then
-                Return IIf(tx.Tag Is Nothing, 1, -1)
+                Return IIf(tx.Tag Is Nothing And ty.Tag Is Nothing, 0, IIf(tx.Tag Is Nothing, 1, -1))
             ElseIf tx.Tag.GetType() Is ty.Tag.GetType Then
                 If TypeOf tx.Tag Is GeODinQuery.EnumDesc Then
                     Return CInt(tx.Tag) - CInt(ty.Tag)
                 ElseIf TypeOf tx.Tag Is GeODinQuery Then
                     ' A location-type query with an empty Desc sorts ahead of every other query.
                     If CType(tx.Tag, GeODinQuery).QryDesc = GeODinQuery.EnumDesc.LocGType AndAlso CType(tx.Tag, GeODinQuery).Desc = "" Then
-                        Return -1
+                        Return IIf(CType(ty.Tag, GeODinQuery).QryDesc = GeODinQuery.EnumDesc.LocGType AndAlso CType(ty.Tag, GeODinQuery).Desc = "", 0, -1)
                     ElseIf CType(ty.Tag, GeODinQuery).QryDesc = GeODinQuery.EnumDesc.LocGType AndAlso CType(ty.Tag, GeODinQuery).Desc = "" Then
                         Return +1
                     ElseIf CType(tx.Tag, GeODinQuery).QryDesc <> CType(ty.Tag, GeODinQuery).QryDesc Then
