@@ -233,6 +233,7 @@ Partial Public Class GeODinDockableWindow
 				Next
 			Next
 			newGraphic.DrawImage(scnd_image, New RectangleF(0, 0, Image1.Width, Image1.Height))
+			scnd_image.Dispose()
 		End If
 		Image2.MakeTransparent()
 		newGraphic.DrawImage(Image2, New RectangleF(0, 0, Image2.Width, Image2.Height))
