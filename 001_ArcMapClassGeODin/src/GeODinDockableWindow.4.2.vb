@@ -114,6 +114,7 @@ Partial Public Class GeODinDockableWindow
         '  Teile des Menüs auf sichtbar setzen
         TSItemDatabaseLyrUpdate.Available = True
         TSItemDatabaseLyrSeparator.Available = TSItemDatabaseLyrUpdate.Available
+        TSItemDatabaseCnnEdit.Available = True
 
         ' Verbindung editierbaar
         TSItemDatabaseCnnRename.Enabled = ((CLng(aDbs.Source) And 2L) <> 0)
@@ -198,9 +199,8 @@ Partial Public Class GeODinDockableWindow
         Else
             TSItemDatabaseLyrUpdate.Enabled = False
             TSItemDatabaseExtentUpdate.Enabled = False
-            ' Available set to False hides the item until some other code sets it to True
-            ' again. Opening this menu again for another connection does not restore it in
-            ' this branch.
+            ' Available set to False hides the item for this opening only. It is made
+            ' available again at the start of each opening of this menu.
             TSItemDatabaseCnnEdit.Available = False
             TSItemDatabaseOpen.Available = False
             TSItemDatabaseClose.Available = False
@@ -228,7 +228,7 @@ Partial Public Class GeODinDockableWindow
         Dim btn As MessageBoxButtons = MessageBoxButtons.OKCancel
 
         Try
-            aDbs = CType(TVwDatabases.SelectedNode.Tag, GeODinDatabase)
+            aDbs = CType(ConMenDatabase.Tag, GeODinDatabase)
 
             'Datenbank "{0}" löschen
             lstrNodetext = String.Format(GeODinModule.gGeODin.GetResTerm("dlgMessRemove_DBCnn"), _
@@ -275,7 +275,7 @@ Partial Public Class GeODinDockableWindow
             End If
 
         Catch ex As System.Exception
-
+            MsgBox(ex.Message, vbOKOnly + vbCritical, "GeODin - TSItemDatabaseCnnRm_Click")
         End Try
 
     End Sub 'TSItemDatabaseCnnRm_Click
@@ -294,7 +294,7 @@ Partial Public Class GeODinDockableWindow
 
         Try
             ' Datbasennode
-            aDbs = CType(TVwDatabases.SelectedNode.Tag, GeODinDatabase)
+            aDbs = CType(ConMenDatabase.Tag, GeODinDatabase)
 
             ' An empty result means the dialog was cancelled or failed, so the connection and
             ' the view are left untouched.
@@ -467,13 +467,14 @@ Partial Public Class GeODinDockableWindow
                 ' Enablen des Layers aktualisieren
                 For Each aQuery In aDbs.Queries.findQryWihtFClasses
                     ' Each query is updated in its own Try, so a failing query does not stop
-                    ' the rest. Only GoQueryUpdateException is collected, and any other
-                    ' exception ends the whole loop.
+                    ' the rest. The messages of all failures are collected.
                     Try
                         aQuery.FClassUpdate(False)
                     Catch ex As GoQueryUpdateException
                         ' Messages are joined with a leading line break. For example, failures
                         ' "a" and "b" give CRLF + "a" + CRLF + "b".
+                        Exceptions = String.Format("{0}{1}{2}", Exceptions, vbCrLf, ex.Message)
+                    Catch ex As System.Exception
                         Exceptions = String.Format("{0}{1}{2}", Exceptions, vbCrLf, ex.Message)
                     End Try
                 Next
@@ -524,6 +525,8 @@ Partial Public Class GeODinDockableWindow
                         aQuery.SetQueryExtent(aMap, oXModul.geodinQueryExtentType.NotSpecified)
                     Catch ex As GoQueryUpdateException
                         Exceptions = String.Format("{0}{1}{2}", Exceptions, vbCrLf, ex.Message)
+                    Catch ex As System.Exception
+                        Exceptions = String.Format("{0}{1}{2}", Exceptions, vbCrLf, ex.Message)
                     End Try
                 Next
                 MxRefresh()
@@ -570,10 +573,11 @@ Partial Public Class GeODinDockableWindow
                 TVwDatabases_UpdateQryTree(aNode, GeODinQuery.EnumDesc.None)
             Next
 
-            TVwDatabases.EndUpdate()
             MxRefresh()
         Catch ex As System.Exception
-
+            MsgBox(ex.Message, vbOKOnly + vbCritical, "GeODin - TSItemDatabaseUpdate_Click")
+        Finally
+            TVwDatabases.EndUpdate()
         End Try
     End Sub 'TSItemDatabaseUpdate_Click
 
@@ -741,6 +745,7 @@ Partial Public Class GeODinDockableWindow
 
         Catch ex As System.Exception
             ' Fehler aufgetreten
+            MsgBox(ex.Message, vbOKOnly + vbCritical, "GeODin - TSItemProjectUpdate_Click")
         End Try
     End Sub 'TSItemProjectUpdate_Click
 
@@ -796,7 +801,7 @@ Partial Public Class GeODinDockableWindow
             MxRefresh()
 
         Catch ex As System.Exception
-
+            MsgBox(ex.Message, vbOKOnly + vbCritical, "GeODin - TSItemProjectRemove_Click")
         End Try
 
     End Sub 'TSItemProjectRemove_Click
@@ -840,6 +845,8 @@ Partial Public Class GeODinDockableWindow
                     Try
                         aQuery.FClassUpdate(False)
                     Catch ex As GoQueryUpdateException
+                        Exceptions = String.Format("{0}{1}{2}", Exceptions, vbCrLf, ex.Message)
+                    Catch ex As System.Exception
                         Exceptions = String.Format("{0}{1}{2}", Exceptions, vbCrLf, ex.Message)
                     End Try
                 Next
