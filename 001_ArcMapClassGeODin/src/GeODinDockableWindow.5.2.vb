@@ -30,15 +30,16 @@ Partial Public Class GeODinDockableWindow
                 aProjekt = DirectCast(TVwDatabases.SelectedNode.Tag, GeODinProject)
                 Dim tmpObj As Object = TELVIRIX.telvirixCommon.SetMouseCursor(Nothing)
 
-                ' A query that fails with GoQueryUpdateException is collected and skipped, so the
-                ' remaining queries still update. Any other exception ends the loop and is
-                ' swallowed below.
+                ' A query that fails is collected and skipped, so the remaining queries still
+                ' update.
                 For Each aQry As GeODinQuery In aProjekt.Database.Queries.findQryWihtCurrentExtent(aProjekt.ID)
                     Try
                         aQry.SetQueryExtent(pEnv, oxModul.geodinQueryExtentType.NotSpecified)
                     Catch ex As GoQueryUpdateException
                         ' Each message is preceded by a line break, so two failures give vbNewLine
                         ' & "A" & vbNewLine & "B".
+                        pStrMsg = String.Format("{0}{1}{2}", pStrMsg, vbNewLine, ex.Message)
+                    Catch ex As Exception
                         pStrMsg = String.Format("{0}{1}{2}", pStrMsg, vbNewLine, ex.Message)
                     End Try
                 Next
@@ -49,7 +50,7 @@ Partial Public Class GeODinDockableWindow
                 MsgBox(pStrMsg, vbExclamation Or vbMsgBoxHelp, GeODinModule.gGeODin.GetResTitle("dlgTitel_Qry_GeomError", ""))
             End If
         Catch ex As Exception
-
+            GeODinModule.gGeODin.Log.Critical("TSItemProjectExtentUpdate_Click ....", New String() {ex.Message, ex.StackTrace})
         End Try
     End Sub
 
@@ -518,12 +519,12 @@ Partial Public Class GeODinDockableWindow
             aNew = New GeODinQuery(aQry)
 
             ' The XtnQuery branch below the grandparent is rebuilt whatever the source query's
-            ' type, and the copy is then found by its GUID as node key. Failures are swallowed.
+            ' type, and the copy is then found by its GUID as node key. Failures are logged.
             TVwDatabases_UpdateQryTree(TVwDatabases.SelectedNode.Parent.Parent, GeODinQuery.EnumDesc.XtnQuery)
             TVwDatabases.SelectedNode.Expand()
             TVwDatabases.SelectedNode = TVwDatabases.SelectedNode.Nodes(aNew.GUID)
         Catch ex As Exception
-
+            GeODinModule.gGeODin.Log.Critical("TSItemQueryCopy_Click ....", New String() {ex.Message, ex.StackTrace})
         End Try
     End Sub
 
@@ -583,6 +584,7 @@ Partial Public Class GeODinDockableWindow
             aform.Tag = TVwDatabases.SelectedNode.Tag
 
             adlgresult = aform.ShowDialog()
+            aform.Dispose()
 
             If adlgresult = DialogResult.OK Then
 
@@ -592,7 +594,7 @@ Partial Public Class GeODinDockableWindow
             End If
 
         Catch ex As Exception
-
+            GeODinModule.gGeODin.Log.Critical("TSItemQueryEdt_Click ....", New String() {ex.Message, ex.StackTrace})
         End Try
 
     End Sub
