@@ -63,6 +63,8 @@ Partial Public Class GeODinDockableWindow
 
 
         Catch ex As Exception
+            gGeODin.Log.Critical("Unerwarteter Fehler in TSItemDatabaseRootExtentUpdate_Click", ex.Message, ex.StackTrace)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "GeODin - TSItemDatabaseRootExtentUpdate_Click")
         End Try
 
     End Sub
@@ -124,7 +126,8 @@ Partial Public Class GeODinDockableWindow
 
 
         Catch ex As Exception
-
+            gGeODin.Log.Critical("Unerwarteter Fehler in TSItemDatabaseRootRmAll_Click", ex.Message, ex.StackTrace)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "GeODin - TSItemDatabaseRootRmAll_Click")
         End Try
     End Sub
 
@@ -364,6 +367,7 @@ Partial Public Class GeODinDockableWindow
 
         TSItemDatabaseUpdate.Enabled = True
         TSItemDatabaseProps.Enabled = Not myDatabase.ConfigXtnHideDatabase
+        TSItemDatabaseCnnEdit.Available = True
 
         ' The branch order matters: a hidden or failed database is handled first, then open, then
         ' merely used; a database that is both open and used takes the open branch.
@@ -483,7 +487,8 @@ Partial Public Class GeODinDockableWindow
                 TVwDatabases_UpdateNode(myDatabase)
             End If
         Catch ex As Exception
-
+            gGeODin.Log.Critical("Unerwarteter Fehler in TSItemDatabaseCnnRm_Click", ex.Message, ex.StackTrace)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "GeODin - TSItemDatabaseCnnRm_Click")
         End Try
 
     End Sub
@@ -555,7 +560,7 @@ Partial Public Class GeODinDockableWindow
 
         ' Without a connection the state is left unchanged and only a message is shown.
         If Not myDatabase.Enable Then
-            gGeODin.DockWin.showMsgBox(Name & " hat keine Datenbankverbindung", "GeODinXtn - Test")
+            gGeODin.DockWin.showMsgBox(myDatabase.Name & " hat keine Datenbankverbindung", "GeODinXtn - Test")
             Return
         End If
 
