@@ -80,7 +80,7 @@ Partial Public Class GeODinDockableWindow
             End If
 
         Catch ex As Exception
-
+            MsgBox.Except(Me, ex)
         End Try
     End Sub
 
@@ -149,7 +149,7 @@ Partial Public Class GeODinDockableWindow
                     pMxDoc.UpdateContents()
 				End If
         Catch ex As Exception
-
+            MsgBox.Except(Me, ex)
         End Try
 	End Sub
 
