@@ -18,6 +18,7 @@ Imports log4net
 Imports Drametix.GeODinXtn
 Imports Drametix.GeODinXtn.Utility
 Imports System.Collections.Generic
+Imports System.Linq
 Imports System.Data.SqlClient
 
 
@@ -45,7 +46,9 @@ Partial Public Class GeODinDockableWindow
 
             ' A node without a tag sorts after a tagged one, so untagged nodes gather at the end
             ' of their level.
-            If tx.Tag Is Nothing Or ty.Tag Is Nothing Then
+            If tx Is ty OrElse (tx.Tag Is Nothing AndAlso ty.Tag Is Nothing) Then
+                Return 0
+            ElseIf tx.Tag Is Nothing Or ty.Tag Is Nothing Then
                 Return If(tx.Tag Is Nothing, 1, -1)
             ElseIf tx.Tag.GetType Is ty.Tag.GetType Then
                 If TypeOf tx.Tag Is GeODinQuery.EnumDesc Then
@@ -111,6 +114,11 @@ Partial Public Class GeODinDockableWindow
 
 #Region "Member Variables"
     Private _ehb As GeODinExtension
+    Private _bitmap_handle As IntPtr = IntPtr.Zero
+
+    <DllImport("gdi32.dll")>
+    Private Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
+    End Function
 #End Region
 
 #Region "Constructor"
@@ -233,10 +241,10 @@ Partial Public Class GeODinDockableWindow
 
 #Region "General Treeview Own implementation"
     Private Sub Expand(nodes As TreeNodeCollection)
-        For Each node As TreeNode In nodes
+        For Each node As TreeNode In nodes.Cast(Of TreeNode)().ToList()
             If node.Nodes.Count > 0 Then
                 Expand(node.Nodes)
-                Me.treeView1.Nodes.Remove(node)
+                node.Expand()
             End If
             CollapseTreeViewSafe(Me.treeView1.Nodes)
 
@@ -250,10 +258,11 @@ Partial Public Class GeODinDockableWindow
     ''' </summary>
     Private Sub CollapseTreeViewSafe(ByVal nodes As TreeNodeCollection)
         Dim list = New List(Of TreeNode)()
-        For Each node As TreeNode In nodes
+        For Each node As TreeNode In nodes.Cast(Of TreeNode)().ToList()
 
             If list.Count = 0 Then
                 list.Add(node)
+                CollapseTreeViewSafeRecursively(node.Nodes)
             Else
                 If ContainedSafe(list, node) = False Then
                     list.Add(node)
@@ -272,9 +281,10 @@ Partial Public Class GeODinDockableWindow
     Private Sub CollapseTreeViewSafeRecursively(ByVal nodes As TreeNodeCollection)
         Dim list = New List(Of TreeNode)()
 
-        For Each node As TreeNode In nodes
+        For Each node As TreeNode In nodes.Cast(Of TreeNode)().ToList()
             If list.Count = 0 Then
                 list.Add(node)
+                CollapseTreeViewSafeRecursively(node.Nodes)
             Else
                 If ContainedSafe(list, node) = False Then
                     list.Add(node)
@@ -348,6 +358,7 @@ Partial Public Class GeODinDockableWindow
             If Me.GeODinApp Is Nothing Then Exit Sub
 
             prj = New GeODinProject(Me.GeODinApp, name)
+            Dim prev_prj = Me.GeODinApp.CurrentProject
             Me.GeODinApp.CurrentProject = prj
 
             ' An already-listed name stops here, after CurrentProject has been set.
@@ -374,18 +385,19 @@ Partial Public Class GeODinDockableWindow
             End If
 
             Me.GeODinApp.Projects.Add(prj)
-            Me.GeODinApp.Projects.SetActiveID(name)
 
             ' A project left without aliases is taken out of the list again. The tree and the
             ' saved session stay unchanged.
             If prj Is Nothing OrElse prj.GeODinAliases Is Nothing OrElse prj.GeODinAliases.Count = 0 Then
                 If (prj IsNot Nothing) Then
                     Me.GeODinApp.Projects.Remove(prj)
+                    Me.GeODinApp.CurrentProject = prev_prj
                     Me.ExtensionHelper.Log_Info("Das Projekt konnte nicht angelegt werden", Reflection.MethodBase.GetCurrentMethod, _BatchMode, , LOG_GEODIN_APPLICATIONEXTENSION_MASK)
                 End If
                 Exit Sub
             End If
 
+            Me.GeODinApp.Projects.SetActiveID(name)
             Me._view_mgr.AddProjectNode(prj.ID)
 
             Me.GeODinApp.SaveSession(GeODinApplication.EXTR_MASK)   'Session speichern!
@@ -481,6 +493,10 @@ Partial Public Class GeODinDockableWindow
 #End Region
 
     Private Sub IDockableWindowDef_OnDestroy() Implements ESRI.ArcGIS.Framework.IDockableWindowDef.OnDestroy
+        If _bitmap_handle <> IntPtr.Zero Then
+            DeleteObject(_bitmap_handle)
+            _bitmap_handle = IntPtr.Zero
+        End If
 
     End Sub
 
@@ -505,12 +521,16 @@ Partial Public Class GeODinDockableWindow
 
     Private ReadOnly Property IDockableWindowImageDef_Bitmap() As Integer Implements ESRI.ArcGIS.Framework.IDockableWindowImageDef.Bitmap
         Get
-            Dim img As Bitmap
-            ' The relative file name is resolved against the process's current directory.
-            img = New Bitmap("image16x16.ico")
+            If _bitmap_handle = IntPtr.Zero Then
+                Dim img As Bitmap
+                ' The file name is resolved against the folder of this assembly.
+                img = New Bitmap(Path.Combine(Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location), "image16x16.ico"))
 
-            ' GetHbitmap creates a new GDI bitmap handle on each read of this property.
-            Return img.GetHbitmap().ToInt32()
+                ' The GDI bitmap handle is created once and kept until the window is destroyed.
+                _bitmap_handle = img.GetHbitmap()
+                img.Dispose()
+            End If
+            Return _bitmap_handle.ToInt32()
         End Get
     End Property
 
