@@ -164,6 +164,7 @@ Partial Public Class GeODinDockableWindow
             Call TVwDatabases.SelectedNode.Expand()
             TVwDatabases.SelectedNode = NewQuery.GetNode()
         Catch exApp As Exception
+            XtnControls.MsgBox.Except(Me, exApp)
         End Try
     End Sub
 
@@ -230,6 +231,7 @@ Partial Public Class GeODinDockableWindow
             End If
 
         Catch exApp As Exception
+            XtnControls.MsgBox.Except(Me, exApp)
         End Try
     End Sub
 
@@ -302,7 +304,7 @@ Partial Public Class GeODinDockableWindow
                 Call doc.UpdateContents()
             End If
         Catch exApp As Exception
-
+            XtnControls.MsgBox.Except(Me, exApp)
         End Try
     End Sub
 
@@ -364,6 +366,7 @@ Partial Public Class GeODinDockableWindow
                 Call doc.UpdateContents()
             End If
         Catch exApp As Exception
+            XtnControls.MsgBox.Except(Me, exApp)
         End Try
     End Sub
 
