@@ -23,6 +23,7 @@ Partial Public Class GeODinDockableWindow
         HelpProvider1.SetHelpKeyword(TVwDatabases, "")
         ' Tags are matched by full type name, so renaming a type or the namespace silently drops
         ' its help topic. Under Option Compare Text the match ignores case.
+        If TVwDatabases.SelectedNode Is Nothing OrElse TVwDatabases.SelectedNode.Tag Is Nothing Then Exit Sub
         Select Case TVwDatabases.SelectedNode.Tag.GetType.ToString
             Case "ArcMapClassGeODin.ImgGeODin_16"
                 Select Case TVwDatabases.SelectedNode.Tag
@@ -150,7 +151,9 @@ Partial Public Class GeODinDockableWindow
             Dim ty As TreeNode = CType(y, TreeNode)
             Dim result As Integer
             ' A node without a Tag sorts after a node with one.
-            If tx.Tag Is Nothing Or ty.Tag Is Nothing Then
+            If tx.Tag Is Nothing AndAlso ty.Tag Is Nothing Then
+                result = 0
+            ElseIf tx.Tag Is Nothing Or ty.Tag Is Nothing Then
                 result = CInt(IIf(tx.Tag Is Nothing, 1, -1))
             ElseIf tx.Tag.GetType Is ty.Tag.GetType Then
                 ' Group nodes of the same enum type keep the numeric order of their values.
