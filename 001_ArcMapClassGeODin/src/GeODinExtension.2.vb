@@ -1737,7 +1737,7 @@ Partial Public Class GeODinExtension
             If Not (ObjWsTyp = _ObjTag._aoWorkspaceType) Or Not (ObjWsPath.ToLower() = _ObjTag._aoWorkspacePath.ToLower()) Then
                 _ObjTag._aoWorkspaceType = ObjWsTyp
                 _ObjTag._aoWorkspacePath = ObjWsPath
-                _ObjTag.IsDirty()
+                _ObjTag.SetDirty()
                 Try
                     _ObjTag.ReplaceWorkspace()
                 Catch ex As GoQueryUpdateException
@@ -1749,7 +1749,7 @@ Partial Public Class GeODinExtension
             ' A new application folder reloads the database list and redraws the document.
             If ObjFullAF.ToLower() <> _ObjTag.INI.GeODinAFolder.ToLower() Then
                 _ObjTag.INI.GeODinAFolder = ObjFullAF
-                _ObjTag.IsDirty()
+                _ObjTag.SetDirty()
                 _ObjTag.InitializeDatabases()
                 Try
                     _ObjTag.Databases.Validate()
