@@ -448,7 +448,7 @@ Partial Public Class GeODinExtension
                 Or Not (ObjWsPath.ToLower = _ObjTag._aoWorkspacePath.ToLower) Then
                 _ObjTag._aoWorkspaceType = ObjWsTyp
                 _ObjTag._aoWorkspacePath = ObjWsPath
-                _ObjTag.IsDirty()
+                _ObjTag.SetDirty()
                 Try
                     _ObjTag.ReplaceWorkspace()
                 Catch ePanic As GoQueryUpdateException
@@ -463,7 +463,7 @@ Partial Public Class GeODinExtension
             If Not (ObjFullAF.ToLower = _ObjTag.INI.GeODinAFolder.ToLower) Then
 
                 _ObjTag.INI.GeODinAFolder = ObjFullAF
-                _ObjTag.IsDirty()
+                _ObjTag.SetDirty()
                 ' Changing the GeODin folder reloads the databases and redraws the table of
                 ' contents and the view, so layers reflect the new configuration.
                 _ObjTag.InitializeDatabases()
@@ -838,6 +838,7 @@ Partial Public Class GeODinExtension
 
         aKey.GetValueNames()
 
+        Try
         For Each ValueName In aKey.GetValueNames
             aValue = aKey.GetValue(ValueName)
             Select Case ValueName.ToUpper
@@ -853,8 +854,9 @@ Partial Public Class GeODinExtension
                     Log.Information("LoadSettings:: RegistryKey " & ValueName & " wird ignoriert!")
             End Select
         Next
-
+        Finally
         aKey.Close()
+        End Try
 
     End Sub
 
@@ -961,11 +963,14 @@ Partial Public Class GeODinExtension
         Dim aDir As String
         aFileInfo = New FileInfo(Assembly.GetExecutingAssembly().Location)
         aDir = aFileInfo.DirectoryName
-        ' The assembly must sit somewhere below a folder named bin, since the help file is
-        ' resolved from there. The comparison ignores case.
-        While Not (Path.GetFileName(aDir).ToLower = "bin".ToLower)
+        ' The help file is resolved from the nearest folder named bin above the assembly, or from
+        ' the assembly's own folder if there is none. The comparison ignores case.
+        While aDir IsNot Nothing AndAlso Not (Path.GetFileName(aDir).ToLower = "bin".ToLower)
             aDir = Path.GetDirectoryName(aDir)
         End While
+        If aDir Is Nothing Then
+            aDir = aFileInfo.DirectoryName
+        End If
 
         aTag = "sysHelpFile"
         Return Path.GetFullPath(Path.Combine(aDir, GetResTerm(aTag)))
