@@ -169,7 +169,7 @@ Partial Public Class GeODinObject
         Return aForm IsNot Nothing
     End Function
 
-    Private Declare Function ShowWindow Lib "User32" (ByVal hWnd As IntPtr, ByVal nCmdShow As Long) As Boolean
+    Private Declare Function ShowWindow Lib "User32" (ByVal hWnd As IntPtr, ByVal nCmdShow As Integer) As Boolean
 
 #End Region
 #Region " Shared-Functions "
@@ -469,8 +469,8 @@ nxLine:
     End Function
 
     ''' <summary>
-    ''' Errors are only logged. If the COM call throws, mComExcVal is not updated and the value
-    ''' returned is the one it last held.
+    ''' Errors are only logged. If the call fails or the program is not connected, 999 is
+    ''' returned.
     ''' </summary>
     Friend Function SelectLocation(ByRef aDatabase As GeODinDatabase,
                     ByVal aPrjID As String,
@@ -483,6 +483,7 @@ nxLine:
 
         Catch ex As Exception
             GeODinModule.gGeODin.Log.Critical("GeODin-Error: " & ex.Message)
+            mComExcVal = 999
         End Try
 
         Return mComExcVal
@@ -738,7 +739,7 @@ nxLine:
                 ' CreateObjectSelection counts object types from 0, so 1 becomes 0 and 2
                 ' becomes 1. This matches the 0 and 1 used in CreateObjectSelection below.
                 aObjTyp = aObjTyp - 1
-                mComExcVal = _ComObject.CreateObjectSelection(aQry.Database.Name, aQry.Database.AppUsr, aQry.Database.AppPwd, aINVID, aObjTyp)
+                mComExcVal = _ComObject.CreateObjectSelection(aQry.Database.Name, aQry.Database.AppUsr, aQry.Database.AppPwd, aObjIDs, aObjTyp)
             End If
             SelectObject = mComExcVal
 
@@ -979,7 +980,7 @@ nxLine:
         End Try
     End Function
     Friend Function IsMethodeSupported(ByRef Qry As GeODinQuery, MethID As Integer) As Boolean
-        IsMethodeSupported = Me._ComObject.IsMethodeSupported(Qry, 23)
+        IsMethodeSupported = Me._ComObject.IsMethodeSupported(Qry, MethID)
     End Function
 
     Friend Function GetGeoJSON(ByRef aQry As GeODinQuery, ByRef OutExceptionValue As Integer) As String
@@ -1391,6 +1392,7 @@ nxLine:
                 lKeyList.Add(lKey)
                 pFeature = pFCursor.NextFeature
             End While
+            TELVIRIX.telvirixCommon.Release(pFCursor)
             Return lKeyList
         End Function
 
@@ -1482,8 +1484,9 @@ nxLine:
                 lFrm.Left = lRect.Left
                 lFrm.Top = lRect.Top
                 ' Cancel ends the tool before any temp folder or image is created.
-                If lFrm.ShowDialog() <> DialogResult.OK Then Return 0
+                Dim lDlgRes As DialogResult = lFrm.ShowDialog()
                 lFrm.Dispose()
+                If lDlgRes <> DialogResult.OK Then Return 0
 
                 ' mTmpDir starts as "#" only to be non-empty. Every run therefore creates a
                 ' fresh random folder under TempPath. Setting it to "" makes GetImage return
@@ -1739,9 +1742,12 @@ nxLine:
             ' Clearing mTmpDir makes GetImage return an Image rather than a file path, which
             ' this return type needs. The folder is put back afterwards.
             mTmpDir = ""
-            lParams = ComParamsBuild()
-            GetDrawingImage = GetImage(aInvID, lParams, False)
-            mTmpDir = lTmpDir
+            Try
+                lParams = ComParamsBuild()
+                GetDrawingImage = GetImage(aInvID, lParams, False)
+            Finally
+                mTmpDir = lTmpDir
+            End Try
         End Function
 
         Public Function GetDrawingImage(ByVal aQuery As GeODinQuery, ByRef aInvID As String) As Image
