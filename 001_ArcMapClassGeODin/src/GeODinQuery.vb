@@ -930,7 +930,7 @@ Public Class GeODinQuery
     Public Function Refresh(aID As Integer, ByRef aDesc As String, aCount As Integer) As Integer
         ' _Desc is set first because the GlqGType branch reads it.
         _Desc = aDesc
-        Call Refresh(aCount)
+        Return Refresh(aCount)
     End Function
     ''' <summary>
     ''' Recomputes the availability, uniqueness and connection bits. An aCount of -1 means the count
@@ -1059,6 +1059,7 @@ Public Class GeODinQuery
 
     Public Function TryUpdate() As Boolean
         Dim result = Me.Refresh() <> 0
+        Return result
     End Function
 
 
@@ -1156,7 +1157,9 @@ Public Class GeODinQuery
         Dim RowCount As Integer
         Try
             lSql = String.Format("Select Count(*) As qCNT from ({0}) XQR", lSql)
-            RowCount = CInt(_Database.createDBCommand(lSql).ExecuteScalar())
+            Using iComd As IDbCommand = _Database.createDBCommand(lSql)
+                RowCount = CInt(iComd.ExecuteScalar())
+            End Using
         Catch ex As Exception
             RowCount = -1
         End Try
@@ -1507,7 +1510,7 @@ Public Class GeODinQuery
                     iFields_E.AddField(newField)
 
                     Dim newField_E As IField = newField
-                    ' Maps each reader column to the field name it was given here;
+                    ' Maps each reader column to its field name, updated after validation below;
                     ' FClassUpdateViaSQL copies values by this map. Two columns with the same name
                     ' make Add throw.
                     _ValidatedFldNames.Add(CStr(r("ColumnName")), newField_E.Name)
@@ -1520,6 +1523,10 @@ Public Class GeODinQuery
         FieldChecker1.ValidateWorkspace = gGeODin.GetWorkspace
         ' All fields are validated for the workspace in one pass before any is added to the class.
         FieldChecker1.Validate(iFields, field1, ValidatedFields1)
+        For i1 As Integer = 0 To ValidatedFields1.FieldCount - 1
+            ' The checker may rename a field; the map follows the name the class will get.
+            _ValidatedFldNames(iFields.Field(i1).Name) = ValidatedFields1.Field(i1).Name
+        Next
 
         Dim lClass As IClass = _aoFClass
         Try
@@ -1756,18 +1763,21 @@ Public Class GeODinQuery
         fcRowCollection = aRowCollection
 
         ErrCnt = 0
-        For Each fcRow In fcRowCollection.XRows
-            pFeature.Shape = fcRow.Shape(SpatialReference, -9999, Nothing)
-            If pFeature.Shape.IsEmpty Then ErrCnt = ErrCnt + 1
-            For Each kv In fcRowCollection.FieldsMapping
-                pFeature.Value(pFeature.Fields.FindField(kv.Key)) = fcRow.Value(kv.Value)
-            Next kv
-            pFeatureCursor.InsertFeature(pFeatureBuffer)
-        Next fcRow
+        Try
+            For Each fcRow In fcRowCollection.XRows
+                pFeature.Shape = fcRow.Shape(SpatialReference, -9999, Nothing)
+                If pFeature.Shape.IsEmpty Then ErrCnt = ErrCnt + 1
+                For Each kv In fcRowCollection.FieldsMapping
+                    pFeature.Value(pFeature.Fields.FindField(kv.Key)) = fcRow.Value(kv.Value)
+                Next kv
+                pFeatureCursor.InsertFeature(pFeatureBuffer)
+            Next fcRow
 
 
-        pFeatureCursor.Flush()
-        Call Me.Release(pFeatureCursor)
+            pFeatureCursor.Flush()
+        Finally
+            Call Me.Release(pFeatureCursor)
+        End Try
 
         ' The rows are already stored when this throws. The exception only reports how many got
         ' empty shapes, and only when aOptionFClassAlter is set.
@@ -2065,7 +2075,7 @@ Public Class GeODinQuery
                 For Each Lyr In MapLyrRefCollection
                     Lyr.FeatureLayer.FeatureClass = _aoFClass
                     Lyr.Layer.SpatialReference = Me.SpatialReference
-                    If cMap Is Nothing OrElse cMap Is Lyr.Map Then
+                    If cMap Is Nothing OrElse cMap IsNot Lyr.Map Then
                         TELVIRIX.ArcGIS.CheckGeoTransformation(Lyr.Map, Lyr.Layer)
                         cMap = Lyr.Map
                     End If
