@@ -39,7 +39,7 @@ Public Class GeODinSqlQueryBuilder
       ' but "selection" does not.
       For Each match As Match In reg.Matches(rtb.Text)
          rtb.Select(match.Index, match.Length)
-         rtb.SelectionColor = Color.Blue
+         rtb.SelectionColor = HighlightColor
       Next
 
       ' Colouring moves the selection, so the caret is put back where it was. Without this, typing
@@ -110,6 +110,7 @@ Public Class GeODinSqlQueryBuilder
       Dim DlgReturn As DialogResult
       Dim Message As String
       Dim QueryUpdateException As GoQueryUpdateException = Nothing
+      Dim CheckException As Exception = Nothing
 
       Try
 
@@ -132,6 +133,7 @@ Public Class GeODinSqlQueryBuilder
          ' Any error during the checks becomes None, which reaches Case Else: it is logged, shown
          ' and thrown again.
          DlgReturn = DialogResult.None
+         CheckException = ex
       End Try
 
       Select Case DlgReturn
@@ -163,9 +165,10 @@ Public Class GeODinSqlQueryBuilder
          Case vbRetry
          Case Else
             Message = String.Format("Unknown return value »{2}« by {1}.", vbNewLine, "GeODinQuery.SqlRequiredFieldChecker", DlgReturn.ToString)
+            If CheckException IsNot Nothing Then Message = CheckException.Message
             gGeODin.Log.Critical(String.Format("{1} - {2}", vbNewLine, MethodBase.GetCurrentMethod.Name, Message))
             MsgBox(String.Format("{1}...{0}{2}", vbNewLine, MethodBase.GetCurrentMethod.Name, Message), vbOKOnly + vbCritical, "GeODin")
-            Throw New ApplicationException(Message)
+            Throw New ApplicationException(Message, CheckException)
 
       End Select
 
