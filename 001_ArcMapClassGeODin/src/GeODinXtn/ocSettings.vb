@@ -559,10 +559,17 @@ Public Class ocSettings
         Dim tmpUserFile As String = Path.ChangeExtension("tmp_" & Path.GetRandomFileName(), "config")
         tmpUserFile = Path.Combine(Self.UserPath, tmpUserFile)
 
+        Dim strConfFile As String = Self.ConfFile
         Try
             Self.Save(tmpUserFile)
-            File.Delete(Self.UserFile)
-            File.Move(tmpUserFile, Self.UserFile)
+            Dim blnSaved As Boolean = (Self.ConfFile = tmpUserFile)
+            Self.ConfFile = strConfFile
+            If blnSaved Then
+                File.Delete(Self.UserFile)
+                File.Move(tmpUserFile, Self.UserFile)
+            Else
+                File.Delete(tmpUserFile)
+            End If
         Catch ex As Exception
             File.Delete(tmpUserFile)
         End Try
@@ -675,6 +682,8 @@ Public Class ocSettings
                             Exit Sub
                         ElseIf Not String.IsNullOrEmpty(_ConfFile) Then
                             Load(_ConfFile, UserProperties)
+                        Else
+                            RaiseEvent SettingsLoaded(Me, Names)
                         End If
                     Catch
                         ' This is reached when usrConfFile is absent. The nested Load shows its
