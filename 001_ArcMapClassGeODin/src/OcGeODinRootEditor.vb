@@ -41,7 +41,9 @@ Public Class OcGeODinRootEditor
     End If
     If lIdx < 0 Then
       Dim lFile = IO.Path.Combine(IO.Path.GetTempPath(), "GxFilterFileGeODinINI.bmp")
-      My.Resources.cmdComToolLayout_16.Save(lFile)
+      Using lBmp As Drawing.Bitmap = My.Resources.cmdComToolLayout_16
+        lBmp.Save(lFile)
+      End Using
       lFileFilter.AddFileType("ini", lFilter.Name, lFile)
     End If
     lDiag.ObjectFilter = lFilter
