@@ -52,6 +52,7 @@ Friend Module OxComToolModul
       lObjList.Add(New ObjRecord(lOID, lKey, lVal))
       lFeat = lFCursor.NextFeature
     Loop
+    TELVIRIX.telvirixCommon.Release(lFCursor)
 
     Return lObjList
   End Function
