@@ -15,7 +15,7 @@ Public Class RgbColorCoverter
     Inherits TypeConverter
 
     Public Overrides Function CanConvertTo(ByVal context As ITypeDescriptorContext, ByVal destinationType As System.Type) As Boolean
-        If destinationType Is GetType(System.Drawing.Color) Then
+        If destinationType Is GetType(System.String) Then
             Return True
         End If
         Return MyBase.CanConvertTo(context, destinationType)
@@ -71,7 +71,7 @@ Public Class RgbColorEditor
             If Not mService Is Nothing Then
 
                 Dim c As New Cursor(Cursor.Current.Handle)
-                Dim selectedColor As Color
+                Dim selectedColor As Color = CType(value, Color)
 
 
                 Dim currentColor As IRgbColor
