@@ -72,7 +72,7 @@ Public Class WinFunction
         Dim absoluteUri As Uri = baseUri
         Uri.TryCreate(baseUri, absoluteOrRelativePath, absoluteUri)
 
-        ' Gives the escaped URI form, e.g. C:\a b\ becomes /C:/a%20b/, not a Windows path.
-        Return absoluteUri.AbsolutePath
+        ' Gives the unescaped local form, e.g. C:\a b\ stays C:\a b\, a usable Windows path.
+        Return absoluteUri.LocalPath
     End Function
 End Class
