@@ -187,18 +187,22 @@ Public Class aoFeature
                 aDisplay.SetSymbol(csym)
                 ' The show and erase draws must stay paired, as in the other cases.
                 For i As Integer = 1 To times
+                    aDisplay.SetSymbol(csym)
                     aDisplay.DrawPolyline(pLineHorizontal1)
                     aDisplay.DrawPolyline(pLineHorizontal2)
                     aDisplay.DrawPolyline(pLineVertical1)
                     aDisplay.DrawPolyline(pLineVertical2)
+                    aDisplay.SetSymbol(pntsym)
                     aDisplay.DrawPoint(aGeometry)
 
                     System.Threading.Thread.Sleep(delay)
+                    aDisplay.SetSymbol(csym)
                     aDisplay.DrawPolyline(pLineHorizontal1)
                     aDisplay.DrawPolyline(pLineHorizontal2)
                     aDisplay.DrawPolyline(pLineVertical1)
                     aDisplay.DrawPolyline(pLineVertical2)
 
+                    aDisplay.SetSymbol(pntsym)
                     aDisplay.DrawPoint(aGeometry)
                     System.Threading.Thread.Sleep(delay)
                 Next
@@ -388,7 +392,7 @@ Public Class aoFeature
                 If aFeature.Fields.Field(fldIndex).Type = AO.Geodatabase.esriFieldType.esriFieldTypeGeometry Then
                     ' Gives text such as "Polygon", or "Polyline ZM" when the field has Z and M.
                     ' Trim drops the trailing space when neither flag is set.
-                    Dim geomText As String = aFeature.Shape.GeometryType.ToString.Replace("esriGeometry", "") & " "
+                    Dim geomText As String = aFeature.Fields.Field(fldIndex).GeometryDef.GeometryType.ToString.Replace("esriGeometry", "") & " "
                     If aFeature.Fields.Field(fldIndex).GeometryDef.HasZ Then geomText &= "Z"
                     If aFeature.Fields.Field(fldIndex).GeometryDef.HasM Then geomText &= "M"
                     tLine(1) = geomText.Trim
