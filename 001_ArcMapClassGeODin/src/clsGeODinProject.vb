@@ -243,6 +243,7 @@ Public Class GeODinProject
       With Me
          ._ID = updPrj._ID
          ._NAME = updPrj._NAME
+         ._ALIAS = updPrj._ALIAS
          ._USER = updPrj._USER
          ._DATE = updPrj._DATE
          ._PATH = updPrj._PATH
