@@ -84,6 +84,9 @@ Public NotInheritable Class cmdComToolHotlink
     Private Const cFieldnameLOCID As String = "LOCID"
     Private Const cFieldnameINVID As String = "INVID"
 
+    ' The dialog's icon is made once, so its native icon handle is not made anew for each dialog.
+    Private Shared ReadOnly mIcoHotlink As System.Drawing.Icon = System.Drawing.Icon.FromHandle(My.Resources.cmdComToolHotlink_16.GetHicon())
+
     Public Sub New()
         MyBase.m_category = "GeODin"
         MyBase.m_caption = "Hotlink Tool"
@@ -268,6 +271,9 @@ Public NotInheritable Class cmdComToolHotlink
             '
             ' Find the Top most GeODin layer with a selection
             '
+            If mGdObject Is Nothing Then
+                mGdObject = GeODinObject.GetGeODinObject
+            End If
             Dim pTopGeODinLayerWithSelection As IFeatureLayer = mGdObject.GetTopMostGeODinLayerWithSelection(pFocusMap)
             ' This runs only after the selection is made. Only the topmost GeODin layer with a
             ' selection keeps it; all other feature layers are cleared.
@@ -500,13 +506,14 @@ Public NotInheritable Class cmdComToolHotlink
                     Dim mFrmComToolHotlink As frmComToolHotlink = New frmComToolHotlink
                     With mFrmComToolHotlink
                         .Text = GeODinModule.gGeODin.GetResTitle("", Me.Caption)
-                        .Icon = System.Drawing.Icon.FromHandle(My.Resources.cmdComToolHotlink_16.GetHicon())
+                        .Icon = mIcoHotlink
                         .ShowIcon = True
                         .Tag = pFLayer
                         .StartPosition = Windows.Forms.FormStartPosition.Manual
                         .Left = pActiveViewRectangle.Left
                         .Top = pActiveViewRectangle.Top
                         .ShowDialog()
+                        .Dispose()
 
                     End With
 
