@@ -112,7 +112,7 @@ Partial Public NotInheritable Class cmdQryExtentUpdate
         Dim pMap As ESRI.ArcGIS.Carto.IMap
         Dim GoQueryUpdException As GoQueryUpdateException = Nothing
         ' Any exception other than GoQueryUpdateException, including one from the update, skips
-        ' the refresh and is dropped by the outer Catch without a message.
+        ' the refresh and is reported by the outer Catch.
         Try
             pMap = m_extension.GetQueryExtentMap(True)
 
@@ -134,6 +134,7 @@ Partial Public NotInheritable Class cmdQryExtentUpdate
                 End If
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
