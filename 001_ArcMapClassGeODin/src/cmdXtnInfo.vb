@@ -105,5 +105,6 @@ Partial Public NotInheritable Class cmdXtnInfo
         Info.StartPosition = FormStartPosition.CenterParent
         ' Modal: the click blocks until the info form is closed.
         Info.ShowDialog()
+        Info.Dispose()
     End Sub
 End Class
