@@ -134,7 +134,7 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_Conf : Inherits BaseCommand : Im
     ''' the last dialog name in both cases, so callers use it only on OK.
     ''' </summary>
     Friend Function ShowSaveLyrFileDialog(ByRef InitialFileName As String) As DialogResult
-        Dim saveFile As New SaveFileDialog
+        Using saveFile As New SaveFileDialog
         Dim Extension As String = ".lyr"
         With saveFile
             .Title = m_Xtn.GetResTerm("cmdXtnLayer_LyrFile_Save_Title") ' Save ArcMap files...
@@ -181,6 +181,7 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_Conf : Inherits BaseCommand : Im
             InitialFileName = .FileName
             Return resDlg
         End With
+        End Using
     End Function
 
     Public Sub OnPopup(ByVal pParentMenu As ESRI.ArcGIS.Framework.ICommandBar)
