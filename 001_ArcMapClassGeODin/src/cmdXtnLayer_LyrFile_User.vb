@@ -136,7 +136,7 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_User : Inherits BaseCommand : Im
     ''' the last dialog name in both cases, so callers use it only on OK.
     ''' </summary>
     Friend Function ShowSaveLyrFileDialog(ByRef InitialFileName As String) As DialogResult
-        Dim saveFile As New SaveFileDialog
+        Using saveFile As New SaveFileDialog
         Dim Extension As String = ".lyr"
         With saveFile
             .Title = m_Xtn.GetResTerm("cmdXtnLayer_LyrFile_Save_Title") ' Save ArcMap files...
@@ -183,6 +183,7 @@ Public NotInheritable Class cmdXtnLayer_LyrFile_User : Inherits BaseCommand : Im
             InitialFileName = .FileName
             Return resDlg
         End With
+        End Using
     End Function
 
     Public Sub OnPopup(pParentMenu As ICommandBar)
