@@ -188,7 +188,7 @@ Partial Public Class ctrBaseIdentify31
             Case -1
             Case 0
                 'Topmost layer
-                XTo_cboIdentifyFrom_Layers.Add(_cboIdentifyFrom_Layers(_cboIdentifyFrom_Offset))
+                If _cboIdentifyFrom_Layers.Count > _cboIdentifyFrom_Offset Then XTo_cboIdentifyFrom_Layers.Add(_cboIdentifyFrom_Layers(_cboIdentifyFrom_Offset))
             Case 1
                 'Visible
                 XTo_cboIdentifyFrom_Layers = _cboIdentifyFrom_Layers.FindAll(Function(lyr As clsCboLayer) lyr.IsVisibleLayer)
