@@ -169,7 +169,7 @@ Partial Public Class ctrBaseIdentify31
         Select Case cboIdentifyFrom.SelectedIndex
             Case 0
                 ' Top-most means the first real layer, which sits at the offset.
-                pClayers.Add(_cboIdentifyFrom_Layers(_cboIdentifyFrom_Offset))
+                If _cboIdentifyFrom_Offset < _cboIdentifyFrom_Layers.Count Then pClayers.Add(_cboIdentifyFrom_Layers(_cboIdentifyFrom_Offset))
             Case 1
                 pClayers = _cboIdentifyFrom_Layers.FindAll(Function(e) e.IsVisibleLayer)
             Case 2
