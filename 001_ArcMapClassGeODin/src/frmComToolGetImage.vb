@@ -91,6 +91,8 @@ Public Class frmComToolGetImage
     ' or when the lookup or delete above throws. Otherwise the dialog stays open.
     If mgTmP = MsgBoxResult.Ok Then
       mTool.Layout = txtGloFile.Text
+      mTool.ParamGlxScale = txtGlxScale.Text
+      mTool.ParamGlxPageNo = txtGlxPageNo.Text
       mTool.LyrName = txtLyrName.Text
 
       ' CDbl parses with the current culture, the same culture used to format these fields.
@@ -351,7 +353,9 @@ Public Class frmComToolGetImage
       ' AddFileType takes an icon file path, so the resource bitmap is first saved to the temp
       ' folder.
       mStrFle = Path.Combine(Path.GetTempPath, "GxFilterFileGeODinLayouts.bmp")
-      My.Resources.cmdComToolLayout_16.Save(mStrFle)
+      Using mImgRes As System.Drawing.Image = My.Resources.cmdComToolLayout_16
+        mImgRes.Save(mStrFle)
+      End Using
       mGxFileFilter.AddFileType("glo", mGxObjectFilter.Name, mStrFle)
     End If
 
