@@ -79,6 +79,7 @@ Public Class frmComToolHotlink
                 mLstFItems.Add(myFItem)
                 pFeature = pFCursor.NextFeature()
             End While
+            TELVIRIX.telvirixCommon.Release(pFCursor)
             lstBox.DataSource = mLstFItems
             ' Binding is by property name, so renaming FItem.val or FItem.key breaks the list
             ' without an error.
@@ -97,7 +98,7 @@ Public Class frmComToolHotlink
 
     Private Sub btnAccept_Click(sender As Object, e As EventArgs) Handles btnAccept.Click
         If Not mFSel Is Nothing Then
-            If (mWhereClause <> "") Then
+            If (mWhereClause <> "") AndAlso (Not lstBox.SelectedValue Is Nothing) Then
                 Dim pQf As IQueryFilter = New QueryFilter()
                 ' SelectedValue is the key of the chosen item, that is, its OID.
                 pQf.WhereClause = String.Format(mWhereClause, lstBox.SelectedValue)
