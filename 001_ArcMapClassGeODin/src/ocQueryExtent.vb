@@ -30,11 +30,11 @@ Public Class ocQueryExtent
       If parts.Length <> 4 Then
         Throw New System.ApplicationException("Exception Occured")
       End If
-      ' Each part is converted to Double using the current culture.
-      _Xmin = parts(0)
-      _Ymin = parts(1)
-      _Xmax = parts(2)
-      _Ymax = parts(3)
+      ' Each part is converted to Double using the invariant culture.
+      _Xmin = Double.Parse(parts(0), CultureInfo.InvariantCulture)
+      _Ymin = Double.Parse(parts(1), CultureInfo.InvariantCulture)
+      _Xmax = Double.Parse(parts(2), CultureInfo.InvariantCulture)
+      _Ymax = Double.Parse(parts(3), CultureInfo.InvariantCulture)
     Catch ex As Exception
       Throw New System.ArgumentException("Format-Error ""(Xmin, Ymin),(Xmax, Ymax)""!")
     End Try
