@@ -9,11 +9,14 @@ Public Class ocQueryExtentTypeConverter
   End Sub
 
   Public Overloads Overrides Function CanConvertFrom(context As System.ComponentModel.ITypeDescriptorContext, sourceType As System.Type) As Boolean
+    If sourceType Is GetType(String) Then
+      Return True
+    End If
     Return MyBase.CanConvertFrom(context, sourceType)
   End Function
 
   Public Overloads Overrides Function CanConvertTo(context As System.ComponentModel.ITypeDescriptorContext, destinationType As System.Type) As Boolean
-    If destinationType Is GetType(ocQueryExtent) Then
+    If destinationType Is GetType(String) Then
       Return True
     End If
     Return MyBase.CanConvertTo(context, destinationType)
@@ -31,7 +34,7 @@ Public Class ocQueryExtentTypeConverter
   Public Overloads Overrides Function ConvertTo(context As System.ComponentModel.ITypeDescriptorContext, culture As System.Globalization.CultureInfo, value As Object, destinationType As System.Type) As Object
     Dim lBlock As ocQueryExtent
     ' Output uses the extent's own formatting: three decimals with a period.
-    If destinationType Is GetType(ocQueryExtent) AndAlso TypeOf value Is ocQueryExtent Then
+    If destinationType Is GetType(String) AndAlso TypeOf value Is ocQueryExtent Then
       lBlock = value
       Return lBlock.ToString
     End If
