@@ -148,8 +148,8 @@ Public Class GeoJSONRow : Inherits Feature : Implements IRow
             ColumnX1 = ColumnAlias.Shape_X : ColumnY1 = ColumnAlias.Shape_Y : ColumnZ1 = ColumnAlias.Shape_Z ' default values
             If ShapeColumns IsNot Nothing Then
                 If ShapeColumns.ContainsKey(11782) = True Then ColumnX1 = ShapeColumns(11782)
-                If ShapeColumns.ContainsKey(11270) = True Then ColumnX1 = ShapeColumns(11270)
-                If ShapeColumns.ContainsKey(10758) = True Then ColumnX1 = ShapeColumns(10758)
+                If ShapeColumns.ContainsKey(11270) = True Then ColumnY1 = ShapeColumns(11270)
+                If ShapeColumns.ContainsKey(10758) = True Then ColumnZ1 = ShapeColumns(10758)
             End If
         End Sub
     End Structure
