@@ -33,7 +33,7 @@ Namespace GeoJSON.Converters
         Throw New JsonReaderException("coordinates cannot be null")
       End If
       If coordinates.Length < 2 Then
-        Throw New JsonReaderException(String.Format("Expected 2 or more coordinates but received {0}", coordinates))
+        Throw New JsonReaderException(String.Format("Expected 2 or more coordinates but received {0}", coordinates.Length))
       End If
 
       ' GeoJSON puts longitude first, but the GeographicPosition constructor takes latitude first.
