@@ -9,7 +9,8 @@ Namespace GeoJSON
     End Function
 
     Public Function GetHashCode(ByVal obj As Double) As Integer Implements IEqualityComparer(Of Double).GetHashCode
-      Return obj.GetHashCode
+      ' Tolerance-based equality is not transitive, so no value-derived hash can agree with Equals.
+      Return 0
     End Function
   End Class
 End Namespace
