@@ -142,7 +142,12 @@ Namespace GeoJSON.Geometry
       If Coordinates Is Nothing Then
         Return 0
       End If
-      Return Coordinates.GetHashCode()
+      Dim elementComparer As IEqualityComparer(Of Double?) = DoubleComparer
+      Dim hash As Long = 17
+      For Each coordinate As Double? In Coordinates
+        hash = (hash * 31 + elementComparer.GetHashCode(coordinate)) And &H7FFFFFFFL
+      Next
+      Return CInt(hash)
     End Function
 
     Public Shared Operator =(left As GeographicPosition, right As GeographicPosition) As Boolean
