@@ -50,14 +50,15 @@ Partial Public Class GeODinDockableWindow
                 TELVIRIX.telvirixCommon.SetMouseCursor(Nothing)
 
                 lErr = ""
-                ' A GoQueryUpdateException only records its message, so one failing query does not
-                ' stop the others. Any other exception leaves the loop and is swallowed by the
-                ' outer Catch. Each message is prefixed with a line break: failures "A" and "B"
-                ' give vbCrLf & "A" & vbCrLf & "B".
+                ' A failing query only records its message, so it does not stop the others. Each
+                ' message is prefixed with a line break: failures "A" and "B" give
+                ' vbCrLf & "A" & vbCrLf & "B".
                 For Each qry In db.Queries.findQryWihtFClasses
                     Try
                         qry.FClassUpdate(False)
                     Catch ex As GoQueryUpdateException
+                        lErr = String.Format("{0}{1}{2}", lErr, vbCrLf, ex.Message)
+                    Catch ex As Exception
                         lErr = String.Format("{0}{1}{2}", lErr, vbCrLf, ex.Message)
                     End Try
                 Next
@@ -91,13 +92,15 @@ Partial Public Class GeODinDockableWindow
 
             TELVIRIX.telvirixCommon.SetMouseCursor(Nothing)
 
-            ' Only queries whose extent follows the current view are overwritten. Messages from
-            ' GoQueryUpdateException are collected and shown together in one box with a help
+            ' Only queries whose extent follows the current view are overwritten. Messages of the
+            ' failing queries are collected and shown together in one box with a help
             ' button.
             For Each qry In db.Queries.findQryWihtCurrentExtent
                 Try
                     qry.SetQueryExtent(lMxD, oxModul.geodinQueryExtentType.NotSpecified)
                 Catch ex As GoQueryUpdateException
+                    lExt = String.Format("{0}{1}{2}", lExt, vbCrLf, ex.Message)
+                Catch ex As Exception
                     lExt = String.Format("{0}{1}{2}", lExt, vbCrLf, ex.Message)
                 End Try
             Next
@@ -137,11 +140,13 @@ Partial Public Class GeODinDockableWindow
                 node.Collapse()
                 Call TVwDatabases_UpdateQryTree(node, GeODinQuery.EnumDesc.None)      'Nodes der Query- und Projektknoten
             Next
-            TVwDatabases.EndUpdate()
 
             MxRefresh()
 
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "GeODin - TSItemDatabaseUpdate_Click")
+        Finally
+            TVwDatabases.EndUpdate()
         End Try
     End Sub
 
@@ -249,6 +254,7 @@ Partial Public Class GeODinDockableWindow
             Next
             MxRefresh()
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "GeODin - TSItemProjectUpdate_Click")
         End Try
     End Sub
 
@@ -284,6 +290,7 @@ Partial Public Class GeODinDockableWindow
             TVwDatabases.SelectedNode.Remove()
             MxRefresh()
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "GeODin - TSItemProjectRemove_Click")
         End Try
     End Sub
 
@@ -317,6 +324,8 @@ Partial Public Class GeODinDockableWindow
                         qry.FClassUpdate(False)
                     Catch ex As GoQueryUpdateException
                         lErr = String.Format("{0}{1}{2}", lErr, vbCrLf, ex.Message)
+                    Catch ex As Exception
+                        lErr = String.Format("{0}{1}{2}", lErr, vbCrLf, ex.Message)
                     End Try
                 Next
                 GeODinClass.SetForegroundWindow(lHF)
@@ -348,6 +357,8 @@ Partial Public Class GeODinDockableWindow
                     Try
                         qry.SetQueryExtent(lMxD, oxModul.geodinQueryExtentType.NotSpecified)
                     Catch ex As GoQueryUpdateException
+                        lExt = String.Format("{0}{1}{2}", lExt, vbCrLf, ex.Message)
+                    Catch ex As Exception
                         lExt = String.Format("{0}{1}{2}", lExt, vbCrLf, ex.Message)
                     End Try
                 Next
