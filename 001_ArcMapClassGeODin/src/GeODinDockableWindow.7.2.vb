@@ -58,7 +58,7 @@ Partial Public Class GeODinDockableWindow
                 ElseIf TypeOf tx.Tag Is GeODinQuery Then
                     ' A LocGType query with an empty Desc sorts ahead of every other query.
                     If (CType(tx.Tag, GeODinQuery).QryDesc = GeODinQuery.EnumDesc.LocGType) AndAlso (CType(tx.Tag, GeODinQuery).Desc = "") Then
-                        Return -1
+                        Return If((CType(ty.Tag, GeODinQuery).QryDesc = GeODinQuery.EnumDesc.LocGType) AndAlso (CType(ty.Tag, GeODinQuery).Desc = ""), 0, -1)
                     ElseIf (CType(ty.Tag, GeODinQuery).QryDesc = GeODinQuery.EnumDesc.LocGType) AndAlso (CType(ty.Tag, GeODinQuery).Desc = "") Then
                         Return 1
                     ElseIf (CType(tx.Tag, GeODinQuery).QryDesc <> CType(ty.Tag, GeODinQuery).QryDesc) Then

@@ -163,7 +163,7 @@ Partial Public Class GeODinDockableWindow
                     ' A LocGType query with an empty Desc always comes before its siblings. Other
                     ' queries sort by QryDesc, then by LabelOrder.
                     If CType(tx.Tag, GeODinQuery).QryDesc = GeODinQuery.EnumDesc.LocGType AndAlso CType(tx.Tag, GeODinQuery).Desc = "" Then
-                        result = -1
+                        result = If(CType(ty.Tag, GeODinQuery).QryDesc = GeODinQuery.EnumDesc.LocGType AndAlso CType(ty.Tag, GeODinQuery).Desc = "", 0, -1)
                     ElseIf CType(ty.Tag, GeODinQuery).QryDesc = GeODinQuery.EnumDesc.LocGType AndAlso CType(ty.Tag, GeODinQuery).Desc = "" Then
                         result = 1
                     ElseIf CType(tx.Tag, GeODinQuery).QryDesc <> CType(ty.Tag, GeODinQuery).QryDesc Then
