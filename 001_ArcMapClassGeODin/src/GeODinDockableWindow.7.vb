@@ -229,6 +229,7 @@ Partial Public Class GeODinDockableWindow
                 ' The display is redrawn only on OK. A cancelled edit leaves it untouched.
                 Call doc.ActiveView.ScreenDisplay.Invalidate(Nothing, True, CShort(False))
             End If
+            ObjfrmSqlQueryMdl.Dispose()
 
         Catch exApp As Exception
             XtnControls.MsgBox.Except(Me, exApp)
