@@ -58,6 +58,7 @@ Partial Public Class GeODinDockableWindow
 
     Private doubleClickRectangle As New Rectangle
     Private WithEvents doubleClickTimer As New System.Windows.Forms.Timer
+    Private mBitmapHandle As IntPtr = IntPtr.Zero
 
     Sub New()
         ' Set before InitializeComponent so that localized designer resources load in the
@@ -262,12 +263,17 @@ Partial Public Class GeODinDockableWindow
 
     Public ReadOnly Property Bitmap() As Integer Implements ESRI.ArcGIS.Framework.IDockableWindowImageDef.Bitmap
         Get
-            Dim bmp As New Bitmap(My.Resources.cmdXtnExplorer_16)
+            ' The GDI bitmap handle is made on the first read and kept for the window.
+            If mBitmapHandle = IntPtr.Zero Then
+                Dim bmp As New Bitmap(My.Resources.cmdXtnExplorer_16)
 
-            bmp.MakeTransparent()
+                bmp.MakeTransparent()
+                mBitmapHandle = bmp.GetHbitmap
+                bmp.Dispose()
+            End If
 
             ' ArcMap takes the icon as a 32 bit GDI bitmap handle.
-            Return bmp.GetHbitmap.ToInt32
+            Return mBitmapHandle.ToInt32
         End Get
 
     End Property

@@ -102,6 +102,7 @@ Partial Public Class GeODinDockableWindow
 	Private m_extension As GeODinExtension
 	Private m_settings As ArcMapClassGeODin.GeODinXtn.ocSettings
 	Private mBitmap As Bitmap
+	Private mBitmapHandle As IntPtr = IntPtr.Zero
 	Private frmProperty As IDockableWindow
 	Private m_UserData As GeODinDockableWindow
 	Private Const dbsTNodeRoot As String = "dbsTNodeRoot"
@@ -295,10 +296,15 @@ Partial Public Class GeODinDockableWindow
 	' Helper: get BMP from exe
 	Public ReadOnly Property Bitmap() As Integer Implements IDockableWindowImageDef.Bitmap
 		Get
-			Dim bmp As New Bitmap(My.Resources.cmdXtnExplorer_16)
-			bmp.MakeTransparent()
+			' The GDI bitmap handle is made on the first read and kept for the window.
+			If mBitmapHandle = IntPtr.Zero Then
+				Dim bmp As New Bitmap(My.Resources.cmdXtnExplorer_16)
+				bmp.MakeTransparent()
+				mBitmapHandle = bmp.GetHbitmap
+				bmp.Dispose()
+			End If
 
-			Return bmp.GetHbitmap.ToInt32
+			Return mBitmapHandle.ToInt32
 		End Get
 	End Property
 
