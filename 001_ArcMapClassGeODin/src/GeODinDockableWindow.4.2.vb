@@ -370,7 +370,7 @@ Partial Public Class GeODinDockableWindow
 
         ' A connection that is not enabled stops here, before any state is changed.
         If Not (aDbs.Enable) Then
-            GeODinModule.gGeODin.DockWin.showMsgBox(Me.Name & " hat keine Datenbankverbindung", "GeODinXtn - Test")
+            GeODinModule.gGeODin.DockWin.showMsgBox(aDbs.Name & " hat keine Datenbankverbindung", "GeODinXtn - Test")
             Exit Sub
         End If
 

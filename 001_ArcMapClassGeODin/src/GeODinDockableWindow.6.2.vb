@@ -496,6 +496,7 @@ Partial Public Class GeODinDockableWindow
 
         ' The match is on the full type name string. If a type or namespace is renamed, that node
         ' falls back to the table of contents without any compile error.
+        If Me.TVwDatabases.SelectedNode Is Nothing OrElse Me.TVwDatabases.SelectedNode.Tag Is Nothing Then Exit Sub
         Select Case Me.TVwDatabases.SelectedNode.Tag.GetType.ToString
 
             Case "ArcMapClassGeODin.ImgGeODin_16"
