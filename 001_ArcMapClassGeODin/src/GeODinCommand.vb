@@ -78,11 +78,11 @@ Public Class GeODinBase
 
                 Dim DName As String = Fi.DirectoryName
                 ' Walks up from the assembly folder to the nearest ancestor named bin, whatever
-                ' its letter case. The assembly must sit at or below such a folder, because the
-                ' loop has no other exit.
-                While IO.Path.GetFileName(DName).ToLower <> "bin".ToLower
+                ' its letter case, or stays in the assembly folder if there is none.
+                While DName IsNot Nothing AndAlso IO.Path.GetFileName(DName).ToLower <> "bin".ToLower
                     DName = IO.Path.GetDirectoryName(DName)
                 End While
+                If DName Is Nothing Then DName = Fi.DirectoryName
 
                 Dim gD As System.Globalization.CultureInfo
                 ' If reading the application culture throws for any reason, the thread culture is

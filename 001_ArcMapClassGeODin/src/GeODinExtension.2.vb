@@ -377,6 +377,7 @@ Partial Public Class GeODinExtension
             SubKeyList = SubKey.GetValueNames()
 
 
+            Try
             For Each SettingValueName In SubKey.GetValueNames()
                 Value = SubKey.GetValue(SettingValueName)
                 Select Case SettingValueName.ToUpper()
@@ -391,8 +392,9 @@ Partial Public Class GeODinExtension
                         Log.Information("LoadSettings:: RegistryKey " & SettingValueName & " wird ignoriert!")
                 End Select
             Next SettingValueName
-
+            Finally
             SubKey.Close()
+            End Try
         End If
     End Sub
 
@@ -512,17 +514,17 @@ Partial Public Class GeODinExtension
 
     ''' <summary>
     ''' Walks up from the assembly folder to the nearest ancestor named "bin", in any case, and
-    ''' resolves the help file from the "sysHelpFile" resource there. The assembly must sit below
-    ''' such a folder. Past the drive root, GetDirectoryName returns Nothing and the loop throws a
-    ''' NullReferenceException, which the constructor does not catch.
+    ''' resolves the help file from the "sysHelpFile" resource there, or from the assembly's own
+    ''' folder if there is no such folder.
     ''' </summary>
     Public Function GetResHelp() As String
         Dim aoExtensionFile As New FileInfo(Reflection.Assembly.GetExecutingAssembly().Location)
         Dim sDirName As String = aoExtensionFile.DirectoryName
 
-        While Path.GetFileName(sDirName).ToLower() <> "bin".ToLower()
+        While sDirName IsNot Nothing AndAlso Path.GetFileName(sDirName).ToLower() <> "bin".ToLower()
             sDirName = Path.GetDirectoryName(sDirName)
         End While
+        If sDirName Is Nothing Then sDirName = aoExtensionFile.DirectoryName
 
         Return Path.GetFullPath(Path.Combine(sDirName, GetResTerm("sysHelpFile")))
     End Function

@@ -460,11 +460,12 @@ Public Class ocSettings
         Dim dir0 As String = f1.DirectoryName
         Dim dirUserLyr As String = UserLyrDir
 
-        ' The assembly must lie below a folder named "bin". The template folder is that folder's
-        ' sibling, so ...\App\bin\x86\x.dll leads to ...\App\lyr.
-        While Not Path.GetFileName(dir0).ToLower = "bin".ToLower
+        ' The template folder is the sibling of the nearest folder named "bin" (or of the
+        ' assembly's folder if there is none), so ...\App\bin\x86\x.dll leads to ...\App\lyr.
+        While dir0 IsNot Nothing AndAlso Not Path.GetFileName(dir0).ToLower = "bin".ToLower
             dir0 = Path.GetDirectoryName(dir0)
         End While
+        If dir0 Is Nothing Then dir0 = f1.DirectoryName
 
         Dim dirLyr As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(dir0), "lyr"))
         If Directory.Exists(dirLyr) Then
