@@ -6,7 +6,7 @@ Imports System.IO
 Public Class WinFunction
     Private Declare Function GetForegroundWindow Lib "User32" () As IntPtr
     Private Declare Function SetForegroundWindow Lib "User32" (ByVal hWnd As IntPtr) As Boolean
-    Private Declare Function ShowWindow Lib "User32" (ByVal hWnd As IntPtr, ByVal nCmdShow As Long) As Boolean
+    Private Declare Function ShowWindow Lib "User32" (ByVal hWnd As IntPtr, ByVal nCmdShow As Integer) As Boolean
 
     <System.Runtime.InteropServices.DllImport("shlwapi.dll", CharSet:=System.Runtime.InteropServices.CharSet.Auto)>
     Public Shared Function PathRelativePathTo(

@@ -76,7 +76,7 @@ Public NotInheritable Class cmdXtnSupport
     CONTROL = &H11
     MENU = &H12
   End Enum
-  Declare Function GetAsyncKeyState Lib "user32.dll" (ByVal vKey As Long) As Short
+  Declare Function GetAsyncKeyState Lib "user32.dll" (ByVal vKey As Integer) As Short
 #End Region
 
 #Region "Overridden Class Methods"

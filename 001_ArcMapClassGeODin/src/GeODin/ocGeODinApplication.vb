@@ -24,7 +24,7 @@ Public Class ocGeODinApplication
     Private Shared Function SetForegroundWindow(ByVal hWnd As IntPtr) As Boolean
     End Function
     <DllImport("User32", SetLastError:=True, CharSet:=CharSet.Ansi, ExactSpelling:=True)> _
-    Private Shared Function ShowWindow(ByVal hWnd As IntPtr, ByVal nCmdShow As Long) As Boolean
+    Private Shared Function ShowWindow(ByVal hWnd As IntPtr, ByVal nCmdShow As Integer) As Boolean
     End Function
 
     Friend Shared Function GetSrvPathFromClassID(ByVal classID As String) As String
