@@ -390,9 +390,9 @@ Partial Public Class GeODinDatabase
         Try
             ' Any matching LOCREG row gives 0 and none gives 1. A failed query also gives 1.
             sqlstr = getDbSql(EnumDbSql.LOC_LOCREG_COUNT, sqlclause)
-            Dim dbCmd As System.Data.IDbCommand = createDBCommand(sqlstr)
-            pu = dbCmd.ExecuteScalar
-            dbCmd.Dispose()
+            Using dbCmd As System.Data.IDbCommand = createDBCommand(sqlstr)
+                pu = dbCmd.ExecuteScalar
+            End Using
             If pu > 0 Then
                 Return 0
             Else
@@ -440,7 +440,9 @@ Partial Public Class GeODinDatabase
                 pSqlStr = "SELECT Count(*) AS qCnt FROM {1} WHERE ({1}.PRJ_ID)=""{2}"") AND ({1}.INVID<>"""")"""
                 pSqlStr = String.Format(pSqlStr, mSqlSettings, pSourceTab, aPrjID)
                 Try
-                    pSourceCnt = CInt(createDBCommand(pSqlStr).ExecuteScalar)
+                    Using dbCmd As System.Data.IDbCommand = createDBCommand(pSqlStr)
+                        pSourceCnt = CInt(dbCmd.ExecuteScalar)
+                    End Using
                 Catch ex As Exception
                     pSourceCnt = -1
                 End Try
