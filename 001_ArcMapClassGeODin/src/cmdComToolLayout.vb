@@ -169,7 +169,9 @@ Public NotInheritable Class cmdComToolLayout
         If pos < 0 Then
             Dim strFile1 As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "GxFilterFileGeODinLayouts.bmp")
             ' Each click overwrites this file in the temp folder.
-            My.Resources.cmdComToolLayout_16.Save(strFile1)
+            Using bmpLayout As System.Drawing.Bitmap = My.Resources.cmdComToolLayout_16
+                bmpLayout.Save(strFile1)
+            End Using
             GxFF.AddFileType("glo", filter.Name, strFile1)
         End If
         pGxDialog.ObjectFilter = filter
