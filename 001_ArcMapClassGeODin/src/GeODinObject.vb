@@ -1415,6 +1415,8 @@ nxLine:
         Private mMap As IMap
         Private mParamDelimiter As Char = ";"c
         Private mTmpDir As String = "#"
+        ' The dialog's icon is made once, so its native icon handle is not made anew for each dialog.
+        Private Shared ReadOnly mIcoGetImage As Icon = Icon.FromHandle(My.Resources.cmdComToolSelection_16.GetHicon())
 
         Friend LyrName As String
         Friend OutPageCount As Integer
@@ -1477,7 +1479,7 @@ nxLine:
                 lFrm = New frmComToolGetImage
                 lFrm.Help.HelpNamespace = GeODinModule.gGeODin.GetResHelp()
                 lFrm.Text = GeODinModule.gGeODin.GetResTitle(, Text)
-                lFrm.Icon = Icon.FromHandle(My.Resources.cmdComToolSelection_16.GetHicon())
+                lFrm.Icon = mIcoGetImage
                 lFrm.ShowIcon = True
                 lFrm.Tag = Me
                 lFrm.StartPosition = FormStartPosition.Manual
