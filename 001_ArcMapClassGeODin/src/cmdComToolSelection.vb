@@ -117,6 +117,7 @@ Public NotInheritable Class cmdComToolSelection
         cMap = cDoc.FocusMap
 
         'check if any GeODinLayer with selection is "selected" in the ContentTable:
+        If mGdObject Is Nothing Then mGdObject = GeODinObject.GetGeODinObject()
         Dim lyrFclp As ESRI.ArcGIS.Carto.IFeatureLayer = mGdObject.GetTopMostGeODinLayerWithSelection(cMap)
         ' With no GeODin layer holding a selection, the tool never runs and the user only gets the
         ' warning.
