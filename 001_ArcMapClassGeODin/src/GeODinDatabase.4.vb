@@ -195,8 +195,9 @@ Partial Public Class GeODinDatabase
                             ' password can be entered.
                             xDbLogin.txtUsr.Enabled = Not xUsrIn
                             xDbLogin.Tag = Me
-                            xDbLogin.ShowDialog()
-                            If (xDbLogin.DialogResult = System.Windows.Forms.DialogResult.OK) Then
+                            Dim xDlgRes As System.Windows.Forms.DialogResult = xDbLogin.ShowDialog()
+                            xDbLogin.Dispose()
+                            If (xDlgRes = System.Windows.Forms.DialogResult.OK) Then
                                 Try
                                     If (xDsn) Then
                                         ' Uses _DbUsr and _DbPwd as they stand after the dialog

@@ -268,6 +268,7 @@ Partial Public Class GeODinDockableWindow
                 TVwDatabases_Refresh(0)
             End If
         End If
+        ofd.Dispose()
 
     End Sub
 
