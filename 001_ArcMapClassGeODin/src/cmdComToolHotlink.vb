@@ -565,5 +565,6 @@ Public NotInheritable Class cmdComToolHotlink
         If pInvIdIndex > -1 Then
             pINVID = CStr(pFeature.Value(pInvIdIndex))
         End If
+        TELVIRIX.telvirixCommon.Release(pFeatureCursor)
     End Sub
 End Class
