@@ -8,11 +8,8 @@ Namespace GeoJSON
       Return Math.Abs(x.GetValueOrDefault - y.GetValueOrDefault) < 0.0000000001
     End Function
     Public Function GetHashCode(ByVal obj As Double?) As Integer Implements IEqualityComparer(Of Double?).GetHashCode
-      If Not obj.HasValue Then
-        ' Every Nothing hashes to 0.
-        Return 0
-      End If
-      Return obj.Value.GetHashCode
+      ' Tolerance-based equality is not transitive, so no value-derived hash can agree with Equals.
+      Return 0
     End Function
   End Class
 End Namespace
