@@ -132,6 +132,14 @@ Public Class ExplorerDatabaseJobsTests
             Host.Extension.DockWin.TSItemDatabaseNew.PerformClick()
             Assert.Single(Host.Extension.Databases.FindAll(Function(D) D.ADOConnection = DemoDsn AndAlso (D.Source And oxModul.geodinDBSource.USR) <> 0))
             Assert.Equal(3, DbNodes().Cast(Of TreeNode).Count(Function(N) TypeOf N.Tag Is GeODinDatabase))
+
+            ' Saved with a query in the document and opened again, the new connection is still the user's own.
+            Dim Cnn = Host.Extension.Databases.Find(Function(D) D.Name = "New Connection")
+            Dim Query As New GeODinQuery(Cnn, Cnn.PrjID, Cnn.Name, GeODinQuery.EnumDesc.XtnQuery)
+            Dim Doc = Path.Combine(Path.GetTempPath(), "j16.mxd")
+            Host.App.SaveDocument(Doc)
+            Host.App.OpenDocument(Doc)
+            Assert.Equal(oxModul.geodinDBSource.USR, CType(Host.Extension.Databases.Find(Function(D) D.GUID = Cnn.GUID).Source, oxModul.geodinDBSource))
         Finally
             Restore(Folder)
             File.Delete(Udl)

@@ -146,6 +146,22 @@ Public Class ExplorerQueryJobsTests
             Assert.Equal(BoreholesSql, Query.SQL)
             Assert.Equal(DialogResult.OK, Result)
             Assert.Equal(3, Query.SqlRowCount())
+            ' A column that the workspace renames (SHORT NAME becomes SHORT_NAME) keeps its values in the layer.
+            AnswerInTurn(Editor(Sub(F)
+                                    F.CtrQueryBuilder.SQL = BoreholesSql.Replace(".SHORTNAME,", ".SHORTNAME AS [SHORT NAME],")
+                                    F.FrmBtnAccept.PerformClick()
+                                End Sub))
+            DW.TSItemQueryEdt.PerformClick()
+            Query.FClassUpdate()
+            Dim FClass = Query.TryFClass()
+            Dim Cursor = FClass.Search(Nothing, False)
+            Dim Names As New List(Of String)
+            Dim Feature = Cursor.NextFeature()
+            While Feature IsNot Nothing
+                Names.Add(CStr(Feature.Value(FClass.FindField("SHORT_NAME"))))
+                Feature = Cursor.NextFeature()
+            End While
+            Assert.Equal({"B1", "B2", "B3"}, Names.OrderBy(Function(N) N))
         Finally
             CloseDemo()
         End Try
