@@ -69,7 +69,7 @@ Public Class ComToolJobsTests
 
 #End Region
 
-    ''' <summary>J28: the combo box lists the GeODin tools and keeps the choice; the layout button
+    ''' <summary>The combo box lists the GeODin tools and keeps the choice; the layout button
     ''' picks a .glo file for it. Without a connection both are disabled.</summary>
     <Fact>
     Public Sub ToolComboListsTheToolsKeepsTheChoiceAndTheLayoutButtonPicksALayout()
@@ -102,7 +102,7 @@ Public Class ComToolJobsTests
         End Try
     End Sub
 
-    ''' <summary>J29: "Place Graphic on Map" on B1 and B2 selected with the Select Features tool:
+    ''' <summary>"Place Graphic on Map" on B1 and B2 selected with the Select Features tool:
     ''' after the tool's dialog, the pictures GeODin drew for them are placed in a graphics layer of
     ''' the map, and the map view draws them.
     ''' Without a connection the selection tool is disabled.</summary>
@@ -156,7 +156,7 @@ Public Class ComToolJobsTests
         End Try
     End Sub
 
-    ''' <summary>J31: with "Show Graphic as Picture" chosen, a hotlink click on B1 shows the picture
+    ''' <summary>With "Show Graphic as Picture" chosen, a hotlink click on B1 shows the picture
     ''' window with B1 listed and GeODin's picture of it; its command hides and shows the window.</summary>
     <Fact>
     Public Sub PictureWindowShowsGeODinsPictureOfTheClickedFeatureAndItsCommandTogglesIt()

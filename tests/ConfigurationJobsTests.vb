@@ -7,7 +7,7 @@ Imports Xunit
 
 ''' <summary>
 ''' The configuration jobs of the menu GeODin > Configuration: the settings in the property window
-''' (J4) and the configuration files opened, saved, saved under a new name and reset (J5-J8).
+''' and the configuration files opened, saved, saved under a new name and reset.
 ''' Each test gives back the user's user.config and the settings read from it.
 ''' </summary>
 <Collection("Host")>

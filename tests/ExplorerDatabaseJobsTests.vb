@@ -89,7 +89,7 @@ Public Class ExplorerDatabaseJobsTests
 #End Region
 
     <Fact>
-    Public Sub J15_ExplorerShowsFromTheToolbarAndTogglesFromCustomize()
+    Public Sub ExplorerShowsFromTheToolbarAndTogglesFromCustomize()
         Dim Folder = ShowExplorer()
         Try
             Dim Window = Host.Extension.IDockableWindow
@@ -106,7 +106,7 @@ Public Class ExplorerDatabaseJobsTests
     End Sub
 
     <Fact>
-    Public Sub J16_AddsConfiguredDroppedAndNewConnections()
+    Public Sub AddsConfiguredDroppedAndNewConnections()
         Dim Folder = ShowExplorer()
         Dim Udl = Path.Combine(Path.GetTempPath(), "Boreholes.udl")
         Try
@@ -147,7 +147,7 @@ Public Class ExplorerDatabaseJobsTests
     End Sub
 
     <Fact>
-    Public Sub J17_EditsRenamesRemovesConnectionsAndAsksForALogin()
+    Public Sub EditsRenamesRemovesConnectionsAndAsksForALogin()
         Dim Folder = ShowExplorer()
         Dim DW = Host.Extension.DockWin
         Try
@@ -202,7 +202,7 @@ Public Class ExplorerDatabaseJobsTests
     End Sub
 
     <Fact>
-    Public Sub J18_OpensClosesRefreshesDatabasesAndProjects()
+    Public Sub OpensClosesRefreshesDatabasesAndProjects()
         Dim Folder = ShowExplorer()
         Dim DW = Host.Extension.DockWin
         Try

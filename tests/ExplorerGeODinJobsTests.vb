@@ -8,7 +8,7 @@ Imports Xunit
 
 ''' <summary>
 ''' The Explorer's GeODin jobs: show a query, a class node, a project, the database or the root in
-''' GeODin (J23), and the property window of a tree item (J25), clicked in the items' context
+''' GeODin, and the property window of a tree item, clicked in the items' context
 ''' menus after their Opening handler ran, on the demo database.
 ''' </summary>
 <Collection("Host")>

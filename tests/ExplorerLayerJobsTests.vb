@@ -89,7 +89,7 @@ Public Class ExplorerLayerJobsTests
 
 #End Region
 
-    ''' <summary>J20: a double-click, the "Default" and a layer file from the "with layer file"
+    ''' <summary>A double-click, the "Default" and a layer file from the "with layer file"
     ''' drop-down each add a layer of the query's 3 points; a second run after the layer and the
     ''' database were let go gives the points again.</summary>
     <Fact>
@@ -128,7 +128,7 @@ Public Class ExplorerLayerJobsTests
         Assert.Equal(3, Again.FeatureClass.FeatureCount(Nothing))
     End Sub
 
-    ''' <summary>J21: the layers' rows are refreshed from the database by the query's, the class's,
+    ''' <summary>The layers' rows are refreshed from the database by the query's, the class's,
     ''' the project's, the database's and the root's item.</summary>
     <Fact>
     Public Sub LayersAreRefreshedFromQueryClassProjectDatabaseAndRoot()
@@ -145,7 +145,7 @@ Public Class ExplorerLayerJobsTests
         Next
     End Sub
 
-    ''' <summary>J22: the current extent keeps the points in the map's view, an update follows the
+    ''' <summary>The current extent keeps the points in the map's view, an update follows the
     ''' view (query's class, project, database, root and the toolbar command), the fixed extent
     ''' stays, the full extent brings all back; with a minimum scale the zoomed-out view is
     ''' refused with the code's message.</summary>
@@ -197,7 +197,7 @@ Public Class ExplorerLayerJobsTests
         Assert.Equal({"1", "2", "3"}, LocIDs())
     End Sub
 
-    ''' <summary>J24: the query's layer becomes the contents' selected item.</summary>
+    ''' <summary>The query's layer becomes the contents' selected item.</summary>
     <Fact>
     Public Sub QueryLayersAreSelectedInTheContents()
         Dim Layer = Demo.AddLayer()

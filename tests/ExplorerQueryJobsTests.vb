@@ -4,7 +4,7 @@ Imports ArcMapClassGeODin
 Imports Xunit
 
 ''' <summary>
-''' The user queries of the GeODin Explorer (J19): the query menu ConMenQuery on a class node
+''' The user queries of the GeODin Explorer: the query menu ConMenQuery on a class node
 ''' ("Extension Queries", "Locations") and on a query node, its items New, Copy, Edit SQL (the SQL
 ''' query editor), Rename, Remove, Remove All, Update All, Reload and Reload All, run as a user
 ''' does: the node selected, the menu's Opening handler run, the item clicked, dialogs answered.

@@ -120,7 +120,7 @@ Public Class IdentifyJobsTests
         Assert.EndsWith("Q.PRJ_ID = 'PRJ001' AND Q.LOCID = 1", ServerSelection())
     End Sub
 
-    ''' <summary>J32: zoomed out so that one click meets all three boreholes, the identify window
+    ''' <summary>Zoomed out so that one click meets all three boreholes, the identify window
     ''' lists them under their layer and jumps nowhere yet; its menu zooms to the layer's hits, pans
     ''' and zooms to a borehole, flashes it and jumps to it in GeODin.</summary>
     <Fact>
@@ -156,7 +156,7 @@ Public Class IdentifyJobsTests
         Assert.EndsWith("Q.PRJ_ID = 'PRJ001' AND Q.LOCID = 3", ServerSelection())
     End Sub
 
-    ''' <summary>J32 with a box: a drag from beside B1 to beside B2 identifies both, not B3.</summary>
+    ''' <summary>With a box: a drag from beside B1 to beside B2 identifies both, not B3.</summary>
     <Fact>
     Public Sub BoxOverTwoBoreholesIdentifiesThem()
         BehindLicenceCheck.Connect()
@@ -181,7 +181,7 @@ Public Class IdentifyJobsTests
         Assert.Equal({"1", "2"}, Group.Nodes.Cast(Of TreeNode).Select(Function(N) N.Text))
     End Sub
 
-    ''' <summary>J30: the hotlink tool is off while GeODin is not connected; connected, a click on B1
+    ''' <summary>The hotlink tool is off while GeODin is not connected; connected, a click on B1
     ''' selects it and jumps to it in GeODin; a shift-click adding B2 asks which one to jump to.</summary>
     <Fact>
     Public Sub HotlinkClickJumpsToTheFeatureAndSeveralHitsAskWhichOne()
