@@ -1022,10 +1022,10 @@ Public Class ocGeODinApplication
             Dim logArgs As Object() = CType(args.Clone(), Object())
             logArgs(2) = "***"
             logCOM(Me.ProgID & ".GetImage", Join(logArgs, ", "))
-            Dim msCalls As New ParameterModifier(14)
-            msCalls(13) = True
-            Dim msCallss As ParameterModifier() = {msCalls}
-            ReturnValue = Int(ProgType.InvokeMember("GetImage", BindingFlags.InvokeMethod, Nothing, Prog, args, msCallss, Nothing, Nothing))
+            Dim byRefArgs As New ParameterModifier(14)
+            byRefArgs(13) = True
+            Dim byRefModifiers As ParameterModifier() = {byRefArgs}
+            ReturnValue = Int(ProgType.InvokeMember("GetImage", BindingFlags.InvokeMethod, Nothing, Prog, args, byRefModifiers, Nothing, Nothing))
             PageCount = Convert.ToInt32(args(13))
         End If
         Return ReturnValue
@@ -1150,14 +1150,14 @@ Public Class ocGeODinApplication
             Dim args As Object() = {Params, ResultType}
             ' Marks the second argument as by-reference, so the result type the server writes back
             ' into args(1) becomes ReturnValue.
-            Dim msCalls As New ParameterModifier(2)
+            Dim byRefArgs As New ParameterModifier(2)
 
-            msCalls(0) = False
-            msCalls(1) = True
+            byRefArgs(0) = False
+            byRefArgs(1) = True
 
-            Dim msCallss As ParameterModifier() = {msCalls}
+            Dim byRefModifiers As ParameterModifier() = {byRefArgs}
             logCOM(Me.ProgID & ".ProduceData", Join(args, ", "))
-            Result = ProgType.InvokeMember("ProduceData", BindingFlags.InvokeMethod, Nothing, Prog, args, msCallss, Nothing, Nothing)
+            Result = ProgType.InvokeMember("ProduceData", BindingFlags.InvokeMethod, Nothing, Prog, args, byRefModifiers, Nothing, Nothing)
             Me.ReturnValue = Convert.ToInt32(args(1))
         End If
         '
