@@ -181,7 +181,7 @@ Partial Public Class GeODinDatabase
 
             If (_Source And oxModul.geodinDBSource.USR) <> oxModul.geodinDBSource.USR Then
 
-                _Source = _Source Or 16
+                _Source = _Source Or oxModul.geodinDBSource.Lost
 
                 ConnectionDispose()
 

@@ -117,7 +117,7 @@ Partial Public Class GeODinDockableWindow
         TSItemDatabaseCnnEdit.Available = True
 
         ' Verbindung editierbaar
-        TSItemDatabaseCnnRename.Enabled = ((CLng(aDbs.Source) And 2L) <> 0)
+        TSItemDatabaseCnnRename.Enabled = ((CLng(aDbs.Source) And geodinDBSource.USR) <> 0)
 
         ' Update Verbindung
         TSItemDatabaseUpdate.Enabled = True
@@ -140,15 +140,15 @@ Partial Public Class GeODinDockableWindow
             ' example, a visible connection with bit 16 set leaves Open disabled, while a
             ' hidden connection keeps Open enabled whatever its Source bits.
             TSItemDatabaseOpen.Enabled = _
-                Not (Not aDbs.ConfigXtnHideDatabase AndAlso ((CLng(aDbs.Source) And 16L) = 16L))
+                Not (Not aDbs.ConfigXtnHideDatabase AndAlso ((CLng(aDbs.Source) And geodinDBSource.Lost) = geodinDBSource.Lost))
 
             ' Close is always the opposite of Open. In the failure branch Open is shown, so
             ' Close is hidden and disabled.
             TSItemDatabaseClose.Available = Not TSItemDatabaseOpen.Available
             TSItemDatabaseClose.Enabled = TSItemDatabaseClose.Available
 
-            TSItemDatabaseCnnEdit.Enabled = ((CLng(aDbs.Source) And 2L) <> 0)
-            TSItemDatabaseCnnRename.Enabled = ((CLng(aDbs.Source) And 2L) <> 0)
+            TSItemDatabaseCnnEdit.Enabled = ((CLng(aDbs.Source) And geodinDBSource.USR) <> 0)
+            TSItemDatabaseCnnRename.Enabled = ((CLng(aDbs.Source) And geodinDBSource.USR) <> 0)
 
             TSItemDatabaseAppSelLoc.Enabled = False
 
@@ -173,7 +173,7 @@ Partial Public Class GeODinDockableWindow
 
             ' Choosing a location is offered only when Source lacks bit value 2, which is the
             ' bit that allows editing and renaming.
-            TSItemDatabaseAppSelLoc.Enabled = Not ((CLng(aDbs.Source) And 2L) = 2L)
+            TSItemDatabaseAppSelLoc.Enabled = Not ((CLng(aDbs.Source) And geodinDBSource.USR) = geodinDBSource.USR)
         ElseIf (aDbs.State And GeODinDatabase.EnumState.DbsUsed) <> 0 Then
 
             ' Enablen des Layers abaktualisieren
@@ -189,13 +189,13 @@ Partial Public Class GeODinDockableWindow
 
             TSItemDatabaseClose.Available = Not TSItemDatabaseOpen.Available
 
-            TSItemDatabaseCnnEdit.Enabled = ((CLng(aDbs.Source) And 2L) <> 0)
+            TSItemDatabaseCnnEdit.Enabled = ((CLng(aDbs.Source) And geodinDBSource.USR) <> 0)
 
-            TSItemDatabaseCnnRename.Enabled = ((CLng(aDbs.Source) And 2L) <> 0)
+            TSItemDatabaseCnnRename.Enabled = ((CLng(aDbs.Source) And geodinDBSource.USR) <> 0)
 
             TSItemDatabaseUpdate.Enabled = aDbs.Enable
 
-            TSItemDatabaseAppSelLoc.Enabled = Not ((CLng(aDbs.Source) And 2L) = 2L)
+            TSItemDatabaseAppSelLoc.Enabled = Not ((CLng(aDbs.Source) And geodinDBSource.USR) = geodinDBSource.USR)
         Else
             TSItemDatabaseLyrUpdate.Enabled = False
             TSItemDatabaseExtentUpdate.Enabled = False

@@ -72,9 +72,9 @@ Partial Public Class GeODinDockableWindow
                     Return String.Compare(CType(tx.Tag, IGeODinTreeNode).LabelOrder, CType(ty.Tag, IGeODinTreeNode).LabelOrder)
                 End If
 
-            ElseIf (TypeOf tx.Tag Is ImgGeODin_16) AndAlso (CType(tx.Tag, ImgGeODin_16) = 7) Then
+            ElseIf (TypeOf tx.Tag Is ImgGeODin_16) AndAlso (CType(tx.Tag, ImgGeODin_16) = ImgGeODin_16.DatabaseAdd) Then
                 Return -1
-            ElseIf (TypeOf ty.Tag Is ImgGeODin_16) AndAlso (CType(ty.Tag, ImgGeODin_16) = 7) Then
+            ElseIf (TypeOf ty.Tag Is ImgGeODin_16) AndAlso (CType(ty.Tag, ImgGeODin_16) = ImgGeODin_16.DatabaseAdd) Then
                 Return 1
             ElseIf (TypeOf tx.Tag Is GeODinProject) Then
                 Return -1

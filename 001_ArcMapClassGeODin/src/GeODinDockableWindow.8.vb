@@ -174,17 +174,17 @@ Partial Public Class GeODinDockableWindow
                 Else
                     result = String.Compare(CType(tx.Tag, IGeODinTreeNode).LabelOrder, CType(ty.Tag, IGeODinTreeNode).LabelOrder)
                 End If
-            ElseIf TypeOf tx.Tag Is ImgGeODin_16 AndAlso CInt(tx.Tag) = 7 Then
+            ElseIf TypeOf tx.Tag Is ImgGeODin_16 AndAlso CInt(tx.Tag) = ImgGeODin_16.DatabaseAdd Then
                 result = -1
-            ElseIf TypeOf ty.Tag Is ImgGeODin_16 AndAlso CInt(ty.Tag) = 7 Then
+            ElseIf TypeOf ty.Tag Is ImgGeODin_16 AndAlso CInt(ty.Tag) = ImgGeODin_16.DatabaseAdd Then
                 result = 1
             ElseIf TypeOf tx.Tag Is GeODinProject Then
                 result = -1
             ElseIf TypeOf ty.Tag Is GeODinProject Then
                 result = 1
-            ElseIf TypeOf tx.Tag Is GeODinQuery.EnumDesc AndAlso CInt(tx.Tag) = 1024 Then
+            ElseIf TypeOf tx.Tag Is GeODinQuery.EnumDesc AndAlso CInt(tx.Tag) = GeODinQuery.EnumDesc.XtnClass Then
                 result = 1
-            ElseIf TypeOf ty.Tag Is GeODinQuery.EnumDesc AndAlso CInt(ty.Tag) = 1024 Then
+            ElseIf TypeOf ty.Tag Is GeODinQuery.EnumDesc AndAlso CInt(ty.Tag) = GeODinQuery.EnumDesc.XtnClass Then
                 result = -1
             End If
             Return result

@@ -428,7 +428,7 @@ nxLine:
 
         If mToConnect = 0 AndAlso aDatabase Is Nothing Then
             ' The first database whose Source has bit 4 or bit 8 set, since 12 is 4 Or 8.
-            aDatabase = GeODinModule.gGeODin.Databases.FirstOrDefault(Function(db) (CLng(db.Source) And 12) > 0)
+            aDatabase = GeODinModule.gGeODin.Databases.FirstOrDefault(Function(db) (CLng(db.Source) And geodinDBSource.RegSys) > 0)
             If aDatabase Is Nothing Then mToConnect = -1
         End If
 
