@@ -9,8 +9,6 @@ Public Class FgFileGDBEditor
 
     Private service As System.Windows.Forms.Design.IWindowsFormsEditorService
 
-    Private selectedPath As String
-
     Public Sub New()
         MyBase.New()
     End Sub
@@ -29,13 +27,9 @@ Public Class FgFileGDBEditor
             GetType(System.Windows.Forms.Design.IWindowsFormsEditorService)),
             System.Windows.Forms.Design.IWindowsFormsEditorService)
 
-            ' Create an instance of the UI editor.
-            Dim editor As GxDialog = New GxDialog
             ' Display the UI editor.
             If (Not service Is Nothing) Then
-                Dim geodinPs As GxDialog = TryCast(context.Instance, GxDialog)
-                selectedPath = Nothing
-                Excute()
+                Dim selectedPath As String = Excute()
                 If selectedPath IsNot Nothing Then value = selectedPath
             End If
         End If
@@ -46,8 +40,6 @@ Public Class FgFileGDBEditor
     Public Overrides Function GetEditStyle( _
     ByVal context As System.ComponentModel.ITypeDescriptorContext) _
     As System.Drawing.Design.UITypeEditorEditStyle
-
-        Dim oke As Boolean = (Not context Is Nothing AndAlso Not context.Instance Is Nothing)
 
         ' Always Modal, so the grid always shows the ellipsis button.
         Return System.Drawing.Design.UITypeEditorEditStyle.Modal
@@ -69,7 +61,6 @@ Public Class FgFileGDBEditor
             Dim pGxObject As IGxObject = pEnumGxObject.Next
             Dim fInfo As IO.FileInfo = New IO.FileInfo(pGxObject.FullName)
             Dim fileGdbPath As String = fInfo.FullName
-            selectedPath = fileGdbPath
             Return fileGdbPath
         End If
     End Function
