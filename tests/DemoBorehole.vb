@@ -71,6 +71,20 @@ Public Class DemoBorehole
         Next
     End Sub
 
+    ''' <summary>One field's values of the query's features, sorted.</summary>
+    Public Shared Function FieldValues(Query As GeODinQuery, Field As String) As String()
+        Dim FClass = Query.TryFClass()
+        Dim Cursor = FClass.Search(Nothing, False)
+        Dim Result As New List(Of String)
+        Dim Feature = Cursor.NextFeature()
+        While Feature IsNot Nothing
+            Result.Add(CStr(Feature.Value(FClass.FindField(Field))))
+            Feature = Cursor.NextFeature()
+        End While
+        Result.Sort()
+        Return Result.ToArray()
+    End Function
+
     ''' <summary>The query's layer, added by a double-click on its node (the code's note on the
     ''' unknown coordinate system answered).</summary>
     Public Function AddLayer() As IFeatureLayer

@@ -61,16 +61,7 @@ Public Class ExplorerLayerJobsTests
 
     ''' <summary>The LOCIDs of the query's features (B1 is 1).</summary>
     Private Function LocIDs() As String()
-        Dim FClass = Query.TryFClass()
-        Dim Cursor = FClass.Search(Nothing, False)
-        Dim Result As New List(Of String)
-        Dim Feature = Cursor.NextFeature()
-        While Feature IsNot Nothing
-            Result.Add(CStr(Feature.Value(FClass.FindField("LOCID"))))
-            Feature = Cursor.NextFeature()
-        End While
-        Result.Sort()
-        Return Result.ToArray()
+        Return DemoBorehole.FieldValues(Query, "LOCID")
     End Function
 
     ''' <summary>Right-click on the node and a click on the menu's item (checked enabled).</summary>

@@ -153,15 +153,7 @@ Public Class ExplorerQueryJobsTests
                                 End Sub))
             DW.TSItemQueryEdt.PerformClick()
             Query.FClassUpdate()
-            Dim FClass = Query.TryFClass()
-            Dim Cursor = FClass.Search(Nothing, False)
-            Dim Names As New List(Of String)
-            Dim Feature = Cursor.NextFeature()
-            While Feature IsNot Nothing
-                Names.Add(CStr(Feature.Value(FClass.FindField("SHORT_NAME"))))
-                Feature = Cursor.NextFeature()
-            End While
-            Assert.Equal({"B1", "B2", "B3"}, Names.OrderBy(Function(N) N))
+            Assert.Equal({"B1", "B2", "B3"}, DemoBorehole.FieldValues(Query, "SHORT_NAME"))
         Finally
             CloseDemo()
         End Try
